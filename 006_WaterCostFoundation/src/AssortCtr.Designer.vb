@@ -1,0 +1,4 @@
+Partial Class AssortCtr
+    Inherits TreeGridDetail
+
+End Class

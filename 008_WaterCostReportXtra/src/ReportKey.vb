@@ -1,0 +1,4 @@
+Imports WaterCost.Report
+Imports WaterCost.Win
+Imports WaterCost.Module
+Imports AxCELL50Lib

@@ -1,0 +1,138 @@
+Imports WaterCost.Module
+
+Imports WaterCost.Win
+
+Partial Class PriceAssortDlg
+
+    '覆盖 Dispose 以清理组件列表。
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not components Is Nothing Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Windows 窗体设计器所必需的
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents VEditBoxGljCode As WaterCost.Win.VEditBox
+    Friend WithEvents VComboBoxUnit As WaterCost.Win.VComboBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents VEditBoxName As WaterCost.Win.VEditBox
+    '注意: 以下过程是 Windows 窗体设计器所必需的
+    '可以使用 Windows 窗体设计器修改它。
+    '不要使用代码编辑器修改它。
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Me.VEditBoxGljCode = New WaterCost.Win.VEditBox
+        Me.VEditBoxName = New WaterCost.Win.VEditBox
+        Me.VComboBoxUnit = New WaterCost.Win.VComboBox
+        Me.Label3 = New System.Windows.Forms.Label
+        Me.Label2 = New System.Windows.Forms.Label
+        Me.Label1 = New System.Windows.Forms.Label
+        Me.PanelMain.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'Cancel
+        '
+        Me.Cancel.Name = "Cancel"
+        '
+        'SaveAdd
+        '
+        Me.SaveAdd.Name = "SaveAdd"
+        '
+        'CheckBoxAdd
+        '
+        Me.CheckBoxAdd.Name = "CheckBoxAdd"
+        '
+        'PanelMain
+        '
+        Me.PanelMain.Controls.Add(Me.VEditBoxGljCode)
+        Me.PanelMain.Controls.Add(Me.VEditBoxName)
+        Me.PanelMain.Controls.Add(Me.VComboBoxUnit)
+        Me.PanelMain.Name = "PanelMain"
+        '
+        'VEditBoxGljCode
+        '
+        Me.VEditBoxGljCode.Location = New System.Drawing.Point(6, 15)
+        Me.VEditBoxGljCode.MaxLength = 20
+        Me.VEditBoxGljCode.Name = "VEditBoxGljCode"
+        Me.VEditBoxGljCode.Size = New System.Drawing.Size(99, 21)
+        Me.VEditBoxGljCode.TabIndex = 0
+        Me.VEditBoxGljCode.Text = ""
+        Me.VEditBoxGljCode.XKey = "代号"
+        Me.VEditBoxGljCode.XRowIndex = 0
+        '
+        'VEditBoxName
+        '
+        Me.VEditBoxName.Location = New System.Drawing.Point(6, 54)
+        Me.VEditBoxName.MaxLength = 50
+        Me.VEditBoxName.Multiline = True
+        Me.VEditBoxName.Name = "VEditBoxName"
+        Me.VEditBoxName.Size = New System.Drawing.Size(231, 40)
+        Me.VEditBoxName.TabIndex = 1
+        Me.VEditBoxName.Text = ""
+        Me.VEditBoxName.XKey = "名称"
+        Me.VEditBoxName.XRowIndex = 1
+        '
+        'VComboBoxUnit
+        '
+        Me.VComboBoxUnit.Location = New System.Drawing.Point(6, 112)
+        Me.VComboBoxUnit.MaxLength = 10
+        Me.VComboBoxUnit.Name = "VComboBoxUnit"
+        Me.VComboBoxUnit.Size = New System.Drawing.Size(99, 20)
+        Me.VComboBoxUnit.TabIndex = 2
+        Me.VComboBoxUnit.Text = Resource.Items("M3")
+        Me.VComboBoxUnit.XKey = "单位"
+        Me.VComboBoxUnit.XRefresh = False
+        Me.VComboBoxUnit.XRowIndex = 3
+        '
+        'Label3
+        '
+        Me.Label3.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.Label3.Location = New System.Drawing.Point(76, 149)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(26, 16)
+        Me.Label3.TabIndex = 1
+        Me.Label3.Text = "单位"
+        '
+        'Label2
+        '
+        Me.Label2.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.Label2.Location = New System.Drawing.Point(76, 93)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(26, 16)
+        Me.Label2.TabIndex = 0
+        Me.Label2.Text = "名称"
+        '
+        'Label1
+        '
+        Me.Label1.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.Label1.Location = New System.Drawing.Point(76, 53)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(26, 16)
+        Me.Label1.TabIndex = 6
+        Me.Label1.Text = "代号"
+        '
+        'PriceAssortDlg
+        '
+        Me.AutoScaleBaseSize = New System.Drawing.Size(6, 14)
+        Me.ClientSize = New System.Drawing.Size(406, 275)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.Label1)
+        Me.DockPadding.Left = 10
+        Me.Name = "PriceAssortDlg"
+        Me.Controls.SetChildIndex(Me.PanelMain, 0)
+        Me.Controls.SetChildIndex(Me.Label1, 0)
+        Me.Controls.SetChildIndex(Me.Label2, 0)
+        Me.Controls.SetChildIndex(Me.Label3, 0)
+        Me.PanelMain.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class

@@ -1,0 +1,198 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class PriceManualDlg
+	Inherits WaterCost.Win.InsertDlgBase
+
+	'Form 重写 Dispose，以清理组件列表。
+	<System.Diagnostics.DebuggerNonUserCode()> _
+	Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+		If disposing Then
+			If Not (components Is Nothing) Then
+				components.Dispose()
+			End If
+		End If
+		MyBase.Dispose(disposing)
+	End Sub
+	Friend WithEvents Label1 As System.Windows.Forms.Label
+	Friend WithEvents Label2 As System.Windows.Forms.Label
+	Friend WithEvents Label3 As System.Windows.Forms.Label
+	Friend WithEvents Label4 As System.Windows.Forms.Label
+	Friend WithEvents VEditBoxGljCode As WaterCost.Win.VEditBox
+	Friend WithEvents VEditBoxName As WaterCost.Win.VEditBox
+	Friend WithEvents VComboBoxUnit As WaterCost.Win.VComboBox
+	Friend WithEvents VEditBoxMemo As WaterCost.Win.VEditBox
+	Friend WithEvents VEditBoxPrice As WaterCost.Win.VEditBox
+
+	Friend WithEvents Label5 As System.Windows.Forms.Label
+
+    'Windows 窗体设计器所必需的
+    Private components As System.ComponentModel.IContainer
+
+	'注意: 以下过程是 Windows 窗体设计器所必需的
+	'可以修改它。 不要使用代码编辑器修改它。
+	<System.Diagnostics.DebuggerStepThrough()> _
+	Private Sub InitializeComponent()
+		Me.VEditBoxGljCode = New WaterCost.Win.VEditBox
+		Me.Label1 = New System.Windows.Forms.Label
+		Me.Label2 = New System.Windows.Forms.Label
+		Me.Label3 = New System.Windows.Forms.Label
+		Me.Label4 = New System.Windows.Forms.Label
+		Me.VEditBoxName = New WaterCost.Win.VEditBox
+		Me.VComboBoxUnit = New WaterCost.Win.VComboBox
+		Me.VEditBoxMemo = New WaterCost.Win.VEditBox
+		Me.VEditBoxPrice = New WaterCost.Win.VEditBox
+		Me.Label5 = New System.Windows.Forms.Label
+		Me.PanelMain.SuspendLayout()
+		Me.SuspendLayout()
+		'
+		'SaveAdd
+		'
+		Me.SaveAdd.Name = "SaveAdd"
+		Me.SaveAdd.TabIndex = 0
+		'
+		'PanelMain
+		'
+		Me.PanelMain.Controls.Add(Me.VEditBoxGljCode)
+		Me.PanelMain.Controls.Add(Me.VEditBoxName)
+		Me.PanelMain.Controls.Add(Me.VComboBoxUnit)
+		Me.PanelMain.Controls.Add(Me.VEditBoxMemo)
+		Me.PanelMain.Controls.Add(Me.VEditBoxPrice)
+		Me.PanelMain.Name = "PanelMain"
+		'
+		'CheckBoxAdd
+		'
+		Me.CheckBoxAdd.Name = "CheckBoxAdd"
+		'
+		'Cancel
+		'
+		Me.Cancel.Name = "Cancel"
+		Me.Cancel.TabIndex = 1
+		'
+		'VEditBoxGljCode
+		'
+		Me.VEditBoxGljCode.Location = New System.Drawing.Point(7, 10)
+		Me.VEditBoxGljCode.MaxLength = 20
+		Me.VEditBoxGljCode.Name = "VEditBoxGljCode"
+		Me.VEditBoxGljCode.Size = New System.Drawing.Size(99, 21)
+		Me.VEditBoxGljCode.TabIndex = 0
+		Me.VEditBoxGljCode.Text = ""
+		Me.VEditBoxGljCode.XKey = "代号"
+		Me.VEditBoxGljCode.XRowIndex = 1
+		'
+		'Label1
+		'
+		Me.Label1.FlatStyle = System.Windows.Forms.FlatStyle.System
+		Me.Label1.Location = New System.Drawing.Point(79, 46)
+		Me.Label1.Name = "Label1"
+		Me.Label1.Size = New System.Drawing.Size(25, 16)
+		Me.Label1.TabIndex = 0
+		Me.Label1.Text = "代号"
+		'
+		'Label2
+		'
+		Me.Label2.FlatStyle = System.Windows.Forms.FlatStyle.System
+		Me.Label2.Location = New System.Drawing.Point(79, 78)
+		Me.Label2.Name = "Label2"
+		Me.Label2.Size = New System.Drawing.Size(25, 16)
+		Me.Label2.TabIndex = 1
+		Me.Label2.Text = "名称"
+		'
+		'Label3
+		'
+		Me.Label3.FlatStyle = System.Windows.Forms.FlatStyle.System
+		Me.Label3.Location = New System.Drawing.Point(79, 126)
+		Me.Label3.Name = "Label3"
+		Me.Label3.Size = New System.Drawing.Size(25, 16)
+		Me.Label3.TabIndex = 2
+		Me.Label3.Text = "单位"
+		'
+		'Label4
+		'
+		Me.Label4.FlatStyle = System.Windows.Forms.FlatStyle.System
+		Me.Label4.Location = New System.Drawing.Point(79, 153)
+		Me.Label4.Name = "Label4"
+		Me.Label4.Size = New System.Drawing.Size(25, 16)
+		Me.Label4.TabIndex = 3
+		Me.Label4.Text = "备注"
+		'
+		'VEditBoxName
+		'
+		Me.VEditBoxName.Location = New System.Drawing.Point(7, 40)
+		Me.VEditBoxName.MaxLength = 50
+		Me.VEditBoxName.Multiline = True
+		Me.VEditBoxName.Name = "VEditBoxName"
+		Me.VEditBoxName.Size = New System.Drawing.Size(233, 40)
+		Me.VEditBoxName.TabIndex = 1
+		Me.VEditBoxName.Text = ""
+		Me.VEditBoxName.XKey = "名称"
+		Me.VEditBoxName.XRowIndex = 2
+		'
+		'VComboBoxUnit
+		'
+		Me.VComboBoxUnit.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+		Me.VComboBoxUnit.Location = New System.Drawing.Point(7, 89)
+		Me.VComboBoxUnit.MaxLength = 10
+		Me.VComboBoxUnit.Name = "VComboBoxUnit"
+		Me.VComboBoxUnit.Size = New System.Drawing.Size(99, 20)
+		Me.VComboBoxUnit.TabIndex = 2
+		Me.VComboBoxUnit.XKey = "单位"
+		Me.VComboBoxUnit.XRefresh = False
+		Me.VComboBoxUnit.XRowIndex = 4
+		'
+		'VEditBoxMemo
+		'
+		Me.VEditBoxMemo.Location = New System.Drawing.Point(7, 118)
+		Me.VEditBoxMemo.MaxLength = 100
+		Me.VEditBoxMemo.Multiline = True
+		Me.VEditBoxMemo.Name = "VEditBoxMemo"
+		Me.VEditBoxMemo.Size = New System.Drawing.Size(233, 45)
+		Me.VEditBoxMemo.TabIndex = 4
+		Me.VEditBoxMemo.Text = ""
+		Me.VEditBoxMemo.XCanEmpty = True
+		Me.VEditBoxMemo.XKey = "备注"
+		Me.VEditBoxMemo.XRowIndex = 6
+		'
+		'VEditBoxPrice
+		'
+		Me.VEditBoxPrice.Location = New System.Drawing.Point(7, 171)
+		Me.VEditBoxPrice.MaxLength = 20
+		Me.VEditBoxPrice.Name = "VEditBoxPrice"
+		Me.VEditBoxPrice.Size = New System.Drawing.Size(99, 21)
+		Me.VEditBoxPrice.TabIndex = 9
+		Me.VEditBoxPrice.Text = ""
+		Me.VEditBoxPrice.XCanEmpty = True
+		Me.VEditBoxPrice.XDataType = WaterCost.Win.VEditBox.DataTypeEnum.Digit
+		Me.VEditBoxPrice.XKey = "预算单价"
+		Me.VEditBoxPrice.XRowIndex = 5
+		'
+		'Label5
+		'
+		Me.Label5.FlatStyle = System.Windows.Forms.FlatStyle.System
+		Me.Label5.Location = New System.Drawing.Point(56, 208)
+		Me.Label5.Name = "Label5"
+		Me.Label5.Size = New System.Drawing.Size(48, 11)
+		Me.Label5.TabIndex = 8
+		Me.Label5.Text = "预算单价"
+		'
+		'PriceManualDlg
+		'
+		Me.AutoScaleBaseSize = New System.Drawing.Size(6, 14)
+		Me.ClientSize = New System.Drawing.Size(406, 275)
+		Me.Controls.Add(Me.Label5)
+		Me.Controls.Add(Me.Label4)
+		Me.Controls.Add(Me.Label3)
+		Me.Controls.Add(Me.Label2)
+		Me.Controls.Add(Me.Label1)
+		Me.DockPadding.Left = 10
+		Me.Name = "PriceManualDlg"
+		Me.Controls.SetChildIndex(Me.Label1, 0)
+		Me.Controls.SetChildIndex(Me.PanelMain, 0)
+		Me.Controls.SetChildIndex(Me.Label2, 0)
+		Me.Controls.SetChildIndex(Me.Label3, 0)
+		Me.Controls.SetChildIndex(Me.Label4, 0)
+		Me.Controls.SetChildIndex(Me.Label5, 0)
+		Me.PanelMain.ResumeLayout(False)
+		Me.ResumeLayout(False)
+
+	End Sub
+
+End Class
