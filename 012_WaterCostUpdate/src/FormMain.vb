@@ -224,7 +224,6 @@ Public Class FormMain
 
             '再将文件复制到安装目录下
             UpdateWaterCost = UpdateSpecial(oldVersion, setupDir)
-            If Not UpdateWaterCost Then Exit Function
 
             If UpdateWaterCost Then
                 For i As Integer = 0 To updateFiles.Length - 1
