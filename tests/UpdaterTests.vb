@@ -1,8 +1,7 @@
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The two updaters, WaterCost.Update (012) and WaterCost.UpdateList (016), on a machine where neither
-''' program is installed and no dongle is present.
+''' The two updaters, WaterCost.Update (012) and WaterCost.UpdateList (016), with no dongle present.
 ''' </summary>
 Public Class UpdaterTests
     Private Shared Sub AssertStopsWithoutInstall(ByVal form As Form, ByVal subKey As String)
