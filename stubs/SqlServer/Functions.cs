@@ -6,8 +6,6 @@ namespace SqlServerStandIn;
 
 public static class Functions
 {
-    public static long LastRowid(Session s) => s.LastRowid();
-
     /// <summary>T-SQL `+`: numbers add, strings join, NULL wins.</summary>
     public static object Add(object a, object b)
     {

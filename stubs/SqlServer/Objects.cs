@@ -131,14 +131,14 @@ public sealed partial class Session
             f.Vars[pname] = new Var { Type = t, Value = Coerce(value, t) };
             if (ai >= 0 && args[ai].output) outs.Add((ai, pname));
         }
-        var saved = CurrentDb;
+        var saved = (CurrentDb, noCount);
         if (db != null) CurrentDb = DatabaseName(db);
         try
         {
             foreach (var st in p.StatementList?.Statements ?? Enumerable.Empty<TSqlStatement>())
                 if (Exec(st, f) == Flow.Return) break;
         }
-        finally { CurrentDb = saved; DropTableVars(f); }
+        finally { (CurrentDb, noCount) = saved; DropTableVars(f); }
         foreach (var (ai, pname) in outs) output(ai, f.Vars[pname].Value, f.Vars[pname].Type);
         return f.ReturnValue == null ? 0 : Convert.ToInt32(Values.ToNumber(f.ReturnValue));
     }

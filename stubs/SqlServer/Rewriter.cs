@@ -57,16 +57,11 @@ public sealed class Rewriter : TSqlFragmentVisitor
         return rw.Render(sel);
     }
 
-    public static string Insert(Session s, InsertStatement ins, Frame f)
+    public static string Insert(Session s, InsertStatement ins, Frame f, out string target)
     {
         var spec = ins.InsertSpecification;
         var rw = new Rewriter(s, f); spec.Accept(rw);
-        var target = spec.Target switch
-        {
-            NamedTableReference n => s.TableName(n.SchemaObject),
-            VariableTableReference v => "temp." + Session.Q(v.Variable.Name),
-            _ => throw new SqlError(40000, "INSERT target not supported by the stand-in")
-        };
+        target = rw.TargetName(spec.Target);
         var cols = spec.Columns.Count == 0 ? "" : " (" + string.Join(", ", spec.Columns.Select(c => Session.Q(c.MultiPartIdentifier.Identifiers.Last().Value))) + ")";
         string source = spec.InsertSource switch
         {
@@ -105,7 +100,7 @@ public sealed class Rewriter : TSqlFragmentVisitor
         _ => throw new SqlError(40000, "UPDATE/DELETE target not supported by the stand-in")
     };
 
-    public static string Update(Session s, UpdateSpecification u, Frame f)
+    public static string Update(Session s, UpdateSpecification u, Frame f, out string real)
     {
         var rw = new Rewriter(s, f); u.Accept(rw);
         var cols = new List<string>(); var vals = new List<string>();
@@ -123,7 +118,7 @@ public sealed class Rewriter : TSqlFragmentVisitor
         }
         var where = u.WhereClause?.SearchCondition == null ? null : rw.Render(u.WhereClause.SearchCondition);
         var match = FindTarget(u.Target, u.FromClause);
-        var real = rw.TargetName(match ?? u.Target);
+        real = rw.TargetName(match ?? u.Target);
         if (u.FromClause == null)
             return $"UPDATE {real} SET {string.Join(", ", cols.Select((c, i) => c + " = " + vals[i]))}" + (where == null ? "" : " WHERE " + where);
         var from = rw.Render(u.FromClause);
@@ -136,12 +131,12 @@ public sealed class Rewriter : TSqlFragmentVisitor
         return $"UPDATE {real} SET {set}{(where == null ? "" : " WHERE " + where)}) WHERE EXISTS (SELECT 1 {from}{(where == null ? "" : " WHERE " + where)})";
     }
 
-    public static string Delete(Session s, DeleteSpecification d, Frame f)
+    public static string Delete(Session s, DeleteSpecification d, Frame f, out string real)
     {
         var rw = new Rewriter(s, f); d.Accept(rw);
         var where = d.WhereClause?.SearchCondition == null ? null : rw.Render(d.WhereClause.SearchCondition);
         var match = FindTarget(d.Target, d.FromClause);
-        var real = rw.TargetName(match ?? d.Target);
+        real = rw.TargetName(match ?? d.Target);
         if (d.FromClause == null) return $"DELETE FROM {real}" + (where == null ? "" : " WHERE " + where);
         var from = rw.Render(d.FromClause);
         if (match != null)
@@ -193,7 +188,9 @@ public sealed class Rewriter : TSqlFragmentVisitor
     public override void ExplicitVisit(NamedTableReference n)
     {
         var alias = n.Alias?.Value ?? n.SchemaObject.BaseIdentifier.Value;
-        Replace(n, s.TableName(n.SchemaObject) + " AS " + Session.Q(alias));
+        var o = n.SchemaObject;
+        var table = f.TriggerTables != null && o.SchemaIdentifier == null && f.TriggerTables.TryGetValue(o.BaseIdentifier.Value, out var t) ? t : s.TableName(o);
+        Replace(n, table + " AS " + Session.Q(alias));
     }
 
     public override void ExplicitVisit(VariableTableReference v)

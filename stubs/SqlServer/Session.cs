@@ -19,6 +19,8 @@ public sealed class Frame
     public object ReturnValue;
     public long ScopeIdentity = -1;
     public List<string> TableVars = new();
+    /// <summary>In a trigger: the temporary tables that stand for `inserted` and `deleted`.</summary>
+    public Dictionary<string, string> TriggerTables;
 }
 
 enum Flow { Next, Break, Continue, Return }
@@ -45,7 +47,7 @@ public sealed partial class Session : IDisposable
         conn.Open();
         conn.CreateCollation("TSQL", (a, b) => string.Compare(a.TrimEnd(' '), b.TrimEnd(' '), StringComparison.OrdinalIgnoreCase));
         Functions.Register(this, conn);
-        Run("PRAGMA busy_timeout=5000");
+        Run("PRAGMA busy_timeout=200");
         Attach("master", server.MasterFile);
         Attach("tempdb", Path.Combine(server.DataDir, "tempdb.mdf"));
     }

@@ -56,9 +56,9 @@ public sealed partial class Session
                     return Flow.Next;
                 }
             case SelectStatement sel: Select(sel, f); return Flow.Next;
-            case InsertStatement ins: Dml(Rewriter.Insert(this, ins, f), f, 0xC3, true); return Flow.Next;
-            case UpdateStatement up: Dml(Rewriter.Update(this, up.UpdateSpecification, f), f, 0xC5, false); return Flow.Next;
-            case DeleteStatement del: Dml(Rewriter.Delete(this, del.DeleteSpecification, f), f, 0xC4, false); return Flow.Next;
+            case InsertStatement ins: { var sql = Rewriter.Insert(this, ins, f, out var target); Dml(sql, f, 0xC3, target, TriggerActionType.Insert); return Flow.Next; }
+            case UpdateStatement up: { var sql = Rewriter.Update(this, up.UpdateSpecification, f, out var target); Dml(sql, f, 0xC5, target, TriggerActionType.Update); return Flow.Next; }
+            case DeleteStatement del: { var sql = Rewriter.Delete(this, del.DeleteSpecification, f, out var target); Dml(sql, f, 0xC4, target, TriggerActionType.Delete); return Flow.Next; }
             case TruncateTableStatement tr: Run("DELETE FROM " + TableName(tr.TableName)); return Flow.Next;
             case ExecuteStatement ex: ExecStatement(ex, f); return Flow.Next;
             case UseStatement u: Use(u.DatabaseName.Value); w.EnvChange(1, CurrentDb, CurrentDb); return Flow.Next;
@@ -69,9 +69,17 @@ public sealed partial class Session
             case PredicateSetStatement ps:
                 if ((ps.Options & SetOptions.NoCount) != 0) noCount = ps.IsOn;
                 return Flow.Next;
+            case AlterTableTriggerModificationStatement tm:
+                {
+                    var schema = Schema(tm.SchemaObjectName.DatabaseIdentifier?.Value ?? CurrentDb);
+                    var names = tm.All ? "" : " AND name IN (" + string.Join(",", tm.TriggerNames.Select(n => Lit(n.Value))) + ")";
+                    Query($"UPDATE {Q(schema)}.__objects SET disabled = @d WHERE type = 'TR' AND parent = @p{names}",
+                        new() { ["@d"] = tm.TriggerEnforcement == TriggerEnforcement.Disable ? 1L : 0L, ["@p"] = tm.SchemaObjectName.BaseIdentifier.Value });
+                    return Flow.Next;
+                }
             case SetIdentityInsertStatement: case SetTransactionIsolationLevelStatement: case SetCommandStatement:
             case SetRowCountStatement: case AlterDatabaseSetStatement: case CreateIndexStatement: case DropIndexStatement:
-            case AlterTableTriggerModificationStatement: case AlterTableAlterColumnStatement: case AlterTableConstraintModificationStatement:
+            case AlterTableAlterColumnStatement: case AlterTableConstraintModificationStatement:
             case SetErrorLevelStatement: case GrantStatement: case DenyStatement: case RevokeStatement: case DbccStatement:
             case AlterDatabaseModifyNameStatement: case AlterDatabaseCollateStatement:
                 return Flow.Next;
@@ -166,17 +174,70 @@ public sealed partial class Session
         w.Done(f.InProc ? 0xFF : 0xFD, TdsWriter.DoneMore | (noCount ? 0 : TdsWriter.DoneCount), curCmd, count);
     }
 
-    void Dml(string sql, Frame f, int curCmd, bool insert)
+    int triggerDepth;
+
+    /// <summary>Runs an INSERT, UPDATE or DELETE, then the table's AFTER triggers over the rows it touched.</summary>
+    void Dml(string sql, Frame f, int curCmd, string target, TriggerActionType action)
     {
-        long before = Functions.LastRowid(this);
-        Run(sql, f);
-        long changes = SQLitePCL.raw.sqlite3_changes(Db);
-        if (insert && changes > 0)
+        var triggers = Triggers(target, action, out var db);
+        string ins = null, del = null, capture = null;
+        if (triggers.Count > 0)
         {
-            long id = Functions.LastRowid(this);
-            if (id != before) { lastIdentity = id; f.ScopeIdentity = id; }
+            int depth = ++triggerDepth;
+            ins = Q("__inserted" + depth); del = Q("__deleted" + depth); capture = Q("__capture" + depth);
+            var cols = Query($"SELECT name FROM pragma_table_info(@t, @s)", new() { ["@t"] = target.Split('.')[1].Trim('"'), ["@s"] = target.Split('.')[0].Trim('"') }).Select(r => Q((string)r[0])).ToList();
+            foreach (var t in new[] { ins, del }) { Run($"DROP TABLE IF EXISTS temp.{t}"); Run($"CREATE TABLE temp.{t} AS SELECT * FROM {target} WHERE 0"); }
+            var body = (action != TriggerActionType.Delete ? $"INSERT INTO {ins} VALUES ({string.Join(", ", cols.Select(c => "NEW." + c))}); " : "")
+                     + (action != TriggerActionType.Insert ? $"INSERT INTO {del} VALUES ({string.Join(", ", cols.Select(c => "OLD." + c))}); " : "");
+            Run($"CREATE TEMP TRIGGER {capture} AFTER {action.ToString().ToUpperInvariant()} ON {target} BEGIN {body}END");
         }
-        Done(f, curCmd, changes);
+        try
+        {
+            long before = LastRowid();
+            Run(sql, f);
+            long changes = SQLitePCL.raw.sqlite3_changes(Db);
+            if (action == TriggerActionType.Insert && changes > 0)
+            {
+                long id = LastRowid();
+                if (id != before) { lastIdentity = id; f.ScopeIdentity = id; }
+            }
+            if (capture != null) Run("DROP TRIGGER " + capture);
+            capture = null;
+            foreach (var (tr, text) in triggers)
+            {
+                var tf = new Frame { Text = text, InProc = true, ProcName = tr.Name.BaseIdentifier.Value,
+                    TriggerTables = new(StringComparer.OrdinalIgnoreCase) { ["inserted"] = "temp." + ins, ["deleted"] = "temp." + del } };
+                var saved = (w, CurrentDb, rowCount, noCount); w = new TdsWriter(); CurrentDb = db;
+                try { foreach (var st in tr.StatementList.Statements) if (Exec(st, tf) == Flow.Return) break; }
+                finally { (w, CurrentDb, rowCount, noCount) = saved; DropTableVars(tf); }
+            }
+            Done(f, curCmd, changes);
+        }
+        finally
+        {
+            if (triggers.Count > 0)
+            {
+                if (capture != null) Run("DROP TRIGGER IF EXISTS " + capture);
+                Run($"DROP TABLE IF EXISTS temp.{ins}"); Run($"DROP TABLE IF EXISTS temp.{del}");
+                triggerDepth--;
+            }
+        }
+    }
+
+    /// <summary>The enabled triggers of a table for an action, with their texts.</summary>
+    List<(TriggerStatementBody, string)> Triggers(string target, TriggerActionType action, out string db)
+    {
+        var list = new List<(TriggerStatementBody, string)>();
+        var parts = target.Split("\".\"");
+        var schema = parts[0].Trim('"'); db = attached.FirstOrDefault(p => p.Value == schema).Key;
+        if (parts.Length != 2 || db == null || schema == "temp" || schema == "tempdb") return list;
+        foreach (var r in Query($"SELECT definition FROM {Q(schema)}.__objects WHERE type = 'TR' AND parent = @p AND disabled = 0", new() { ["@p"] = parts[1].Trim('"') }))
+        {
+            var text = (string)r[0];
+            var tr = (TriggerStatementBody)((TSqlScript)(Parse(text, out var err) ?? throw new SqlError(102, err))).Batches[0].Statements[0];
+            if (tr.TriggerActions.Any(a => a.TriggerActionType == action)) list.Add((tr, text));
+        }
+        return list;
     }
 
     void Select(SelectStatement sel, Frame f)
