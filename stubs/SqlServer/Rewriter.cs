@@ -22,7 +22,7 @@ public sealed class Rewriter : TSqlFragmentVisitor
     string Render(int start, int end)
     {
         var sb = new StringBuilder(); int pos = start;
-        foreach (var e in edits.Where(e => e.pos >= start && e.pos + e.len <= end).Select((e, i) => (e, i)).OrderBy(x => x.e.pos).ThenBy(x => x.e.len == 0 ? 0 : 1).ThenBy(x => x.i))
+        foreach (var e in edits.Where(e => e.pos >= start && e.pos + e.len <= end).Select((e, i) => (e, i)).OrderBy(x => x.e.pos).ThenBy(x => x.e.len == 0 ? 0 : 1).ThenByDescending(x => x.e.len).ThenBy(x => x.i))
         {
             if (e.e.pos < pos) continue;
             sb.Append(text, pos, e.e.pos - pos).Append(e.e.with); pos = e.e.pos + e.e.len;
@@ -266,9 +266,43 @@ public sealed class Rewriter : TSqlFragmentVisitor
     public override void ExplicitVisit(ParameterlessCall p)
         => Replace(p, p.ParameterlessCallType == ParameterlessCallType.CurrentTimestamp ? "t_getdate()" : "'dbo'");
 
+    readonly List<BooleanComparisonExpression> outerJoins = new();
+
+    /// <summary>`a *= b` (and `b =* a`): the table of b is LEFT JOINed on that condition instead of listed in FROM.</summary>
+    public override void ExplicitVisit(BooleanComparisonExpression b)
+    {
+        base.ExplicitVisit(b);
+        if (b.ComparisonType is not (BooleanComparisonType.LeftOuterJoin or BooleanComparisonType.RightOuterJoin)) return;
+        outerJoins.Add(b);
+        Replace(b, "1=1");
+    }
+
+    void OldOuterJoins(QuerySpecification q, int firstJoin)
+    {
+        var refs = q.FromClause?.TableReferences;
+        if (refs == null || outerJoins.Count <= firstJoin) return;
+        foreach (var b in outerJoins.Skip(firstJoin).ToList())
+        {
+            bool left = b.ComparisonType == BooleanComparisonType.LeftOuterJoin;
+            var optional = (left ? b.SecondExpression : b.FirstExpression) as ColumnReferenceExpression;
+            var qualifier = optional?.MultiPartIdentifier.Count >= 2 ? optional.MultiPartIdentifier[optional.MultiPartIdentifier.Count - 2].Value : null;
+            var table = refs.OfType<NamedTableReference>().FirstOrDefault(n => (n.Alias?.Value ?? n.SchemaObject.BaseIdentifier.Value).Equals(qualifier, StringComparison.OrdinalIgnoreCase));
+            if (table == null) continue;
+            int i = refs.IndexOf(table);
+            int from = i > 0 ? text.LastIndexOf(',', table.StartOffset) : table.StartOffset;
+            int to = i > 0 ? End(table) : text.IndexOf(',', End(table)) + 1;
+            var alias = table.Alias?.Value ?? table.SchemaObject.BaseIdentifier.Value;
+            var cond = Render(b.FirstExpression) + " = " + Render(b.SecondExpression);
+            Edit(from, to - from, "");
+            Edit(End(refs[^1]), 0, $" LEFT JOIN {s.TableName(table.SchemaObject)} AS {Session.Q(alias)} ON {cond}");
+        }
+    }
+
     public override void ExplicitVisit(QuerySpecification q)
     {
+        int firstJoin = outerJoins.Count;
         base.ExplicitVisit(q);
+        OldOuterJoins(q, firstJoin);
         if (q.TopRowFilter == null) return;
         var limit = q.TopRowFilter.Percent ? null : Render(q.TopRowFilter.Expression);
         Replace(q.TopRowFilter, "");

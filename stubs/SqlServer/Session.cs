@@ -301,8 +301,13 @@ public sealed partial class Session : IDisposable
     {
         error = null;
         lock (parsed) if (parsed.TryGetValue(sql, out var cached)) return cached;
-        var parser = new TSql160Parser(true);
-        var frag = parser.Parse(new StringReader(sql), out var errors);
+        var frag = new TSql160Parser(true).Parse(new StringReader(sql), out var errors);
+        if (errors.Count > 0)
+        {
+            // Compatibility level 80 text (the old `*=` outer join) parses only with the SQL Server 2000 grammar.
+            var old = new TSql80Parser(true).Parse(new StringReader(sql), out var oldErrors);
+            if (oldErrors.Count == 0) { frag = old; errors = oldErrors; }
+        }
         if (errors.Count > 0)
         {
             error = $"Incorrect syntax near line {errors[0].Line}: {errors[0].Message}";

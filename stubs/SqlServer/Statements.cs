@@ -196,7 +196,7 @@ public sealed partial class Session
             long before = LastRowid();
             Run(sql, f);
             long changes = SQLitePCL.raw.sqlite3_changes(Db);
-            if (action == TriggerActionType.Insert && changes > 0)
+            if (action == TriggerActionType.Insert && changes > 0 && HasIdentity(target))
             {
                 long id = LastRowid();
                 if (id != before) { lastIdentity = id; f.ScopeIdentity = id; }
@@ -222,6 +222,12 @@ public sealed partial class Session
                 triggerDepth--;
             }
         }
+    }
+
+    bool HasIdentity(string target)
+    {
+        var parts = target.Split("\".\"");
+        return parts.Length == 2 && Query($"SELECT 1 FROM {parts[0]}\".sqlite_master WHERE name = @n AND sql LIKE '%AUTOINCREMENT%'", new() { ["@n"] = parts[1].Trim('"') }).Count > 0;
     }
 
     /// <summary>The enabled triggers of a table for an action, with their texts.</summary>
@@ -321,8 +327,8 @@ public sealed partial class Session
     public string TableName(SchemaObjectName n)
     {
         var b = n.BaseIdentifier.Value;
-        if (b.StartsWith("##")) return "tempdb." + Q(b);
-        if (b.StartsWith("#") || b.StartsWith("@")) return "temp." + Q(b);
+        if (b.StartsWith("##")) return "\"tempdb\"." + Q(b);
+        if (b.StartsWith("#") || b.StartsWith("@")) return "\"temp\"." + Q(b);
         var db = n.DatabaseIdentifier?.Value ?? CurrentDb;
         var schema = Schema(db);
         if (Catalog.IsSystem(b)) return Catalog.Refresh(this, db, schema, b);
