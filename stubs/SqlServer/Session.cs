@@ -200,6 +200,7 @@ public sealed partial class Session : IDisposable
             case "@__scopeidentity": return f == null || f.ScopeIdentity < 0 ? null : f.ScopeIdentity;
             case "@__error": return (long)errorNumber;
             case "@__trancount": return (long)TranCount;
+            case "@__fetch_status": return fetchStatus;
             case "@__spid": return (long)(GetHashCode() & 0x7FFF);
             case "@__version": return "Microsoft SQL Server stand-in on SQLite";
             case "@__servername": return "SqlServerStandIn";

@@ -83,6 +83,24 @@ public sealed partial class Session
             case SetErrorLevelStatement: case GrantStatement: case DenyStatement: case RevokeStatement: case DbccStatement:
             case AlterDatabaseModifyNameStatement: case AlterDatabaseCollateStatement:
                 return Flow.Next;
+            case DeclareCursorStatement dc: cursors[dc.Name.Value] = (dc.CursorDefinition.Select, f.Text, null, 0); return Flow.Next;
+            case OpenCursorStatement oc:
+                {
+                    var c = Cursor(oc.Cursor.Name.Value);
+                    var rows = new List<object[]>(); Exec(Rewriter.Query(this, c.select, new Frame { Text = c.text, Vars = { } }, out _), f, rows, out _, null);
+                    cursors[oc.Cursor.Name.Value] = (c.select, c.text, rows, 0); return Flow.Next;
+                }
+            case FetchCursorStatement fc:
+                {
+                    var c = Cursor(fc.Cursor.Name.Value);
+                    if (c.rows == null || c.pos >= c.rows.Count) { fetchStatus = -1; return Flow.Next; }
+                    var row = c.rows[c.pos]; cursors[fc.Cursor.Name.Value] = (c.select, c.text, c.rows, c.pos + 1); fetchStatus = 0;
+                    for (int i = 0; i < fc.IntoVariables.Count && i < row.Length; i++)
+                        if (f.Vars.TryGetValue(fc.IntoVariables[i].Name, out var v)) v.Value = Coerce(row[i], v.Type);
+                    return Flow.Next;
+                }
+            case CloseCursorStatement cc: { var c = Cursor(cc.Cursor.Name.Value); cursors[cc.Cursor.Name.Value] = (c.select, c.text, null, 0); return Flow.Next; }
+            case DeallocateCursorStatement dac: cursors.Remove(dac.Cursor.Name.Value); return Flow.Next;
             case PrintStatement p: w.Info(Values.ToText(Eval(p.Expression, f)) ?? ""); return Flow.Next;
             case RaiseErrorStatement re:
                 {
@@ -147,6 +165,11 @@ public sealed partial class Session
                 throw new SqlError(40000, $"The stand-in does not run {st.GetType().Name} statements.");
         }
     }
+
+    readonly Dictionary<string, (SelectStatement select, string text, List<object[]> rows, int pos)> cursors = new(StringComparer.OrdinalIgnoreCase);
+    long fetchStatus = -1;
+    (SelectStatement select, string text, List<object[]> rows, int pos) Cursor(string name)
+        => cursors.TryGetValue(name, out var c) ? c : throw new SqlError(16916, $"A cursor with the name '{name}' does not exist.");
 
     bool Test(BooleanExpression b, Frame f)
     {
