@@ -42,8 +42,7 @@ public static class Functions
         {
             var t = SqlType.Parse(type);
             if (t.Name is "varchar" or "nvarchar" && !type.Contains('(')) t.Length = 30;
-            var r = Session.Coerce(N(v), t);
-            return r is long && t.Name == "bit" ? r : r;
+            return Session.Coerce(N(v), t);
         }, true);
         c.CreateFunction("t_getdate", () => Values.DateText(DateTime.Now), false);
         c.CreateFunction<object, object>("t_year", d => N(d) == null ? null : (object)(long)Values.ToDateTime(d).Year, true);

@@ -88,8 +88,7 @@ public sealed partial class Session
             case "sp_executesql":
                 {
                     var inner = new Frame { InProc = true };
-                    var list = args.Select((a, i) => i < 2 ? a : a).ToList();
-                    try { ExecuteSql(list, inner); } finally { DropTableVars(inner); }
+                    try { ExecuteSql(args, inner); } finally { DropTableVars(inner); }
                     for (int i = 2; i < args.Count; i++) if (args[i].output && inner.Vars.TryGetValue(args[i].name, out var v)) output(i, v.Value, v.Type);
                     return 0;
                 }

@@ -59,7 +59,7 @@ public static class Program
                             int size = BitConverter.ToInt32(req.Data, 8); if (size >= 512 && size <= 32767) packetSize = size;
                             session = new Session(server);
                             try { if (db.Length > 0) session.Use(db); }
-                            catch (SqlError e)
+                            catch (SqlError)
                             {
                                 w.Error(4060, $"Cannot open database \"{db}\" requested by the login. The login failed.", 11);
                                 w.Done(0xFD, TdsWriter.DoneError, 0, 0); w.Send(stream, packetSize); return;
@@ -75,12 +75,18 @@ public static class Program
                     case 0x06: // attention: everything already ran to its end
                         w.Done(0xFD, TdsWriter.DoneAttn, 0, 0); w.Send(stream, packetSize); break;
                     default:
-                        lock (server.Lock) session.Handle(req, w);
+                        lock (server.Lock)
+                            try { session.Handle(req, w); }
+                            catch (Exception e) when (e is not IOException)
+                            {
+                                w.Error(50000, e.Message); w.Done(0xFD, TdsWriter.DoneError, 0, 0);
+                            }
                         w.Send(stream, packetSize); break;
                 }
             }
         }
         catch (IOException) { }
+        catch (Exception e) { Console.Error.WriteLine(e); }
         finally { if (session != null) lock (server.Lock) session.Dispose(); }
     }
 }

@@ -111,10 +111,8 @@ public sealed partial class Session : IDisposable
 
     public void Use(string database)
     {
-        var name = database;
         if (DatabaseFile(database) is null) throw new SqlError(911, $"Database '{database}' does not exist. Make sure that the name is entered correctly.");
-        var row = Query("SELECT name FROM master.__databases WHERE name = @n", new() { ["@n"] = database });
-        name = (string)row[0][0];
+        var name = DatabaseName(database);
         Schema(name);
         CurrentDb = name;
     }
@@ -258,6 +256,9 @@ public sealed partial class Session : IDisposable
     static readonly byte[] TranId = { 1, 0, 0, 0, 0, 0, 0, 0 };
     void BeginTran()
     {
+        if (TranCount == 0)
+            foreach (var db in Query("SELECT name FROM master.__databases ORDER BY rowid", new()).Select(r => (string)r[0]))
+                if (attached.Count < 10) Schema(db); // SQLite attaches no database inside a transaction
         if (TranCount++ == 0) { Run("BEGIN"); w.EnvChangeBytes(8, TranId, Array.Empty<byte>()); }
     }
     void CommitTran(bool all)

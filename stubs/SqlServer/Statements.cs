@@ -87,7 +87,7 @@ public sealed partial class Session
             case OpenCursorStatement oc:
                 {
                     var c = Cursor(oc.Cursor.Name.Value);
-                    var rows = new List<object[]>(); Exec(Rewriter.Query(this, c.select, new Frame { Text = c.text, Vars = { } }, out _), f, rows, out _, null);
+                    var rows = new List<object[]>(); Exec(Rewriter.Query(this, c.select, new Frame { Text = c.text }, out _), f, rows, out _, null);
                     cursors[oc.Cursor.Name.Value] = (c.select, c.text, rows, 0); return Flow.Next;
                 }
             case FetchCursorStatement fc:
