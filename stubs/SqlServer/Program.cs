@@ -40,6 +40,7 @@ public static class Program
         var stream = client.GetStream();
         Session session = null;
         int packetSize = 4096;
+        string db = "master";
         try
         {
             while (true)
@@ -55,10 +56,10 @@ public static class Program
                     case 0x10: // login7
                         {
                             int ib = BitConverter.ToUInt16(req.Data, 68), cch = BitConverter.ToUInt16(req.Data, 70);
-                            var db = System.Text.Encoding.Unicode.GetString(req.Data, ib, cch * 2);
+                            db = System.Text.Encoding.Unicode.GetString(req.Data, ib, cch * 2);
                             int size = BitConverter.ToInt32(req.Data, 8); if (size >= 512 && size <= 32767) packetSize = size;
                             session = new Session(server);
-                            try { if (db.Length > 0) session.Use(db); }
+                            try { if (db.Length > 0) session.Use(db); else db = "master"; }
                             catch (SqlError)
                             {
                                 w.Error(4060, $"Cannot open database \"{db}\" requested by the login. The login failed.", 11);
@@ -76,7 +77,11 @@ public static class Program
                         w.Done(0xFD, TdsWriter.DoneAttn, 0, 0); w.Send(stream, packetSize); break;
                     default:
                         lock (server.Lock)
-                            try { session.Handle(req, w); }
+                            try
+                            {
+                                if ((req.Status & 0x18) != 0) session.Reset(db, (req.Status & 0x10) == 0); // a pooled connection taken again
+                                session.Handle(req, w);
+                            }
                             catch (Exception e) when (e is not IOException)
                             {
                                 w.Error(50000, e.Message); w.Done(0xFD, TdsWriter.DoneError, 0, 0);

@@ -54,16 +54,24 @@ public sealed partial class Session : IDisposable
 
     public void Dispose()
     {
-        try
-        {
-            if (TranCount > 0) { Run("ROLLBACK"); TranCount = 0; }
-            foreach (var g in Server.GlobalTables.Where(p => p.Value == this).Select(p => p.Key).ToList())
-            {
-                Server.GlobalTables.Remove(g);
-                try { Run($"DROP TABLE IF EXISTS tempdb.{Q(g)}"); } catch (SqlError) { }
-            }
-        }
+        try { Reset(null, true); }
         finally { conn.Dispose(); }
+    }
+
+    /// <summary>Ends the session's state: transaction, temporary tables, its ## tables, cursors and options.</summary>
+    public void Reset(string database, bool endTransaction)
+    {
+        if (TranCount > 0 && endTransaction) { Run("ROLLBACK"); TranCount = 0; }
+        foreach (var g in Server.GlobalTables.Where(p => p.Value == this).Select(p => p.Key).ToList())
+        {
+            Server.GlobalTables.Remove(g);
+            try { Run($"DROP TABLE IF EXISTS tempdb.{Q(g)}"); } catch (SqlError) { }
+        }
+        if (database == null) return;
+        foreach (var t in Query("SELECT name FROM temp.sqlite_master WHERE type = 'table'", new()))
+            Run($"DROP TABLE IF EXISTS temp.{Q((string)t[0])}");
+        cursors.Clear(); noCount = false;
+        Use(database);
     }
 
     static readonly bool Trace = Environment.GetEnvironmentVariable("SQLSERVER_TRACE") == "1";

@@ -181,19 +181,20 @@ public sealed class TdsWriter
 /// <summary>Reads one request message (all its packets) and the values inside it.</summary>
 public sealed class TdsReader
 {
-    public byte[] Data; public int Pos; public byte Type;
+    public byte[] Data; public int Pos; public byte Type; public byte Status;
     public static TdsReader Read(Stream s)
     {
-        var all = new MemoryStream(); byte type = 0; var hdr = new byte[8];
+        var all = new MemoryStream(); byte type = 0, status = 0; var hdr = new byte[8]; bool first = true;
         while (true)
         {
             if (!Fill(s, hdr)) return null;
             type = hdr[0]; int len = (hdr[2] << 8) | hdr[3];
+            if (first) { status = hdr[1]; first = false; }
             var body = new byte[len - 8]; if (!Fill(s, body)) return null;
             all.Write(body);
             if ((hdr[1] & 1) != 0) break;
         }
-        return new TdsReader { Data = all.ToArray(), Type = type };
+        return new TdsReader { Data = all.ToArray(), Type = type, Status = status };
     }
     static bool Fill(Stream s, byte[] buf)
     {
