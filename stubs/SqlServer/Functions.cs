@@ -49,6 +49,8 @@ public static class Functions
         c.CreateFunction<object, object>("t_month", d => N(d) == null ? null : (object)(long)Values.ToDateTime(d).Month, true);
         c.CreateFunction<object, object>("t_day", d => N(d) == null ? null : (object)(long)Values.ToDateTime(d).Day, true);
         c.CreateFunction("t_object_id", (object[] a) => Catalog.ObjectId(session, S(a[0]), a.Length > 1 ? S(a[1]) : null), false);
+        c.CreateFunction<object, string, object>("t_objectproperty", (id, property) => Catalog.ObjectProperty(session, N(id), property), false);
+        c.CreateFunction("t_user_name", () => "dbo", true);
         c.CreateFunction("t_db_name", () => session.CurrentDb, false);
         c.CreateFunction<object, object>("t_space", n => N(n) == null ? null : new string(' ', (int)Math.Max(0, L(n))), true);
         c.CreateFunction<object, object, object>("t_replicate", (s, n) => N(s) == null || N(n) == null ? null : string.Concat(Enumerable.Repeat(S(s), (int)Math.Max(0, L(n)))), true);
@@ -133,6 +135,18 @@ public static class Catalog
         found = s.Query($"SELECT type FROM {Session.Q(schema)}.__objects WHERE name = @n", new() { ["@n"] = b });
         if (found.Count == 0) return null;
         return type == null || type.Trim().Equals((string)found[0][0], StringComparison.OrdinalIgnoreCase) ? Id(b) : null;
+    }
+
+    /// <summary>OBJECTPROPERTY(id, 'IsUserTable' | 'IsView' | 'IsProcedure' | 'IsTrigger' | 'IsScalarFunction'), in the current database.</summary>
+    public static object ObjectProperty(Session s, object id, string property)
+    {
+        if (id == null) return null;
+        var schema = Session.Q(s.Schema(s.CurrentDb));
+        var type = s.Query($"SELECT name, CASE type WHEN 'view' THEN 'V' ELSE 'U' END FROM {schema}.sqlite_master WHERE type IN ('table','view') UNION ALL SELECT name, type FROM {schema}.__objects", new())
+            .Where(r => Id((string)r[0]) == Convert.ToInt64(id)).Select(r => (string)r[1]).FirstOrDefault();
+        if (type == null) return null;
+        var wanted = property.ToLowerInvariant() switch { "isusertable" or "istable" => "U", "isview" => "V", "isprocedure" => "P", "istrigger" => "TR", "isscalarfunction" => "FN", _ => null };
+        return wanted == null ? null : (object)(type == wanted ? 1L : 0L);
     }
 
     /// <summary>Fills a temporary table with the rows of a system table and gives its name.</summary>

@@ -209,7 +209,7 @@ public sealed class Rewriter : TSqlFragmentVisitor
         ["year"] = "t_year", ["month"] = "t_month", ["day"] = "t_day", ["object_id"] = "t_object_id", ["db_name"] = "t_db_name",
         ["space"] = "t_space", ["replicate"] = "t_replicate", ["str"] = "t_str", ["round"] = "t_round", ["isnumeric"] = "t_isnumeric",
         ["newid"] = "t_newid", ["dateadd"] = "t_dateadd", ["datediff"] = "t_datediff", ["ceiling"] = "ceil", ["power"] = "pow",
-        ["datalength"] = "length", ["left"] = "t_left", ["right"] = "t_right",
+        ["datalength"] = "length", ["objectproperty"] = "t_objectproperty", ["user_name"] = "t_user_name", ["suser_sname"] = "t_user_name", ["left"] = "t_left", ["right"] = "t_right",
     };
 
     public override void ExplicitVisit(FunctionCall fc)

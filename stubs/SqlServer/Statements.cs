@@ -122,6 +122,8 @@ public sealed partial class Session
                 {
                     var name = TableName(at.SchemaObjectName);
                     foreach (var c in at.Definition.ColumnDefinitions) Run($"ALTER TABLE {name} ADD COLUMN {ColumnSql(c, f, false, true)}");
+                    foreach (var d in at.Definition.TableConstraints.OfType<DefaultConstraintDefinition>())
+                        SetDefault(name, d.Column.Value, Rewriter.Expression(this, d.Expression, f));
                     return Flow.Next;
                 }
             case AlterTableDropTableElementStatement ad:
@@ -364,6 +366,37 @@ public sealed partial class Session
         int dot = name.IndexOf('.');
         var rows = Query($"SELECT 1 FROM {name[..dot]}.sqlite_master WHERE type = @t AND name = @n COLLATE NOCASE", new() { ["@t"] = type, ["@n"] = n.BaseIdentifier.Value });
         return rows.Count > 0;
+    }
+
+    /// <summary>ALTER TABLE … ADD DEFAULT … FOR col: the column's DEFAULT is changed in the stored CREATE TABLE text,
+    /// which SQLite allows because stored rows do not change.</summary>
+    void SetDefault(string table, string column, string expression)
+    {
+        var parts = table.Split("\".\"");
+        var schema = parts[0].Trim('"'); var name = parts[1].Trim('"');
+        var sql = (string)Query($"SELECT sql FROM {Q(schema)}.sqlite_master WHERE type = 'table' AND name = @n", new() { ["@n"] = name })[0][0];
+        int start = sql.IndexOf(Q(column) + " ", StringComparison.OrdinalIgnoreCase);
+        if (start < 0) throw new SqlError(1752, $"Column '{column}' in table '{name}' is invalid for creating a default constraint.");
+        int end = start, depth = 0;
+        for (; end < sql.Length; end++)
+        {
+            if (sql[end] == '(') depth++;
+            else if (sql[end] == ')') { if (depth == 0) break; depth--; }
+            else if (sql[end] == ',' && depth == 0) break;
+        }
+        var definition = sql[start..end];
+        int old = definition.IndexOf(" DEFAULT (", StringComparison.Ordinal);
+        if (old >= 0)
+        {
+            int close = old + 10; for (int d = 1; d > 0; close++) d += definition[close] == '(' ? 1 : definition[close] == ')' ? -1 : 0;
+            definition = definition[..old] + definition[close..];
+        }
+        sql = sql[..start] + definition + " DEFAULT (" + expression + ")" + sql[end..];
+        var version = (long)Query($"PRAGMA {Q(schema)}.schema_version", new())[0][0];
+        Run("PRAGMA writable_schema = ON");
+        try { Query($"UPDATE {Q(schema)}.sqlite_master SET sql = @s WHERE type = 'table' AND name = @n", new() { ["@s"] = sql, ["@n"] = name }); }
+        finally { Run("PRAGMA writable_schema = OFF"); }
+        Run($"PRAGMA {Q(schema)}.schema_version = {version + 1}");
     }
 
     string CreateTableSql(string name, TableDefinition def, Frame f)
