@@ -323,7 +323,7 @@ public sealed partial class Session : IDisposable
             error = $"Incorrect syntax near line {errors[0].Line}: {errors[0].Message}";
             return null;
         }
-        lock (parsed) parsed[sql] = frag;
+        lock (parsed) { if (parsed.Count > 5000) parsed.Clear(); parsed[sql] = frag; }
         return frag;
     }
 
