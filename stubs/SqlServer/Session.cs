@@ -130,7 +130,7 @@ public sealed partial class Session : IDisposable
     /// <summary>Runs SQLite text with no result, binding variables from the frame.</summary>
     public int Run(string sql, Frame f = null)
     {
-        Exec(sql, f, null, out _, null);
+        Exec(sql, f, null, out _);
         return raw.sqlite3_changes(Db);
     }
 
@@ -138,12 +138,12 @@ public sealed partial class Session : IDisposable
     {
         var rows = new List<object[]>();
         var f = new Frame(); foreach (var a in args) f.Vars[a.Key] = new Var { Value = a.Value };
-        Exec(sql, f, rows, out _, null);
+        Exec(sql, f, rows, out _);
         return rows;
     }
 
     /// <summary>Prepares and steps one SQLite statement; fills rows and the columns' declared types when asked.</summary>
-    public void Exec(string sql, Frame f, List<object[]> rows, out List<(string name, string decl)> cols, Frame binder)
+    public void Exec(string sql, Frame f, List<object[]> rows, out List<(string name, string decl)> cols)
     {
         cols = null;
         if (Trace) Console.Error.WriteLine("sqlite> " + sql);
@@ -155,7 +155,7 @@ public sealed partial class Session : IDisposable
             for (int i = 1; i <= n; i++)
             {
                 var name = raw.sqlite3_bind_parameter_name(stmt, i).utf8_to_string();
-                Bind(stmt, i, Param(name, f ?? binder));
+                Bind(stmt, i, Param(name, f));
             }
             int count = raw.sqlite3_column_count(stmt);
             cols = new();
@@ -180,7 +180,7 @@ public sealed partial class Session : IDisposable
                 rows.Add(row);
             }
         }
-        if (!string.IsNullOrWhiteSpace(tail)) Exec(tail, f, rows, out _, binder);
+        if (!string.IsNullOrWhiteSpace(tail)) Exec(tail, f, rows, out _);
     }
 
     static void Bind(sqlite3_stmt stmt, int i, object v)

@@ -87,7 +87,7 @@ public sealed partial class Session
             case OpenCursorStatement oc:
                 {
                     var c = Cursor(oc.Cursor.Name.Value);
-                    var rows = new List<object[]>(); Exec(Rewriter.Query(this, c.select, new Frame { Text = c.text }, out _), f, rows, out _, null);
+                    var rows = new List<object[]>(); Exec(Rewriter.Query(this, c.select, new Frame { Text = c.text }, out _), f, rows, out _);
                     cursors[oc.Cursor.Name.Value] = (c.select, c.text, rows, 0); return Flow.Next;
                 }
             case FetchCursorStatement fc:
@@ -176,7 +176,7 @@ public sealed partial class Session
     bool Test(BooleanExpression b, Frame f)
     {
         var sql = "SELECT CASE WHEN " + Rewriter.Expression(this, b, f) + " THEN 1 ELSE 0 END";
-        var rows = new List<object[]>(); Exec(sql, f, rows, out _, null);
+        var rows = new List<object[]>(); Exec(sql, f, rows, out _);
         return rows.Count > 0 && rows[0][0] is long l && l == 1;
     }
 
@@ -189,7 +189,7 @@ public sealed partial class Session
             case NullLiteral: return null;
             case VariableReference v when f.Vars.TryGetValue(v.Name, out var var): return var.Value;
         }
-        var rows = new List<object[]>(); Exec("SELECT " + Rewriter.Expression(this, e, f), f, rows, out _, null);
+        var rows = new List<object[]>(); Exec("SELECT " + Rewriter.Expression(this, e, f), f, rows, out _);
         return rows.Count > 0 ? rows[0][0] : null;
     }
 
@@ -278,7 +278,7 @@ public sealed partial class Session
         var qs = Rewriter.FirstSpec(sel.QueryExpression);
         if (qs != null && qs.SelectElements.Any(e => e is SelectSetVariable))
         {
-            var rows = new List<object[]>(); Exec(sql, f, rows, out _, null);
+            var rows = new List<object[]>(); Exec(sql, f, rows, out _);
             int n = 0;
             foreach (var row in rows)
             {
@@ -294,7 +294,7 @@ public sealed partial class Session
             return;
         }
         var result = new List<object[]>();
-        Exec(sql, f, result, out var cols, null);
+        Exec(sql, f, result, out var cols);
         var columns = Columns(cols, hints, result);
         w.ColMetadata(columns);
         foreach (var row in result) w.Row(columns, row);
@@ -332,7 +332,7 @@ public sealed partial class Session
     {
         var target = TableName(sel.Into);
         var sql = Rewriter.Query(this, sel, f, out var hints);
-        Exec("SELECT * FROM (" + sql + ") LIMIT 0", f, null, out var cols, null);
+        Exec("SELECT * FROM (" + sql + ") LIMIT 0", f, null, out var cols);
         var defs = new List<string>();
         for (int i = 0; i < cols.Count; i++)
         {
