@@ -39,6 +39,12 @@ Public Class PriceAssort
     Public Const ColToPrinter As Integer = ColMemo + 1
     Public Const ColAmount As Integer = ColToPrinter + 1
 
+    Public Enum SelectTypeEnum
+        All = 0
+        Used = 1
+        NotUse = 2
+    End Enum
+
     Private _conn As SqlConnection
     Private _set As DataSet
     Private _SelectType As Integer

@@ -16,13 +16,13 @@ Public Class ProjFee
     Private _ComputeCount As Integer
     Private _FirstItem As String
 
-    Private Sub New(ByVal conn As SqlConnection, ByVal feeSortId)
+    Private Sub New(ByVal conn As SqlConnection, ByVal feeSortId As Object)
         _Conn = conn
         _feeSortId = feeSortId
         ReLoad()
     End Sub
 
-    Public Shared Function GetProjFee(ByVal conn As SqlConnection, ByVal FeeSortId) As ProjFee
+    Public Shared Function GetProjFee(ByVal conn As SqlConnection, ByVal FeeSortId As Object) As ProjFee
         If _FeeSortCach.Contains(FeeSortId) Then
             Dim pf As ProjFee = CType(_FeeSortCach(FeeSortId), ProjFee)
             pf.ClearAllValues()
@@ -277,7 +277,7 @@ Public Class ProjFee
         Return RoundEx(_PricePhaser.GetResult(ps), 2)
     End Function
 
-    Public Sub LoadPriceFee(ByVal priceId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing)
+    Public Sub LoadPriceFee(ByVal priceId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing)
         tableFee = SqlHelper.ExecuteDataset(_Conn, CommandType.StoredProcedure, "[dbo].[PR_ProjRationDetail_SelectPriceFee]", New SqlParameter("@PriceId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, priceId)).Tables(0)
         Dim xparas() As SqlParameter = {New SqlParameter("@PriceId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, priceId), _
          New SqlParameter("@DiffPrice", SqlDbType.Decimal, 9, ParameterDirection.Output, False, 18, 4, "", DataRowVersion.Default, DBNull.Value), _
@@ -319,7 +319,7 @@ Public Class ProjFee
         _ConstV.VMasterGive = CDec(Adb.Rows(0)(0))
         tableGljJG = DBs.Tables(3)
     End Sub
-    Public Sub LoadRationFee(ByVal priceId, ByVal rationId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing)
+    Public Sub LoadRationFee(ByVal priceId As Object, ByVal rationId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing)
         tableFee = SqlHelper.ExecuteDataset(_Conn, CommandType.StoredProcedure, "[dbo].[PR_ProjRationDetail_SelectRationFee]", New SqlParameter("@FeeSortId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, _feeSortId)).Tables(0)
 
         Dim xparas() As SqlParameter = {New SqlParameter("@PriceId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, priceId), _
@@ -364,7 +364,7 @@ Public Class ProjFee
         tableGljJG = DBs.Tables(2)
     End Sub
 
-    Public Sub ComputeRationFee(ByVal priceId, ByVal FeeSortId, ByVal rationId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable)
+    Public Sub ComputeRationFee(ByVal priceId As Object, ByVal FeeSortId As Object, ByVal rationId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable)
         tableFee = SqlHelper.ExecuteDataset(_Conn, CommandType.StoredProcedure, "[dbo].[PR_ProjRationDetail_SelectRationFee]", New SqlParameter("@FeeSortId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, FeeSortId)).Tables(0)
 
         Dim xparas() As SqlParameter = {New SqlParameter("@PriceId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, priceId), _
@@ -408,20 +408,20 @@ Public Class ProjFee
         _ConstV.VMasterGive = CDec(Adb.Rows(0)(0))
     End Sub
 
-    Public Sub ClearCustomFee(ByVal tr As SqlTransaction, ByVal priceId)
+    Public Sub ClearCustomFee(ByVal tr As SqlTransaction, ByVal priceId As Object)
         SqlHelper.ExecuteNonQuery(tr, CommandType.Text, "DELETE FROM DBO.ProjPriceFee WHERE PriceId = @PriceId", New SqlParameter("@PriceId", CObj(priceId.ToString())))
     End Sub
 
-    Public Sub SavePriceDetailOrder(ByVal tr As SqlTransaction, ByVal order, ByVal gljId)
+    Public Sub SavePriceDetailOrder(ByVal tr As SqlTransaction, ByVal order As Object, ByVal gljId As Object)
         SqlHelper.ExecuteNonQuery(tr, CommandType.Text, "UPDATE dbo.ProjPriceDetail Set SmallOrder = @SmallOrder WHERE GljId = @GljId", New SqlParameter("@SmallOrder", CObj(order)), New SqlParameter("@GljId", CObj(gljId)))
     End Sub
 
-    Public Sub SavePriceCustomFee(ByVal tr As SqlTransaction, ByVal priceId, ByVal treeId, ByVal fee)
+    Public Sub SavePriceCustomFee(ByVal tr As SqlTransaction, ByVal priceId As Object, ByVal treeId As Object, ByVal fee As Object)
         SqlHelper.ExecuteNonQuery(tr, CommandType.Text, "Insert dbo.ProjPriceFee (PriceId, FeeTreeId, FeeSum) VALUES (@PriceId,@FeeTreeId,@FeeSum)", New SqlParameter("@PriceId", CObj(priceId)), New SqlParameter("@FeeTreeId", CObj(treeId)), New SqlParameter("@FeeSum", CObj(fee)))
     End Sub
 
 
-    Public Sub ComputeRationFeeRoad(ByVal FeeSortId, ByVal rationId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable)
+    Public Sub ComputeRationFeeRoad(ByVal FeeSortId As Object, ByVal rationId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable)
         tableFee = SqlHelper.ExecuteDataset(_Conn, CommandType.StoredProcedure, "[dbo].[PR_ProjRationDetail_SelectRationFee]", New SqlParameter("@FeeSortId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, FeeSortId)).Tables(0)
 
         Dim xparas() As SqlParameter = {New SqlParameter("@RationId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, rationId), _
@@ -447,7 +447,7 @@ Public Class ProjFee
         _ConstV.VMasterGive = 0
     End Sub
 
-    Public Function GetReportPriceFee(ByVal priceId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing) As Decimal
+    Public Function GetReportPriceFee(ByVal priceId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing) As Decimal
         Me.LoadPriceFee(priceId, tableFee, tableGlj, tableGljJG)
         Me.ResetConstValues()
         For i As Integer = 0 To tableFee.Rows.Count - 1
@@ -469,11 +469,11 @@ Public Class ProjFee
         Next
         Return result
     End Function
-    Public Sub GetReportPriceFeeSemiRation(ByVal priceCode, ByRef tableFee As DataTable, ByRef tableGlj As DataTable)
+    Public Sub GetReportPriceFeeSemiRation(ByVal priceCode As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable)
         Dim tableGljJG As DataTable = Nothing
         LoadSemiPriceFee(priceCode, tableFee, tableGlj, tableGljJG)
     End Sub
-    Public Function GetReportPriceFeeRoadRation(ByVal FeeSortID, ByVal rationID, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
+    Public Function GetReportPriceFeeRoadRation(ByVal FeeSortID As Object, ByVal rationID As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
         ComputeRationFeeRoad(FeeSortID, rationID, tableFee, tableGlj)
         Me.ResetConstValues()
         Dim result As Decimal = Me.ComputeFee()
@@ -551,7 +551,7 @@ Public Class ProjFee
         SqlHelper.ExecuteNonQuery(conn, CommandType.Text, sql)
     End Sub
 
-    Public Shared Function LoadDirectSemiPriceFee(ByVal conn As SqlConnection, ByVal priceCode, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
+    Public Shared Function LoadDirectSemiPriceFee(ByVal conn As SqlConnection, ByVal priceCode As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
         Dim xparas() As SqlParameter = _
         {New SqlParameter("@PriceCode", SqlDbType.Char, 20, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, priceCode), _
          New SqlParameter("@DiffPrice", SqlDbType.Decimal, 9, ParameterDirection.Output, False, 18, 4, "", DataRowVersion.Default, DBNull.Value), _
@@ -572,7 +572,7 @@ Public Class ProjFee
 
         Return result
     End Function
-    Public Shared Function LoadDirectSemiRationFee(ByVal conn As SqlConnection, ByVal priceCode, ByVal rationId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
+    Public Shared Function LoadDirectSemiRationFee(ByVal conn As SqlConnection, ByVal priceCode As Object, ByVal rationId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
         Dim xparas() As SqlParameter = _
         {New SqlParameter("@PriceCode", SqlDbType.Char, 20, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, priceCode), _
         New SqlParameter("@RationId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, rationId), _
@@ -594,7 +594,7 @@ Public Class ProjFee
 
         Return result
     End Function
-    Public Function LoadSemiPriceFee(ByVal priceCode, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing) As Decimal
+    Public Function LoadSemiPriceFee(ByVal priceCode As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable, Optional ByRef tableGljJG As DataTable = Nothing) As Decimal
         tableFee = SqlHelper.ExecuteDataset(_Conn, CommandType.StoredProcedure, "dbo.PR_ProjSemiRationDetail_SelectFee", New SqlParameter("@FeeSortId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, _feeSortId)).Tables(0)
 
         Dim xparas() As SqlParameter = _
@@ -650,7 +650,7 @@ Public Class ProjFee
         Return result
     End Function
 
-    Public Function LoadSemiRationFee(ByVal priceCode, ByVal rationId, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
+    Public Function LoadSemiRationFee(ByVal priceCode As Object, ByVal rationId As Object, ByRef tableFee As DataTable, ByRef tableGlj As DataTable) As Decimal
         tableFee = SqlHelper.ExecuteDataset(_Conn, CommandType.StoredProcedure, "dbo.PR_ProjSemiRationDetail_SelectFee", New SqlParameter("@FeeSortId", SqlDbType.Int, 4, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, _feeSortId)).Tables(0)
 
         Dim xparas() As SqlParameter = _
@@ -762,7 +762,7 @@ Public Class ProjFee
     Private Const SemiFeeColTotal As Integer = 5
 
 
-    Public Shared Function GetNotShowFee(ByVal conn As SqlConnection, ByVal id) As DataTable
+    Public Shared Function GetNotShowFee(ByVal conn As SqlConnection, ByVal id As Object) As DataTable
         Dim paras() As SqlParameter = {New SqlParameter("@PriceId", id)}
         Return SqlHelper.ExecuteDataset(conn, CommandType.StoredProcedure, "dbo.PR_ProjPrice_GetNotShowFee", paras).Tables(0)
 

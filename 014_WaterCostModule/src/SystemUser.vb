@@ -43,10 +43,10 @@ Public Class SystemUser
     Public Shared Function UpdatePassWord(ByVal passWord As String) As Boolean
 
         Dim parans As SqlParameter() = New SqlParameter(1) {}
-        parans(0) = New SqlParameter("@UserName", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, ConfigInfo.FoundationConnstr.UserName)
+        parans(0) = New SqlParameter("@UserName", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, FoundationConnstr.UserName)
         parans(1) = New SqlParameter("@NewPass", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, passWord)
 
-        If (SqlHelper.ExecuteNonQuery(ConfigInfo.FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_UpdatePassWord]", parans)) < 1 Then
+        If (SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_UpdatePassWord]", parans)) < 1 Then
             Return False
         End If
         Return True
@@ -58,7 +58,7 @@ Public Class SystemUser
         arParms(1) = New SqlParameter("@PassW", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, row(ColPassW))
         arParms(2) = New SqlParameter("@Ability", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, row(ColAbility))
         arParms(3) = New SqlParameter("@Memo", SqlDbType.VarChar, 100, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, row(ColMemo))
-        If (SqlHelper.ExecuteNonQuery(ConfigInfo.FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_Insert]", arParms)) < 1 Then
+        If (SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_Insert]", arParms)) < 1 Then
             Return False
         End If
         Return True
@@ -70,7 +70,7 @@ Public Class SystemUser
         arparms(1) = New SqlParameter("@Ability", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, row(ColAbility))
         arparms(2) = New SqlParameter("@Memo", SqlDbType.VarChar, 100, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, row(ColMemo))
 
-        If (SqlHelper.ExecuteNonQuery(ConfigInfo.FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_Update]", arparms)) < 1 Then
+        If (SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_Update]", arparms)) < 1 Then
             Return False
         End If
         Return True
@@ -79,7 +79,7 @@ Public Class SystemUser
         Dim arparms As SqlParameter()
         ReDim arparms(0)
         arparms(0) = New SqlParameter("@UserName", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, row.Item(ColUserName, DataRowVersion.Original))
-        If (SqlHelper.ExecuteNonQuery(ConfigInfo.FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_Delete]", arparms)) < 1 Then
+        If (SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_SoftUser_Delete]", arparms)) < 1 Then
             Return False
         End If
         Return True

@@ -121,7 +121,7 @@ public sealed partial class Session
         for (int i = 0; i < p.Parameters.Count; i++)
         {
             var prm = p.Parameters[i]; var pname = prm.VariableName.Value; var t = TypeOf(prm.DataType);
-            int ai = args.FindIndex(a => a.name.Equals(pname, StringComparison.OrdinalIgnoreCase));
+            int ai = args.FindIndex(a => a.name.TrimEnd().Equals(pname, StringComparison.OrdinalIgnoreCase));
             if (ai < 0 && i < args.Count && args[i].name == "") ai = i;
             object value;
             if (ai >= 0 && args[ai].value is not DBNull || ai >= 0 && prm.Value == null) value = args[ai].value is DBNull ? null : args[ai].value;

@@ -272,6 +272,9 @@ public sealed class Rewriter : TSqlFragmentVisitor
     public override void ExplicitVisit(BooleanComparisonExpression b)
     {
         base.ExplicitVisit(b);
+        // A literal compares as SQL Server's case-insensitive collation does, whatever the other side is.
+        foreach (var side in new[] { b.FirstExpression, b.SecondExpression })
+            if (side is StringLiteral) Edit(End(side), 0, " COLLATE TSQL");
         if (b.ComparisonType is not (BooleanComparisonType.LeftOuterJoin or BooleanComparisonType.RightOuterJoin)) return;
         outerJoins.Add(b);
         Replace(b, "1=1");

@@ -218,13 +218,12 @@ public sealed partial class Session
         }
         try
         {
-            long before = LastRowid();
             Run(sql, f);
             long changes = SQLitePCL.raw.sqlite3_changes(Db);
             if (action == TriggerActionType.Insert && changes > 0 && HasIdentity(target))
             {
                 long id = LastRowid();
-                if (id != before) { lastIdentity = id; f.ScopeIdentity = id; }
+                lastIdentity = id; f.ScopeIdentity = id;
             }
             if (capture != null) Run("DROP TRIGGER " + capture);
             capture = null;
