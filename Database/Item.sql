@@ -1046,3 +1046,23 @@ WHERE M.MachineCode IN (SELECT MachineCode FROM dbo.PriceMachineDetail)
 UPDATE dbo.PriceMachine SET Price = OneTotol + TwoTotol + ThreeTotol, LimitPrice = OneTotolLimit + TwoTotolLimit + ThreeTotolLimit
 WHERE MachineCode IN (SELECT MachineCode FROM dbo.PriceMachineDetail)
 GO
+-- ItemReports (ReportBase): the report's place in the list.
+CREATE PROCEDURE dbo.PR_ItemReports_GetSmallOrder @Name varchar(100) AS
+SELECT SmallOrder FROM dbo.ItemReports WHERE Name = @Name
+GO
+-- ItemReports: the report list order.
+CREATE PROCEDURE dbo.PR_ItemReports_UpdateSmallOrder @Name varchar(100), @SmallOrder int AS
+UPDATE dbo.ItemReports SET SmallOrder = @SmallOrder WHERE Name = @Name
+GO
+-- ItemReports: the report's template file.
+CREATE PROCEDURE dbo.PR_ItemReports_SaveReportFile @Name varchar(100), @ReportFile image AS
+UPDATE dbo.ItemReports SET ReportFile = @ReportFile WHERE Name = @Name
+GO
+-- ItemReports: the report's serialized options.
+CREATE PROCEDURE dbo.PR_ItemReports_GetOption @Name varchar(100) AS
+SELECT OptionObject FROM dbo.ItemReports WHERE Name = @Name
+GO
+-- ItemReports: save the report's serialized options.
+CREATE PROCEDURE dbo.PR_ItemReports_SetOption @Name varchar(100), @OptionObject image AS
+UPDATE dbo.ItemReports SET OptionObject = @OptionObject WHERE Name = @Name
+GO

@@ -1,5 +1,5 @@
 Namespace WaterCost.Win
-    Partial Class FSplashFormEx
+    Partial Class FSplashScreen
     Inherits InheritsForms
 
     'Form overrides dispose to clean up the component list.
@@ -23,7 +23,7 @@ Namespace WaterCost.Win
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
-        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(FSplashFormEx))
+        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(FSplashScreen))
         Me.SplashTimer = New System.Windows.Forms.Timer(Me.components)
         Me.Label1 = New System.Windows.Forms.Label
         Me.SuspendLayout()

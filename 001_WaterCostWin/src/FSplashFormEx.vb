@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 Imports System.Security.Permissions
 Namespace WaterCost.Win
-    Partial Friend Class FSplashFormEx
+    Partial Public Class FSplashScreen
 
 #Region " SplashForm must have a special setting"
 

@@ -2,7 +2,7 @@
 ''' 数据表基类: holds one DataTable loaded by ReLoad and writes its changes back through the
 ''' subclass's InsertRow, UpdateRow and DeleteRow. With AutoSave (the default) each row is written
 ''' as it is added, changed or deleted; otherwise SaveAll writes all pending changes. A row that
-''' could not be written keeps its change and gets a RowError.
+''' could not be written keeps its change (a delete is taken back) and gets a RowError.
 ''' </summary>
 Public MustInherit Class TableBase
     Protected m_dataTable As DataTable
@@ -114,6 +114,8 @@ Public MustInherit Class TableBase
                 row.ClearErrors()
                 row.AcceptChanges()
             Else
+                ' A delete that failed is taken back, so the row and its key can be read again.
+                If row.RowState = DataRowState.Deleted Then row.RejectChanges()
                 row.RowError = GetPrimaryKey(row)
             End If
         Catch ex As Exception
