@@ -16,7 +16,7 @@ Partial Public Class FormFSD
         m_SDetail = New FSDDetail(m_conn, "S", "")
         m_SHelper = New GridDataHelper("FSD_DETAIL", "|机械代号|机械名称|单位|额定容量|单价|数量|合价".Split(New Char() {"|"c}), "")
         '绑定列
-        m_DHelper.BeginBinding(GridSDetail, m_SDetail)
+        m_SHelper.BeginBinding(GridSDetail, m_SDetail)
         ' Columns at offsets 0, 1, 4 and 6 past the fixed columns are locked against editing.
         GridSDetail.Cols(GridSDetail.Cols.Fixed + 1).AllowEditing = False
         GridSDetail.Cols(GridSDetail.Cols.Fixed).AllowEditing = False
