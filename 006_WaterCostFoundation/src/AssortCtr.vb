@@ -18,12 +18,12 @@ Public Class AssortCtr
         VEditBoxGljCode.Visible = False
         VEditBoxGljCode.XPrifix = "H"C
         m_TreeHelper = New TreeDataHelper("FOUNDATION_GLJASSORTSORT", _
-            Resource.Items("FOUNDATION_GLJASSORTSORT", "|"), 1, 2, 0)
+            Resource.Items("FOUNDATION_GLJASSORTSORT", "|"c), 1, 2, 0)
         m_GridHelper = New GridDataHelper("FOUNDATION_GLJASSORT", _
-            Resource.Items("FOUNDATION_GLJASSORT", "|"), "配合比")
+            Resource.Items("FOUNDATION_GLJASSORT", "|"c), "配合比")
         AddHandler m_GridHelper.AfterBinding, AddressOf GridAfterBinding
         m_DetailHelper = New GridDataHelper("FOUNDATION_GLJASSORTDETAIL", _
-            Resource.Items("FOUNDATION_GLJASSORTDETAIL", "|"), "配合比组成项")
+            Resource.Items("FOUNDATION_GLJASSORTDETAIL", "|"c), "配合比组成项")
         AddHandler m_DetailHelper.AfterBinding, AddressOf DetailAfterBinding
     End Sub
 

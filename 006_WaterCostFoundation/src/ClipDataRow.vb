@@ -101,7 +101,7 @@ Public Class ClipDataRow
 		m_Format = ClipRowFormatEnum.None
 	End Sub
 
-	Private m_ColIndexs As ColIndexs
+	Private m_ColIndexs As New ColIndexs
 	Public ReadOnly Property ColIndexs() As ColIndexs
 		Get
 			Return Me.m_ColIndexs

@@ -29,9 +29,9 @@ Public Class FetchFeeCtr
         WinUtility.SetGridFace(m_Grid, True)
         m_Grid.SelectionMode = SelectionModeEnum.Row
         m_GridHelper = New GridDataHelper("FOUNDATION_FETCHFEESORT", _
-            Resource.Items("FOUNDATION_FETCHFEESORT", "|"), "")
+            Resource.Items("FOUNDATION_FETCHFEESORT", "|"c), "")
         m_TreeHelper = New TreeDataHelper("FOUNDATION_FETCHFEE", _
-            Resource.Items("FOUNDATION_FETCHFEE", "|"), 1, 2, 0)
+            Resource.Items("FOUNDATION_FETCHFEE", "|"c), 1, 2, 0)
         AddHandler m_TreeHelper.AfterBinding, AddressOf AfterTreeBinding
         AddHandler m_GridHelper.AfterBinding, AddressOf AfterGridBinding
         Open()

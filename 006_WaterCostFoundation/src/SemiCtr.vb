@@ -1,6 +1,5 @@
 Imports WaterCost.Win
 Imports WaterCost.Module
-Imports WaterCost.Win.GridControllers
 Public Class SemiCtr
     Inherits UserControl
     Implements IPageGridEditor
@@ -87,7 +86,7 @@ Public Class SemiCtr
     End Sub
 
     <System.ComponentModel.Browsable(False)> _
-    Public Property OnlyNotSort() As Boolean Implements WaterCost.Win.GridControllers.IPageGridEditor.OnlyNotSort
+    Public Property OnlyNotSort() As Boolean Implements IPageGridEditor.OnlyNotSort
         Get
             ' Always False; the setter ignores its value.
             Return False
@@ -97,16 +96,16 @@ Public Class SemiCtr
         End Set
     End Property
 
-    Public Sub Active() Implements WaterCost.Win.GridControllers.IPageGridEditor.Active
+    Public Sub Active() Implements IPageGridEditor.Active
 
     End Sub
 
-    Public Sub AfterGridAction(ByVal action As WaterCost.Win.GridControllers.GridTreeAction) Implements WaterCost.Win.GridControllers.IPageGridEditor.AfterGridAction
+    Public Sub AfterGridAction(ByVal action As GridTreeAction) Implements IPageGridEditor.AfterGridAction
 
     End Sub
 
     <System.ComponentModel.Browsable(False)> _
-    Public Property MatchTreeId() As Boolean Implements WaterCost.Win.GridControllers.IPageGridEditor.MatchTreeId
+    Public Property MatchTreeId() As Boolean Implements IPageGridEditor.MatchTreeId
         Get
 
         End Get
