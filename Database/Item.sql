@@ -1066,3 +1066,64 @@ GO
 CREATE PROCEDURE dbo.PR_ItemReports_SetOption @Name varchar(100), @OptionObject image AS
 UPDATE dbo.ItemReports SET OptionObject = @OptionObject WHERE Name = @Name
 GO
+
+-- ReplaceGlj: the rations queued in #ReplaceRation (RationID, RationSort, RationCode) come from another ration library; #ReplaceGlj
+-- (RationSort, OldCode, NewCode, Rate, GljType) holds the resource each of their codes is replaced by. Both are made by ReplaceGlj.
+-- One row per code of the queued rations: RationSort, OldCode, OldName, OldUnit, then the saved replacement into library @RationSort
+-- while its code is in the project's lists: NewCode, NewName, NewUnit, Rate, GljTypeNew.
+CREATE PROCEDURE dbo.PR_ReplaceGlj_Select @RationSort int AS
+SELECT D.RationSort, D.DetailCode AS OldCode, CAST(CASE D.GljType
+        WHEN 1 THEN (SELECT Name FROM WATERCOSTFOUNDATION.dbo.GljManual M WHERE M.RationSort = D.RationSort AND M.GljCode = D.DetailCode)
+        WHEN 2 THEN (SELECT Name FROM WATERCOSTFOUNDATION.dbo.GljMaterial M WHERE M.GljCode = D.DetailCode)
+        WHEN 4 THEN (SELECT Name FROM WATERCOSTFOUNDATION.dbo.GljMachine M WHERE M.RationSort = D.RationSort AND M.GljCode = D.DetailCode)
+        WHEN 64 THEN (SELECT Name FROM WATERCOSTFOUNDATION.dbo.GljSemi M WHERE M.RationSort = D.RationSort AND M.GljCode = D.DetailCode)
+        ELSE (SELECT MAX(Name) FROM WATERCOSTFOUNDATION.dbo.GljConst M WHERE M.GljCode = D.DetailCode) END AS varchar(100)) AS OldName,
+    D.Unit AS OldUnit, P.Code AS NewCode, P.Name AS NewName, P.Unit AS NewUnit, T.Rate, P.GljSort AS GljTypeNew
+FROM (SELECT F.RationSort, F.DetailCode, MAX(F.Unit) AS Unit, MAX(F.GljType) AS GljType
+      FROM #ReplaceRation R JOIN WATERCOSTFOUNDATION.dbo.FoundationRationDetail F ON F.RationSort = R.RationSort AND F.RationCode = R.RationCode
+      GROUP BY F.RationSort, F.DetailCode) D
+    LEFT JOIN WATERCOSTFOUNDATION.dbo.GljTranslation T ON T.RationSortFrom = D.RationSort AND T.GljCodeFrom = D.DetailCode AND T.RationSortTo = @RationSort
+    LEFT JOIN (SELECT ManualCode AS Code, Name, Unit, 1 AS GljSort FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Name, Unit, 2 FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Name, Unit, 4 FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Name, Unit, 2 FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Name, Unit, 16 FROM dbo.ProjSemiPrice) P ON P.Code = T.GljCodeTo
+ORDER BY D.RationSort, D.DetailCode
+GO
+-- Keeps the replacements of #ReplaceGlj for library @RationSort.
+CREATE PROCEDURE dbo.PR_ReplaceGlj_SaveMap @RationSort int AS
+DELETE WATERCOSTFOUNDATION.dbo.GljTranslation WHERE RationSortTo = @RationSort
+    AND EXISTS (SELECT * FROM #ReplaceGlj R WHERE R.RationSort = GljTranslation.RationSortFrom AND R.OldCode = GljTranslation.GljCodeFrom)
+INSERT WATERCOSTFOUNDATION.dbo.GljTranslation (RationSortFrom, GljCodeFrom, RationSortTo, GljCodeTo, Rate)
+SELECT RationSort, OldCode, @RationSort, NewCode, Rate FROM #ReplaceGlj
+GO
+-- The lines of the queued rations as PR_InsertRationDetail_Base copies them, each code replaced per #ReplaceGlj and its amount times
+-- Rate; codes without a replacement are left out.
+CREATE PROCEDURE dbo.PR_InsertRationDetail_Replaced AS
+INSERT dbo.ProjRationDetail (RationID, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, FeeRate, Team, CalState, Memo, GljSort,
+    GljCodeLog, UnitLog, ChangeFormulaLog, NewAmountLog, GljSortLog)
+SELECT R.RationID, T.NewCode, ISNULL(G.Unit, ''), ISNULL(G.Price, 0), ISNULL(G.LimitPrice, 0), F.Amount * ISNULL(T.Rate, 1), '*1',
+    F.Amount * ISNULL(T.Rate, 1), 1, ISNULL(F.Team, ''), CASE WHEN ISNULL(F.Team, '') = '' THEN 1 ELSE 0 END, '', T.GljType,
+    T.NewCode, ISNULL(G.Unit, ''), '*1', F.Amount * ISNULL(T.Rate, 1), T.GljType
+FROM #ReplaceRation R JOIN WATERCOSTFOUNDATION.dbo.FoundationRationDetail F ON F.RationSort = R.RationSort AND F.RationCode = R.RationCode
+    JOIN #ReplaceGlj T ON T.RationSort = F.RationSort AND T.OldCode = F.DetailCode
+    LEFT JOIN (SELECT ManualCode AS Code, Unit, Price, LimitPrice FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Unit, Price, LimitPrice FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Unit, Price, LimitPrice FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Unit, Price, LimitPrice FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Unit, Price, LimitPrice FROM dbo.ProjSemiPrice) G ON G.Code = T.NewCode
+ORDER BY R.RationID, F.ID
+UPDATE dbo.ProjRationDetail SET CalState = 1 WHERE GljID IN (SELECT MIN(GljID) FROM dbo.ProjRationDetail
+    WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND Team <> '' GROUP BY RationID, Team)
+UPDATE dbo.ProjRationDetail SET SmallOrder = GljID WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND SmallOrder IS NULL
+GO
+CREATE PROCEDURE dbo.PR_SemiInsertRationDetail_Replaced AS
+INSERT dbo.ProjSemiRationDetail (RationID, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, Team, CalState, Memo, GljSort, GljCodeLog)
+SELECT R.RationID, T.NewCode, ISNULL(G.Unit, ''), ISNULL(G.Price, 0), ISNULL(G.LimitPrice, 0), F.Amount * ISNULL(T.Rate, 1), '*1',
+    F.Amount * ISNULL(T.Rate, 1), ISNULL(F.Team, ''), CASE WHEN ISNULL(F.Team, '') = '' THEN 1 ELSE 0 END, '', T.GljType, T.NewCode
+FROM #ReplaceRation R JOIN WATERCOSTFOUNDATION.dbo.FoundationRationDetail F ON F.RationSort = R.RationSort AND F.RationCode = R.RationCode
+    JOIN #ReplaceGlj T ON T.RationSort = F.RationSort AND T.OldCode = F.DetailCode
+    LEFT JOIN (SELECT ManualCode AS Code, Unit, Price, LimitPrice FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Unit, Price, LimitPrice FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Unit, Price, LimitPrice FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Unit, Price, LimitPrice FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Unit, Price, LimitPrice FROM dbo.ProjSemiPrice) G ON G.Code = T.NewCode
+ORDER BY R.RationID, F.ID
+UPDATE dbo.ProjSemiRationDetail SET CalState = 1 WHERE GljID IN (SELECT MIN(GljID) FROM dbo.ProjSemiRationDetail
+    WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND Team <> '' GROUP BY RationID, Team)
+UPDATE dbo.ProjSemiRationDetail SET SmallOrder = GljID WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND SmallOrder IS NULL
+GO

@@ -156,9 +156,9 @@ CREATE PROCEDURE dbo.PR_FoundationRationChapter_Delete @TreeID int AS
 DELETE FROM dbo.FoundationRationChapter WHERE TreeID = @TreeID
 GO
 
--- FoundationRation
+-- FoundationRation (the code column is named GljCode, as 006's page search filters on it)
 CREATE PROCEDURE dbo.PR_FoundationRation_SelectAll @RationSort int AS
-SELECT TreeID, RationCode, Name, Unit, NumberSort, Number, Spell FROM dbo.FoundationRation WHERE RationSort = @RationSort ORDER BY RationCode
+SELECT TreeID, RationCode AS GljCode, Name, Unit, NumberSort, Number, Spell FROM dbo.FoundationRation WHERE RationSort = @RationSort ORDER BY RationCode
 GO
 CREATE PROCEDURE dbo.PR_FoundationRation_GetNumberSort AS
 SELECT DISTINCT NumberSort FROM dbo.FoundationRation WHERE NumberSort IS NOT NULL AND NumberSort <> '' ORDER BY NumberSort
@@ -643,4 +643,10 @@ WHERE TreeID = @TreeID
 GO
 CREATE PROCEDURE dbo.PR_FetchFee_Delete @TreeID int AS
 DELETE FROM dbo.FetchFee WHERE TreeID = @TreeID
+GO
+
+-- Resource codes of one ration library (From) replaced by those of another (To) when a ration is taken across (ReplaceGlj);
+-- Rate multiplies the amounts.
+CREATE TABLE dbo.GljTranslation (RationSortFrom int NOT NULL, GljCodeFrom varchar(20) NOT NULL, RationSortTo int NOT NULL,
+    GljCodeTo varchar(20) NOT NULL, Rate decimal(18,4) NULL, PRIMARY KEY (RationSortFrom, GljCodeFrom, RationSortTo))
 GO

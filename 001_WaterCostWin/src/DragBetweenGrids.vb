@@ -76,8 +76,8 @@ Namespace WaterCost.Win
         Private Function DropStyle(ByVal e As DragEventArgs) As DragDropEffects
             If e.Data.GetData(GetType(DragBetweenGrids)) IsNot Me OrElse m_First < 0 OrElse _
                RowAt(m_Target, m_Target.PointToClient(New Point(e.X, e.Y))) < 0 Then Return DragDropEffects.None
-            ' KeyState 8: Ctrl.
-            If (e.KeyState And 8) <> 0 Then Return DragDropEffects.Copy
+            ' KeyState 8: Ctrl (Mono's X11 drag leaves it out, so the keyboard state is asked too).
+            If (e.KeyState And 8) <> 0 OrElse (Control.ModifierKeys And Keys.Control) = Keys.Control Then Return DragDropEffects.Copy
             Return DragDropEffects.Move
         End Function
 

@@ -33,7 +33,7 @@ Public Interface IPageControls
     Sub XCopy(ByVal isMaster As Boolean)
     Sub XPaste(ByVal isMaster As Boolean)
 
-    Sub XReplace(ByVal code As String, ByVal unit As String, ByVal type As String, ByVal reAll As Boolean, ByVal Name As String)
+    Sub XReplace(ByVal code As Object, ByVal unit As Object, ByVal type As Object, ByVal reAll As Boolean, ByVal Name As Object)
 
     Sub XSetTitleVisual(ByVal b As Boolean)
 

@@ -347,7 +347,7 @@ Public Class PAssortCtr
 
     Public ReadOnly Property XPageType() As CanDoEnum Implements IPageControls.XPageType
         Get
-            Return CanDoEnum.Ration
+            Return CanDoEnum.AssortEnum
         End Get
     End Property
 

@@ -109,8 +109,8 @@ Partial Public Class PGljSum
         COMM_REPLACE.Text = "替换"
         COMM_REPLACE.ImageIndex = 11
 
-        Dim c1 As New C1.Win.C1Command.C1CommandLink(COMM_CREAT)
-        c1.ButtonLook = C1.Win.C1Command.ButtonLookFlags.TextAndImage
+        Dim c3 As New C1.Win.C1Command.C1CommandLink(COMM_CREAT)
+        c3.ButtonLook = C1.Win.C1Command.ButtonLookFlags.TextAndImage
 
 
         Dim c0 As New C1.Win.C1Command.C1CommandLink(COMM_OUT)
@@ -123,7 +123,7 @@ Partial Public Class PGljSum
         Dim c4 As New C1.Win.C1Command.C1CommandLink(COMM_REPLACE)
         c4.ButtonLook = C1.Win.C1Command.ButtonLookFlags.TextAndImage
 
-        toolBar.CommandLinks.Add(c1)
+        toolBar.CommandLinks.Add(c3)
         toolBar.CommandLinks.Add(c0)
         toolBar.CommandLinks.Add(c2)
         toolBar.CommandLinks.Add(c4)

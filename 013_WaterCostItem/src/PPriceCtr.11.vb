@@ -4,8 +4,6 @@ Partial Public Class PPriceCtr
   Inherits System.Windows.Forms.UserControl
   Implements IPageControls
 
-  Private Const CodeSplic As String = "[-.\\\\ ,:—：/_‘]"
-
   Private Sub m_GridItemCode_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_GridItemCode.DoubleClick
     If m_GridItemCode.Row >= m_GridItemCode.Rows.Fixed AndAlso m_GridItemCode.Row < m_GridItemCode.Rows.Count Then
       ' Grid columns Fixed+3/Fixed+4 map to DataRow items 3/4. Both the grid and the bound row are
@@ -51,7 +49,7 @@ Partial Public Class PPriceCtr
       Dim rng As C1.Win.C1FlexGrid.CellRange = m_GridPrice.GetCellRange(m_GridPrice.Row, m_GridPrice.Col)
       If rng.UserData Is Nothing Then Return
       Dim locate As System.Drawing.Point = m_GridPrice.RectangleToScreen( _
-          m_GridPrice.GetCellRect(m_GridPrice.Row, m_GridPrice.Col))
+          m_GridPrice.GetCellRect(m_GridPrice.Row, m_GridPrice.Col)).Location
       Dim sCon As String = rng.UserData
       Dim lblForm As New Win.DropForm(locate, sCon)
       lblForm.Show()

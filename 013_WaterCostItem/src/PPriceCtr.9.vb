@@ -5,7 +5,7 @@ Imports System.Data
 
 Partial Public Class PPriceCtr
     Inherits System.Windows.Forms.UserControl
-    Implements WaterCost.Win.IPageControls
+    Implements IPageControls
 
 #Region "公共变量（数据表格）"
 

@@ -25,16 +25,16 @@ Public Class Pkiyun
 
 #Region "IPageControls 成员"
 
-    Public Sub XRefresh() Implements WaterCost.Win.IPageControls.XRefresh
+    Public Sub XRefresh() Implements IPageControls.XRefresh
     End Sub
 
-    Public Sub XAdd() Implements WaterCost.Win.IPageControls.XAdd
+    Public Sub XAdd() Implements IPageControls.XAdd
     End Sub
 
-    Public Sub XAfterAction(ByVal type As WaterCost.Win.XActionTypeEnum) Implements WaterCost.Win.IPageControls.XAfterAction
+    Public Sub XAfterAction(ByVal type As XActionTypeEnum) Implements IPageControls.XAfterAction
     End Sub
 
-    Property XAllowEdit() As Boolean Implements WaterCost.Win.IPageControls.XAllowEdit
+    Property XAllowEdit() As Boolean Implements IPageControls.XAllowEdit
         Get
             Return True
         End Get
@@ -42,29 +42,29 @@ Public Class Pkiyun
         End Set
     End Property
 
-    Public Sub XFinishEditing() Implements WaterCost.Win.IPageControls.XFinishEditing
+    Public Sub XFinishEditing() Implements IPageControls.XFinishEditing
     End Sub
 
-    ReadOnly Property XHelper() As WaterCost.Win.GridDataHelper Implements WaterCost.Win.IPageControls.XHelper
+    ReadOnly Property XHelper() As WaterCost.Win.GridDataHelper Implements IPageControls.XHelper
         Get
             Return Nothing
         End Get
 
     End Property
 
-    ReadOnly Property XPageType() As WaterCost.[Module].CanDoEnum Implements WaterCost.Win.IPageControls.XPageType
+    ReadOnly Property XPageType() As WaterCost.[Module].CanDoEnum Implements IPageControls.XPageType
         Get
             Return CanDoEnum.AllCanDo
         End Get
     End Property
 
-    ReadOnly Property XTreeHelper() As WaterCost.Win.TreeDataHelper Implements WaterCost.Win.IPageControls.XTreeHelper
+    ReadOnly Property XTreeHelper() As WaterCost.Win.TreeDataHelper Implements IPageControls.XTreeHelper
         Get
             Return Nothing
         End Get
     End Property
 
-    ReadOnly Property XDetailHelper() As WaterCost.Win.GridDataHelper Implements WaterCost.Win.IPageControls.XDetailHelper
+    ReadOnly Property XDetailHelper() As WaterCost.Win.GridDataHelper Implements IPageControls.XDetailHelper
         Get
             Return Nothing
         End Get
@@ -73,23 +73,23 @@ Public Class Pkiyun
 
 #End Region
 
-    Public Sub XCopy(ByVal isMaster As Boolean) Implements WaterCost.Win.IPageControls.XCopy
+    Public Sub XCopy(ByVal isMaster As Boolean) Implements IPageControls.XCopy
 
     End Sub
 
-    Public Sub XPaste(ByVal isMaster As Boolean) Implements WaterCost.Win.IPageControls.XPaste
+    Public Sub XPaste(ByVal isMaster As Boolean) Implements IPageControls.XPaste
 
     End Sub
 
-    Public Sub XReplace(ByVal code As Object, ByVal unit As Object, ByVal type As Object, ByVal reAll As Boolean, ByVal Name As Object) Implements WaterCost.Win.IPageControls.XReplace
+    Public Sub XReplace(ByVal code As Object, ByVal unit As Object, ByVal type As Object, ByVal reAll As Boolean, ByVal Name As Object) Implements IPageControls.XReplace
 
     End Sub
 
-    Public Sub XSetTitleVisual(ByVal b As Boolean) Implements WaterCost.Win.IPageControls.XSetTitleVisual
+    Public Sub XSetTitleVisual(ByVal b As Boolean) Implements IPageControls.XSetTitleVisual
 
     End Sub
 
-    Public Sub XSetEditableColumnCorlor(ByVal setting As WaterCost.Win.ItemSetting) Implements WaterCost.Win.IPageControls.XSetEditableColumnCorlor
+    Public Sub XSetEditableColumnCorlor(ByVal setting As ItemSetting) Implements IPageControls.XSetEditableColumnCorlor
 
     End Sub
 
@@ -149,7 +149,7 @@ Public Class Pkiyun
     End Sub
 
 
-    Public Sub XBeforeAction(ByVal type As WaterCost.Win.XActionTypeEnum) Implements WaterCost.Win.IPageControls.XBeforeAction
+    Public Sub XBeforeAction(ByVal type As XActionTypeEnum) Implements IPageControls.XBeforeAction
 
     End Sub
 

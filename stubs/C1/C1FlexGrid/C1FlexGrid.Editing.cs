@@ -119,7 +119,8 @@ namespace C1.Win.C1FlexGrid
             editor.Focus();
             editStartText = editor.Text;
             StartEdit?.Invoke(this, new RowColEventArgs(row, col));
-            TextBox box = editor as TextBox;
+            // A composite editor (a drop-down control) takes the typed character in its focused text box.
+            TextBox box = editor as TextBox ?? (editor as ContainerControl)?.ActiveControl as TextBox;
             if (first != '\0')
             {
                 KeyPressEditEventArgs press = new KeyPressEditEventArgs(row, col, first);

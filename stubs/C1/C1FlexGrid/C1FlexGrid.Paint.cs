@@ -649,6 +649,9 @@ namespace C1.Win.C1FlexGrid
             return base.IsInputKey(keyData);
         }
 
+        /// <summary>Typed characters start editing; they are no menu mnemonics of the form.</summary>
+        protected override bool IsInputChar(char charCode) => true;
+
         protected override void OnKeyDown(KeyEventArgs e)
         {
             base.OnKeyDown(e);

@@ -1,0 +1,90 @@
+Imports System.Windows.Forms
+Imports WaterCost.Win
+Imports WaterCost.Module
+Imports System.Threading
+
+''' <summary>
+''' Start of the project program: one copy only, settings, login, splash, then FormMain.
+''' </summary>
+Public Class theApp
+
+    Private Shared _mutex As New Mutex()
+
+    <STAThread()> _
+    Public Shared Sub main()
+        Dim autoOpen As Boolean
+
+        '不允许重复启动
+        Try
+            _mutex = New Mutex(False, "Warter Cost Item")
+            If Not _mutex.WaitOne(TimeSpan.Zero, False) Then
+                Return
+            End If
+        Catch ex As Exception
+            Return
+        End Try
+
+        Intial()
+
+        '登录
+        If Login(autoOpen) = False Then Return
+
+        Dim fs As New FSplashScreen
+        fs.Show()
+        fs.Refresh()
+        Dim f As New FormMain(autoOpen)
+        fs.Close()
+
+        Application.Run(f)
+    End Sub
+
+    ''' <summary>
+    ''' As the foundation program's login, without its EditFoundation check.
+    ''' </summary>
+    Private Shared Function Login(ByRef autoOpen As Boolean) As Boolean
+        Dim r As Boolean = False
+        Dim config As LoginConfig = CType(ConfigManager.Read("LoginConfig"), LoginConfig)
+        If config Is Nothing Then
+            config = New LoginConfig
+        End If
+
+        If Not config.AutoLogin OrElse FoundationConnstr.Initial(config.SqlServName, config.SqlServUser, config.SqlServPass, "WaterCostFoundation") <> FoundationConnstr.DbConnetError.NoError OrElse _
+           Not FoundationConnstr.LoginSql(config.DefaultUser, config.DefaultPass) Then
+            Dim loginForm As New WaterCost.Win.Login(config, True)
+            loginForm.ShowDialog()
+            r = loginForm.LoginSuccess
+            If r Then
+                If Array.IndexOf(config.RecentUsers, config.DefaultUser) = -1 Then
+                    CommonUtility.ArryInsertElement(config.RecentUsers, 0, config.DefaultUser)
+                End If
+                ConfigManager.Write("LoginConfig", config, True)
+            End If
+        Else
+            r = True
+        End If
+
+        autoOpen = config.AutoOpenItem
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' The grids' widths live in the width group "WidthGroupItem"; a grid without an entry gets
+    ''' default widths (DataHelper).
+    ''' </summary>
+    Private Shared Sub Intial()
+        Setting.Read("WidthGroupItem")
+        AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf OnException)
+        AddHandler Application.ApplicationExit, AddressOf ExitAppHandler
+    End Sub
+
+    Private Shared Sub OnException(ByVal sender As Object, ByVal e As ThreadExceptionEventArgs)
+        ExceptionManager.Show(e.Exception)
+    End Sub
+
+    Private Shared Sub ExitAppHandler(ByVal sender As Object, ByVal e As EventArgs)
+        _mutex.ReleaseMutex()
+        _mutex.Close()
+        Setting.Save()
+    End Sub
+
+End Class
