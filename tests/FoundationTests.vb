@@ -214,4 +214,24 @@ Public Class FoundationTests
         sorts.MouduleTable.Rows.Add(copy)
         Assert.Equal(2, New FetchFee(copy(FetchFeeSort.ColFeeSortID)).MouduleTable.Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub FoundationWindowOpensWithItsPagesAfterLogin()
+        ModuleTests.Login()
+        Setting.Read("WidthGroupTests")
+        Using f As New FormFoundation(False, New FSplashScreen())
+            Dim tabs As Crownwood.Magic.Controls.TabControl = AllControls(f).OfType(Of Crownwood.Magic.Controls.TabControl)().Single()
+            Assert.Equal(7, tabs.TabPages.Count)
+            Assert.Contains(AllControls(f).OfType(Of StatusBar)().Single().Panels.Cast(Of StatusBarPanel)(), Function(p) p.Text.Contains("admin"))
+        End Using
+    End Sub
+
+    Private Shared Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+        For Each c As Control In parent.Controls
+            Yield c
+            For Each child As Control In AllControls(c)
+                Yield child
+            Next
+        Next
+    End Function
 End Class
