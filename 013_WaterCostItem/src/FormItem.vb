@@ -967,6 +967,7 @@ Public Class FormItem
         If DBUtility.RestoreDataBase(newDbName, bakFile, m_Parent.GetItemDir) Then
             m_Item.Connection.ChangeDatabase(newDbName)
             m_Item.TheProperty.ReName(newName)
+            DBUtility.TalreliaMasterDetailImportSaveAs(newDbName, m_Parent.GetItemDir(), newName, ADLL.U())
             WinUtility.SetLogXML(newDbName, newName, m_Parent.GetItemDir(), "另存")
             WinUtility.SetLogSQL(FoundationConnstr.ConnStr, FoundationConnstr.UserName, oldName, oldDBName, "另存", m_Item.TheProperty.RationSort, newName, newDbName, "")
 

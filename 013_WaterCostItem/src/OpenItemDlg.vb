@@ -214,6 +214,7 @@ Partial Public Class OpenItemDlg
                 End While
                 ItemProperty.ReName(_dbname, _name)
             End If
+            DBUtility.TalreliaMasterDetailImportSaveAs(_dbname, dir, ItemProperty.GetItemName(_dbname), ADLL.U())
         Else
             Resource.ShowMessage("IMPORT_ITEM_FAILED")
             _dbname = ""

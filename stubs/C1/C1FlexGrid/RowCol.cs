@@ -173,7 +173,14 @@ namespace C1.Win.C1FlexGrid
             get => fixedCount;
             set
             {
-                fixedCount = Math.Max(0, value);
+                value = Math.Max(0, value);
+                // A bound grid keeps its data rows and columns: fixed ones come and go at the front.
+                if (grid != null && grid.DataSource != null)
+                {
+                    for (; fixedCount > value && items.Count > 0; fixedCount--) Detach(0);
+                    for (; fixedCount < value; fixedCount++) Attach(0, NewItem());
+                }
+                fixedCount = value;
                 if (items.Count < fixedCount) Count = fixedCount;
                 Changed();
             }
