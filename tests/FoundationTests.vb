@@ -220,18 +220,9 @@ Public Class FoundationTests
         ModuleTests.Login()
         Setting.Read("WidthGroupTests")
         Using f As New FormFoundation(False, New FSplashScreen())
-            Dim tabs As Crownwood.Magic.Controls.TabControl = AllControls(f).OfType(Of Crownwood.Magic.Controls.TabControl)().Single()
+            Dim tabs As Crownwood.Magic.Controls.TabControl = WinTests.AllControls(f).OfType(Of Crownwood.Magic.Controls.TabControl)().Single()
             Assert.Equal(7, tabs.TabPages.Count)
-            Assert.Contains(AllControls(f).OfType(Of StatusBar)().Single().Panels.Cast(Of StatusBarPanel)(), Function(p) p.Text.Contains("admin"))
+            Assert.Contains(WinTests.AllControls(f).OfType(Of StatusBar)().Single().Panels.Cast(Of StatusBarPanel)(), Function(p) p.Text.Contains("admin"))
         End Using
     End Sub
-
-    Private Shared Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
-        For Each c As Control In parent.Controls
-            Yield c
-            For Each child As Control In AllControls(c)
-                Yield child
-            Next
-        Next
-    End Function
 End Class

@@ -22,7 +22,7 @@ Public Class WinTests
         Return result
     End Function
 
-    Private Shared Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+    Public Shared Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
         For Each c As Control In parent.Controls
             Yield c
             For Each child As Control In AllControls(c)

@@ -83,9 +83,7 @@ Public Class FoundationConnstr
             connStr = String.Format("Server={0}; Database={1}; User Id={2}; Password={3}; Pooling=false", servName, dbName, sqlUser, sqlPass)
         End If
         Try
-            Using conn As New SqlConnection(connStr)
-                conn.Open()
-            End Using
+            ' Its first command fails when the server or database can't be reached.
             VerInfo.UpdateFoundation(connStr)
         Catch ex As Exception
             Return DbConnetError.ConnectError
