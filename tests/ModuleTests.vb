@@ -3,7 +3,8 @@
 ''' Database/master.sql and Database/WaterCostFoundation.sql.
 ''' </summary>
 Public Class ModuleTests
-    Public Const Server As String = "127.0.0.1,14330"
+    ' The port is 14330 unless SQL_PORT names another stand-in.
+    Public Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQL_PORT"), "14330")
 
     Public Shared Sub Login()
         Assert.Equal(FoundationConnstr.DbConnetError.NoError, FoundationConnstr.Initial(Server, "sa", "sa", "WaterCostFoundation"))
