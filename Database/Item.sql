@@ -1127,3 +1127,197 @@ UPDATE dbo.ProjSemiRationDetail SET CalState = 1 WHERE GljID IN (SELECT MIN(GljI
     WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND Team <> '' GROUP BY RationID, Team)
 UPDATE dbo.ProjSemiRationDetail SET SmallOrder = GljID WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND SmallOrder IS NULL
 GO
+
+-- Issue 10: compute and fee engine (ProjFee and the compute chain) and FSD
+-- The number a unit starts with: '100m3' gives 100, 'm3' (no number) 1.
+CREATE FUNCTION dbo.FUN_GetUnitPreNum (@Unit varchar(50)) RETURNS decimal(18,4) AS
+BEGIN
+    DECLARE @i int
+    SET @i = 0
+    WHILE @i < LEN(ISNULL(@Unit, '')) AND CHARINDEX(SUBSTRING(@Unit, @i + 1, 1), '0123456789.') > 0 SET @i = @i + 1
+    IF @i = 0 RETURN 1
+    RETURN CAST(LEFT(@Unit, @i) AS decimal(18,4))
+END
+GO
+-- The lines of a price (ProjPriceDetail: its rations' lines summed by code, unit, sort and price, amount × ration amount);
+-- a code keeps the place (SmallOrder) the price analysis saved for it. Lines of a team not chosen (CalState 0) are not counted.
+CREATE PROCEDURE dbo.PR_ProjPriceDetail_Refresh @PriceId int AS
+DECLARE @o TABLE (GljCode varchar(20), SmallOrder int)
+INSERT @o SELECT GljCode, MIN(SmallOrder) FROM dbo.ProjPriceDetail WHERE PriceID = @PriceId GROUP BY GljCode
+DELETE dbo.ProjPriceDetail WHERE PriceID = @PriceId
+INSERT dbo.ProjPriceDetail (PriceID, GljCode, Unit, Price, LimitPrice, Amount, GljSort, SmallOrder)
+SELECT @PriceId, D.GljCode, D.Unit, ISNULL(D.Price, 0), ISNULL(D.LimitPrice, 0), SUM(ISNULL(D.NewAmount, 0) * ISNULL(PR.Amount, 0)), D.GljSort,
+    (SELECT O.SmallOrder FROM @o O WHERE O.GljCode = D.GljCode)
+FROM dbo.ProjPriceAndRation PR, dbo.ProjRationDetail D
+WHERE PR.PriceID = @PriceId AND D.RationID = PR.RationID AND D.Symbol <> 4 AND NOT (D.CalState = 0 AND RTRIM(ISNULL(D.Team, '')) <> '')
+GROUP BY D.GljCode, D.Unit, ISNULL(D.Price, 0), ISNULL(D.LimitPrice, 0), D.GljSort
+GO
+-- The bases of the fee formulas over the lines of a price (@PriceId), of one ration (@RationId), of a semi-price (@PriceCode) or of
+-- one of its rations (@PriceCode, @RationId): Σ amount × price by GljSort (1 labour, 2 material, 4/8 machine and 256 large machine
+-- unless the project lists semi-prices apart, 64 other, 32 device material not priced, 16 semi-price), and the price difference.
+CREATE PROCEDURE dbo.PR_Fee_SumLines @PriceId int, @RationId int, @PriceCode varchar(20), @DiffPrice decimal(18,4) OUTPUT,
+    @ManualTotal decimal(18,4) OUTPUT, @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT,
+    @NotFeeMaterial decimal(18,4) OUTPUT, @SemiFee decimal(18,4) OUTPUT AS
+DECLARE @L TABLE (GljSort int, Price decimal(18,4), LimitPrice decimal(18,4), Amount decimal(24,4))
+IF @PriceCode IS NOT NULL
+    INSERT @L SELECT D.GljSort, ISNULL(D.Price, 0), ISNULL(D.LimitPrice, 0), ISNULL(D.NewAmount, 0) * CASE WHEN @RationId IS NULL THEN ISNULL(R.Amount, 0) ELSE 1 END
+    FROM dbo.ProjSemiRation R, dbo.ProjSemiRationDetail D
+    WHERE R.PriceCode = RTRIM(@PriceCode) AND D.RationID = R.RationID AND (@RationId IS NULL OR R.RationID = @RationId)
+        AND NOT (D.CalState = 0 AND RTRIM(ISNULL(D.Team, '')) <> '')
+ELSE IF @RationId IS NOT NULL
+    INSERT @L SELECT GljSort, ISNULL(Price, 0), ISNULL(LimitPrice, 0), ISNULL(NewAmount, 0) FROM dbo.ProjRationDetail
+    WHERE RationID = @RationId AND Symbol <> 4 AND NOT (CalState = 0 AND RTRIM(ISNULL(Team, '')) <> '')
+ELSE
+    INSERT @L SELECT GljSort, Price, LimitPrice, Amount FROM dbo.ProjPriceDetail WHERE PriceID = @PriceId
+DECLARE @IsSemi bit
+SELECT @IsSemi = ISNULL(IsSemi, 0) FROM dbo.ItemSetup
+SELECT @DiffPrice = ISNULL(SUM(CASE WHEN LimitPrice <> 0 THEN (Price - LimitPrice) * Amount ELSE 0 END), 0),
+    @ManualTotal = ISNULL(SUM(CASE WHEN GljSort = 1 THEN Price * Amount ELSE 0 END), 0),
+    @MaterialTotal = ISNULL(SUM(CASE WHEN GljSort = 2 THEN Price * Amount ELSE 0 END), 0),
+    @MachineTotal = ISNULL(SUM(CASE WHEN GljSort IN (4, 8) OR (GljSort = 256 AND @IsSemi = 0) THEN Price * Amount ELSE 0 END), 0),
+    @OtherTotal = ISNULL(SUM(CASE WHEN GljSort = 64 THEN Price * Amount ELSE 0 END), 0),
+    @NotFeeMaterial = ISNULL(SUM(CASE WHEN GljSort = 32 THEN Price * Amount ELSE 0 END), 0),
+    @SemiFee = ISNULL(SUM(CASE WHEN GljSort = 16 THEN Price * Amount ELSE 0 END), 0)
+FROM @L
+GO
+-- The prices to compute (PriceID, FeeSortID): those with a fee category, but not the percentage ones; then their rations
+-- (PriceID, FeeSortID, RationID, Amount).
+CREATE PROCEDURE dbo.PR_ProjPrice_ComputeAllPrice AS
+SELECT PriceID, FeeSortID FROM dbo.ProjPrice WHERE FeeSortID IS NOT NULL AND ISNULL(Unit, '') <> '%' ORDER BY PriceID
+SELECT P.PriceID, P.FeeSortID, PR.RationID, ISNULL(PR.Amount, 0) AS Amount FROM dbo.ProjPrice P JOIN dbo.ProjPriceAndRation PR ON PR.PriceID = P.PriceID
+WHERE P.FeeSortID IS NOT NULL AND ISNULL(P.Unit, '') <> '%' ORDER BY P.PriceID, PR.RationID
+GO
+-- The fee bases of a price and its fees entered by hand (Name, FeeSum).
+CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectPriceDetailAndFee @PriceId int, @DiffPrice decimal(18,4) OUTPUT, @ManualTotal decimal(18,4) OUTPUT,
+    @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT, @NotFeeMaterial decimal(18,4) OUTPUT,
+    @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_ProjPriceDetail_Refresh @PriceId
+EXEC dbo.PR_Fee_SumLines @PriceId, NULL, NULL, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT, @OtherTotal OUTPUT,
+    @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+SELECT F.Name, PF.FeeSum FROM dbo.ProjPriceFee PF JOIN dbo.ItemFetchFee F ON F.TreeID = PF.FeeTreeId WHERE PF.PriceId = @PriceId
+GO
+-- The fee bases and lines of a price for its analysis (GljId, code, Name, Unit, Amount, Price, Total, Custom, GljSort, GljCode, APrice,
+-- LPrice, sUnit, NameNew, NameSort).
+CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectPriceDetail @PriceId int, @DiffPrice decimal(18,4) OUTPUT, @ManualTotal decimal(18,4) OUTPUT,
+    @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT, @NotFeeMaterial decimal(18,4) OUTPUT,
+    @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_ProjPriceDetail_Refresh @PriceId
+EXEC dbo.PR_Fee_SumLines @PriceId, NULL, NULL, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT, @OtherTotal OUTPUT,
+    @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+SELECT PD.GljId, PD.GljCode AS UserCode, G.Name, PD.Unit, PD.Amount, PD.Price, CAST(PD.Amount * PD.Price AS decimal(25,4)) AS Total,
+    CAST(0 AS bit) AS Custom, PD.GljSort, PD.GljCode, PD.Price AS APrice, PD.LimitPrice AS LPrice, G.Unit AS sUnit, M.NameNew, M.NameSort
+FROM dbo.ProjPriceDetail PD LEFT JOIN (SELECT ManualCode AS Code, Name, Unit FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Name, Unit FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Name, Unit FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Name, Unit FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Name, Unit FROM dbo.ProjSemiPrice) G ON G.Code = PD.GljCode
+    LEFT JOIN dbo.PriceMaterial M ON M.MaterialCode = PD.GljCode
+WHERE PD.PriceID = @PriceId ORDER BY ISNULL(PD.SmallOrder, 2147483647), PD.GljId
+GO
+-- The shown fees of a price's category (TreeID, UserCode, Name, Unit, Amount = the sum entered by hand or the rate, Price, Total,
+-- Custom = entered by hand, GljSort -1).
+CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectPriceFee @PriceId int AS
+SELECT F.TreeID, F.UserCode, F.Name, F.Unit, CAST(ISNULL(PF.FeeSum, F.Fee) AS decimal(25,4)) AS Amount, CAST(NULL AS decimal(18,4)) AS Price,
+    CAST(0 AS decimal(25,4)) AS Total, CAST(CASE WHEN PF.PriceId IS NULL THEN 0 ELSE 1 END AS bit) AS Custom, -1 AS GljSort
+FROM dbo.ProjPrice P JOIN dbo.ItemFetchFee F ON F.FeeSortID = P.FeeSortID
+    LEFT JOIN dbo.ProjPriceFee PF ON PF.PriceId = P.PriceID AND PF.FeeTreeId = F.TreeID
+WHERE P.PriceID = @PriceId AND ISNULL(F.IsShow, 1) = 1 ORDER BY F.TreeCode
+GO
+-- The shown fees of a category for a ration or semi-price (UserCode, Name, Unit, Amount = rate, Price, Total, GljSort -1).
+CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectRationFee @FeeSortId int AS
+SELECT UserCode, Name, Unit, CAST(Fee AS decimal(25,4)) AS Amount, CAST(NULL AS decimal(18,4)) AS Price, CAST(0 AS decimal(25,4)) AS Total, -1 AS GljSort
+FROM dbo.ItemFetchFee WHERE FeeSortID = @FeeSortId AND ISNULL(IsShow, 1) = 1 ORDER BY TreeCode
+GO
+CREATE PROCEDURE dbo.PR_ProjSemiRationDetail_SelectFee @FeeSortId int AS
+EXEC dbo.PR_ProjRationDetail_SelectRationFee @FeeSortId
+GO
+-- The fee bases and lines of one ration, per unit of it (code, Name, Unit, Amount, Price, Total, GljSort, GljCode, Memo, NameNew, NameSort).
+CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectRationDetail @PriceId int, @RationId int, @DiffPrice decimal(18,4) OUTPUT,
+    @ManualTotal decimal(18,4) OUTPUT, @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT,
+    @NotFeeMaterial decimal(18,4) OUTPUT, @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_Fee_SumLines NULL, @RationId, NULL, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT, @OtherTotal OUTPUT,
+    @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+SELECT D.GljCode AS UserCode, G.Name, D.Unit, D.NewAmount AS Amount, D.Price, CAST(ISNULL(D.NewAmount, 0) * ISNULL(D.Price, 0) AS decimal(25,4)) AS Total,
+    D.GljSort, D.GljCode, D.Memo, M.NameNew, M.NameSort
+FROM dbo.ProjRationDetail D LEFT JOIN (SELECT ManualCode AS Code, Name FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Name FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Name FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Name FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Name FROM dbo.ProjSemiPrice) G ON G.Code = D.GljCode
+    LEFT JOIN dbo.PriceMaterial M ON M.MaterialCode = D.GljCode
+WHERE D.RationID = @RationId AND D.Symbol <> 4 AND NOT (D.CalState = 0 AND RTRIM(ISNULL(D.Team, '')) <> '') ORDER BY D.SmallOrder
+GO
+CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectRationDetail_Road @RationId int, @DiffPrice decimal(18,4) OUTPUT,
+    @ManualTotal decimal(18,4) OUTPUT, @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT,
+    @NotFeeMaterial decimal(18,4) OUTPUT, @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_ProjRationDetail_SelectRationDetail NULL, @RationId, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT,
+    @OtherTotal OUTPUT, @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+GO
+-- Semi-prices: every line takes the current price of its code; then the semi-prices to compute (PriceCode, FeeSortID).
+CREATE PROCEDURE dbo.PR_ProjSemiPrice_ComputeAllPrice AS
+UPDATE D SET D.Price = G.Price, D.LimitPrice = G.LimitPrice
+FROM dbo.ProjSemiRationDetail D, (SELECT ManualCode AS Code, Price, LimitPrice FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Price, LimitPrice FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Price, LimitPrice FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Price, LimitPrice FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Price, LimitPrice FROM dbo.ProjSemiPrice) G
+WHERE G.Code = D.GljCode
+SELECT PriceCode, FeeSortID FROM dbo.ProjSemiPrice WHERE FeeSortID IS NOT NULL ORDER BY PriceCode
+GO
+CREATE PROCEDURE dbo.PR_ProjSemiRationDetail_GetPriceFee @PriceCode char(20), @DiffPrice decimal(18,4) OUTPUT, @ManualTotal decimal(18,4) OUTPUT,
+    @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT, @NotFeeMaterial decimal(18,4) OUTPUT,
+    @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_Fee_SumLines NULL, NULL, @PriceCode, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT, @OtherTotal OUTPUT,
+    @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+GO
+-- The fee bases and lines of a semi-price, or of one of its rations per unit (code, Name, Unit, Amount, Price, Total, GljSort, NameNew, NameSort).
+CREATE PROCEDURE dbo.PR_ProjSemiRationDetail_SelectRationFee @PriceCode char(20), @RationId int, @DiffPrice decimal(18,4) OUTPUT,
+    @ManualTotal decimal(18,4) OUTPUT, @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT,
+    @NotFeeMaterial decimal(18,4) OUTPUT, @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_Fee_SumLines NULL, @RationId, @PriceCode, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT,
+    @OtherTotal OUTPUT, @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+SELECT D.GljCode AS UserCode, MAX(G.Name) AS Name, D.Unit, SUM(ISNULL(D.NewAmount, 0) * CASE WHEN @RationId IS NULL THEN ISNULL(R.Amount, 0) ELSE 1 END) AS Amount,
+    ISNULL(D.Price, 0) AS Price, CAST(SUM(ISNULL(D.NewAmount, 0) * CASE WHEN @RationId IS NULL THEN ISNULL(R.Amount, 0) ELSE 1 END * ISNULL(D.Price, 0)) AS decimal(25,4)) AS Total,
+    D.GljSort, MAX(M.NameNew) AS NameNew, MAX(M.NameSort) AS NameSort
+FROM dbo.ProjSemiRation R JOIN dbo.ProjSemiRationDetail D ON D.RationID = R.RationID
+    LEFT JOIN (SELECT ManualCode AS Code, Name FROM dbo.PriceManual UNION ALL SELECT MaterialCode, Name FROM dbo.PriceMaterial
+    UNION ALL SELECT MachineCode, Name FROM dbo.PriceMachine UNION ALL SELECT AssortCode, Name FROM dbo.PriceAssort
+    UNION ALL SELECT PriceCode, Name FROM dbo.ProjSemiPrice) G ON G.Code = D.GljCode
+    LEFT JOIN dbo.PriceMaterial M ON M.MaterialCode = D.GljCode
+WHERE R.PriceCode = RTRIM(@PriceCode) AND (@RationId IS NULL OR R.RationID = @RationId) AND NOT (D.CalState = 0 AND RTRIM(ISNULL(D.Team, '')) <> '')
+GROUP BY D.GljCode, D.Unit, ISNULL(D.Price, 0), D.GljSort ORDER BY MIN(D.SmallOrder)
+GO
+CREATE PROCEDURE dbo.PR_ProjSemiRationDetail_SelectPriceFee @PriceCode char(20), @DiffPrice decimal(18,4) OUTPUT, @ManualTotal decimal(18,4) OUTPUT,
+    @MaterialTotal decimal(18,4) OUTPUT, @MachineTotal decimal(18,4) OUTPUT, @OtherTotal decimal(18,4) OUTPUT, @NotFeeMaterial decimal(18,4) OUTPUT,
+    @SemiFee decimal(18,4) OUTPUT AS
+EXEC dbo.PR_ProjSemiRationDetail_SelectRationFee @PriceCode, NULL, @DiffPrice OUTPUT, @ManualTotal OUTPUT, @MaterialTotal OUTPUT, @MachineTotal OUTPUT,
+    @OtherTotal OUTPUT, @NotFeeMaterial OUTPUT, @SemiFee OUTPUT
+GO
+-- Mixes (配合比): each line takes its labour or material price; a mix with lines costs Σ NewAmount × price, at price and at limit
+-- price (the price where that is 0).
+CREATE PROCEDURE dbo.PR_PriceAssort_ComputeAllPrice AS
+UPDATE D SET D.Price = G.Price, D.LimitPrice = G.LimitPrice
+FROM dbo.PriceAssortDetail D, (SELECT ManualCode AS Code, Price, LimitPrice FROM dbo.PriceManual
+    UNION ALL SELECT MaterialCode, Price, LimitPrice FROM dbo.PriceMaterial) G
+WHERE G.Code = D.DetailCode
+UPDATE A SET
+    Price = ISNULL((SELECT SUM(ISNULL(D.NewAmount, 0) * D.Price) FROM dbo.PriceAssortDetail D WHERE D.AssortCode = A.AssortCode), 0),
+    LimitPrice = ISNULL((SELECT SUM(ISNULL(D.NewAmount, 0) * CASE D.LimitPrice WHEN 0 THEN D.Price ELSE D.LimitPrice END)
+        FROM dbo.PriceAssortDetail D WHERE D.AssortCode = A.AssortCode), 0)
+FROM dbo.PriceAssort A
+WHERE A.AssortCode IN (SELECT AssortCode FROM dbo.PriceAssortDetail)
+GO
+-- FSD: the machine lines are read at their machines' prices, so these bring the machine prices up to date: before the electricity
+-- price (diesel generators), and again after it is written (air compressors and pumps run on it).
+CREATE PROCEDURE dbo.PR_PriceMaterialFSD_ComputeD AS
+EXEC dbo.PR_PriceMachine_ComputeAllPrice
+GO
+CREATE PROCEDURE dbo.PR_PriceMaterialFSD_ComputeFS AS
+EXEC dbo.PR_PriceMachine_ComputeAllPrice
+GO
+-- The project's quantity of each resource into the Amount of its price table: Σ over the bill rows of quantity (in the price's unit)
+-- × the price's line amount.
+CREATE PROCEDURE dbo.PR_Report_SumGlj_WriteAmount AS
+DECLARE @A TABLE (Code varchar(20), Amount decimal(24,4))
+INSERT @A SELECT PD.GljCode, SUM(ISNULL(T.Amount, 0) * dbo.FUN_GetUnitPreNum(T.Unit) / dbo.FUN_GetUnitPreNum(P.Unit) * PD.Amount)
+FROM dbo.ProjTable T, dbo.ProjPrice P, dbo.ProjPriceDetail PD WHERE P.PriceID = T.PriceID AND PD.PriceID = P.PriceID GROUP BY PD.GljCode
+UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.ManualCode), 0) FROM dbo.PriceManual X
+UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.MaterialCode), 0) FROM dbo.PriceMaterial X
+UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.MachineCode), 0) FROM dbo.PriceMachine X
+UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.AssortCode), 0) FROM dbo.PriceAssort X
+UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.PriceCode), 0) FROM dbo.ProjSemiPrice X
+GO

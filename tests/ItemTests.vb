@@ -10,7 +10,7 @@ Public Class ItemTests
     ''' What FormMain.OpenItem does (after theApp's Setting.Read and login, which stores the LoginConfig):
     ''' the project as an MDI child of the main window.
     ''' </summary>
-    Private Shared Function Open(ByVal dbName As String) As FormItem
+    Friend Shared Function Open(ByVal dbName As String) As FormItem
         Setting.Read("WidthGroupItem")
         If ConfigManager.Read("LoginConfig") Is Nothing Then ConfigManager.Write("LoginConfig", New LoginConfig(), True)
         Dim main As New FormMain(False)
@@ -24,7 +24,7 @@ Public Class ItemTests
     ''' <summary>
     ''' Closes the main window; each project offers its backup first, answered No.
     ''' </summary>
-    Private Shared Sub Close(ByVal f As FormItem)
+    Friend Shared Sub Close(ByVal f As FormItem)
         Assert.Equal({"项目管理"}, MessageBoxes.CloseAll(Sub() f.MdiParent.Close(), DialogResult.No))
     End Sub
 
