@@ -656,10 +656,10 @@ GO
 CREATE PROCEDURE dbo.PR_ProjPrice_UpdatePrice @PriceID int, @Price decimal(25,2) AS
 UPDATE dbo.ProjPrice SET Price = @Price WHERE PriceID = @PriceID
 GO
--- The hidden fees of a price: (Name, FeeSum).
+-- The hidden fees of a price given by hand (Name, FeeSum); the others are computed like the shown ones.
 CREATE PROCEDURE dbo.PR_ProjPrice_GetNotShowFee @PriceId int AS
 SELECT F.Name, CAST(ISNULL(PF.FeeSum, 0) AS decimal(25,4)) AS FeeSum FROM dbo.ProjPrice P JOIN dbo.ItemFetchFee F ON F.FeeSortID = P.FeeSortID
-    LEFT JOIN dbo.ProjPriceFee PF ON PF.PriceId = P.PriceID AND PF.FeeTreeId = F.TreeID
+    JOIN dbo.ProjPriceFee PF ON PF.PriceId = P.PriceID AND PF.FeeTreeId = F.TreeID
 WHERE P.PriceID = @PriceId AND F.IsShow = 0 ORDER BY F.TreeCode
 GO
 -- Checks before computing: prices with a line priced 0; semi-prices likewise; prices using a semi-price (GljSort 16) whose fees have no

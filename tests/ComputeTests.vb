@@ -100,10 +100,11 @@ Public Class ComputeTests
         dlg.Close()
         ProjFee.ComputeAllPriceFee(f.TheItem.Connection)
         Assert.Equal(120D, Scalar(f.TheItem, "SELECT Price FROM dbo.ProjPrice WHERE PriceID = " & priceId))
-        ' A category whose fees are all hidden shows nothing and says so.
+        ' A category whose fees are all hidden shows nothing and says so; hidden fees still count.
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemFetchFee SET IsShow = 0")
         dlg = New PriceFeeDlg(priceId, "土方开挖", sortId, f)
         Assert.Equal("部分取费项目已隐藏", dlg.Controls.Find("LabelWar", True)(0).Text)
+        Assert.Equal(120D, dlg.ResultPrice)
         dlg.Dispose()
         ItemTests.Close(f)
     End Sub

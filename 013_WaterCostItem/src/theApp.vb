@@ -73,6 +73,8 @@ Public Class theApp
     ''' </summary>
     Private Shared Sub Intial()
         Setting.Read("WidthGroupItem")
+        ' The price analysis reads its widths itself (one per column of its grid, the hidden ones 0).
+        If Setting.WidthGroup("ITEM_PRICE_FEE") Is Nothing Then Setting.WidthGroup("ITEM_PRICE_FEE") = New Integer() {16, 0, 60, 150, 50, 70, 70, 80, 40, 0, 0, 0, 0, 0, 0, 0}
         AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf OnException)
         AddHandler Application.ApplicationExit, AddressOf ExitAppHandler
     End Sub
