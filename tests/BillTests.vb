@@ -1,0 +1,98 @@
+Imports System.Reflection
+Imports C1.Win.C1Command
+Imports C1.Win.C1FlexGrid
+
+''' <summary>
+''' The bill of quantities page (013 PPriceCtr) in the project window: lists, their rows, unit prices,
+''' rations and their resource details, through the page's commands and dialogs.
+''' </summary>
+Public Class BillTests
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    ''' <summary>A member of a page or dialog (a field, or the property of a WithEvents field).</summary>
+    Private Shared Function M(ByVal o As Object, ByVal name As String) As Object
+        Dim p As PropertyInfo = o.GetType().GetProperty(name, Flags)
+        If p IsNot Nothing Then Return p.GetValue(o)
+        Return o.GetType().GetField(name, Flags).GetValue(o)
+    End Function
+
+    Private Shared Function Grid(ByVal page As PPriceCtr, ByVal name As String) As C1FlexGrid
+        Return CType(M(page, name), C1FlexGrid)
+    End Function
+
+    ''' <summary>
+    ''' Clicks a command of the page or window; each dialog of type T that opens is handed to fill (which
+    ''' closes it); message boxes get answer. Gives the message boxes' captions.
+    ''' </summary>
+    Private Shared Function Drive(Of T As Form)(ByVal owner As Object, ByVal command As String, ByVal fill As Action(Of T), Optional ByVal answer As DialogResult = DialogResult.No) As List(Of String)
+        Dim seen As New List(Of Form)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If TypeOf f Is T AndAlso f.Visible AndAlso Not seen.Contains(f) Then
+                                           seen.Add(f)
+                                           fill(CType(f, T))
+                                       End If
+                                   Next
+                               End Sub
+        Dim cmd As C1Command = CType(M(owner, command), C1Command)
+        timer.Start()
+        Try
+            Return MessageBoxes.CloseAll(Sub() GetType(C1Command).GetMethod("OnClick", Flags).Invoke(cmd, New Object() {Nothing}), answer)
+        Finally
+            timer.Dispose()
+        End Try
+    End Function
+
+    Private Shared Sub Press(ByVal dlg As Form, ByVal button As String)
+        CType(M(dlg, button), Button).PerformClick()
+    End Sub
+
+    Private Shared Function Count(ByVal f As FormItem, ByVal table As String, Optional ByVal where As String = "1 = 1") As Integer
+        Return Convert.ToInt32(SqlHelper.ExecuteScalar(f.TheItem.Connection, CommandType.Text, "SELECT COUNT(*) FROM dbo." & table & " WHERE " & where))
+    End Function
+
+    ''' <summary>A project open on the bill page.</summary>
+    Private Shared Function OpenBill(ByRef f As FormItem) As PPriceCtr
+        f = ItemTests.Open(ModuleTests.NewProject())
+        Return CType(ItemTests.Show(f, "PagePrice"), PPriceCtr)
+    End Function
+
+    ''' <summary>Job 14: a new list through NewListDlg, with its first row.</summary>
+    Private Shared Sub AddList(ByVal page As PPriceCtr, ByVal name As String)
+        Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
+                                                       CType(M(d, "TextBoxCode"), TextBox).Text = "1"
+                                                       CType(M(d, "TextBoxName"), TextBox).Text = name
+                                                       CType(M(d, "CheckBoxIsFixture"), CheckBox).Checked = True
+                                                       Press(d, "ButtonOk")
+                                                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ListIsMadeWithAFirstRowAndDeletedInListManagement()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenBill(f)
+        ' A list needs a name: the dialog says so and stays; cancelled, nothing is made.
+        Assert.Equal({"提示"}, Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
+                                                                             Press(d, "ButtonOk")
+                                                                             Press(d, "ButtonCancel")
+                                                                         End Sub))
+        Assert.Equal(0, Count(f, "ProjTableSort"))
+        AddList(page, "建筑工程")
+        Assert.Equal(1, Count(f, "ProjTableSort", "SortName = '建筑工程' AND IsFixture = 1"))
+        Assert.Equal(1, Count(f, "ProjTable"))
+        Dim combo As ComboBox = CType(M(page, "COMBO_LIST"), ComboBox)
+        Assert.Equal("建筑工程", CType(combo.SelectedItem, PPriceCtr.CListSort).Row(4))
+        Assert.Equal(2, Grid(page, "m_GridList").Rows.Count)
+        ' Job 15: deleted with its rows in the list management.
+        Drive(Of ListMangeDlg)(page, "COMM_LISTMANAGE", Sub(d)
+                                                            CType(M(d, "m_Grid"), C1FlexGrid).Row = 1
+                                                            Press(d, "ButtonDelete")
+                                                            Press(d, "ButtonClose")
+                                                        End Sub, DialogResult.OK)
+        Assert.Equal(0, Count(f, "ProjTableSort"))
+        Assert.Equal(0, Count(f, "ProjTable"))
+        Assert.Equal(0, combo.Items.Count)
+        ItemTests.Close(f)
+    End Sub
+End Class
