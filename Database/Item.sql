@@ -1127,3 +1127,8 @@ UPDATE dbo.ProjSemiRationDetail SET CalState = 1 WHERE GljID IN (SELECT MIN(GljI
     WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND Team <> '' GROUP BY RationID, Team)
 UPDATE dbo.ProjSemiRationDetail SET SmallOrder = GljID WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND SmallOrder IS NULL
 GO
+-- Issue 10: bill of quantities page (PPriceCtr)
+-- ReplaceAssort: per library and ration code, each mix ratio the project's rations use and the one chosen to replace it.
+CREATE TABLE dbo.ItemAssortChange (RationSort int NOT NULL, RationCode varchar(50) NOT NULL, AssortCode varchar(20) NOT NULL,
+    AssortCodeChange varchar(20) NULL, PRIMARY KEY (RationSort, RationCode, AssortCode))
+GO

@@ -44,6 +44,10 @@ Public Class BillTests
         End Try
     End Function
 
+    Private Shared Function Answer(ByVal owner As Object, ByVal command As String, ByVal result As DialogResult) As List(Of String)
+        Return Drive(Of Form)(owner, command, Sub(d) d.Tag = d.Tag, result)
+    End Function
+
     Private Shared Sub Press(ByVal dlg As Form, ByVal button As String)
         CType(M(dlg, button), Button).PerformClick()
     End Sub
@@ -93,6 +97,42 @@ Public Class BillTests
         Assert.Equal(0, Count(f, "ProjTableSort"))
         Assert.Equal(0, Count(f, "ProjTable"))
         Assert.Equal(0, combo.Items.Count)
+        ItemTests.Close(f)
+    End Sub
+
+    Private Shared Function Codes(ByVal f As FormItem) As String
+        Dim t As DataTable = SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, "SELECT TreeID, TreeCode FROM dbo.ProjTable ORDER BY TreeCode").Tables(0)
+        Return String.Join(" ", t.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString & ":" & r(1).ToString))
+    End Function
+
+    <Fact>
+    Public Sub TreeEditsInsertMoveIndentAndDeleteListRows()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenBill(f)
+        AddList(page, "建筑工程")
+        Assert.Equal("1:0001", Codes(f))
+        ItemTests.Click(f, "COMM_INSERT_SUBFIRST")
+        Assert.Equal("1:0001 2:00010001", Codes(f))
+        ItemTests.Click(f, "COMM_INSERT_BROTHERFIRST")
+        Assert.Equal("1:0001 3:00010001 2:00010002", Codes(f))
+        ItemTests.Click(f, "COMM_MOVEDOWN")
+        Assert.Equal("1:0001 2:00010001 3:00010002", Codes(f))
+        ItemTests.Click(f, "COMM_MOVERIGHT")
+        Assert.Equal("1:0001 2:00010001 3:000100010001", Codes(f))
+        ItemTests.Click(f, "COMM_MOVELEFT")
+        Assert.Equal("1:0001 2:00010001 3:00010002", Codes(f))
+        Assert.Equal(4, Grid(page, "m_GridList").Rows.Count)
+        ' Expand level: all levels, then the top level only.
+        ItemTests.Click(f, "COMM_TREELEVEL")
+        Dim shown As Integer = page.XTreeHelper.ShowLevel
+        ItemTests.Click(f, "COMM_TREELEVEL")
+        Assert.NotEqual(shown, page.XTreeHelper.ShowLevel)
+        ' Deleting a node asks first; No keeps it.
+        Answer(f, "COMM_DELETE_NODE", DialogResult.No)
+        Assert.Equal(3, Count(f, "ProjTable"))
+        Grid(page, "m_GridList").Row = 1
+        Answer(f, "COMM_DELETE_NODE", DialogResult.Yes)
+        Assert.Equal(0, Count(f, "ProjTable"))
         ItemTests.Close(f)
     End Sub
 End Class
