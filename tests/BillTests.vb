@@ -52,6 +52,19 @@ Public Class BillTests
         CType(M(dlg, button), Button).PerformClick()
     End Sub
 
+    ''' <summary>Types text into a cell as the grid's editor does: BeforeEdit, ValidateEdit, AfterEdit; False when refused.</summary>
+    Private Shared Function Edit(ByVal g As C1FlexGrid, ByVal row As Integer, ByVal col As Integer, ByVal text As String) As Boolean
+        If Not g.StartEditing(row, col) Then Return False
+        g.Editor.Text = text
+        g.FinishEditing()
+        Return True
+    End Function
+
+    ''' <summary>A click on a check box cell.</summary>
+    Private Shared Sub Toggle(ByVal g As C1FlexGrid, ByVal row As Integer, ByVal col As Integer)
+        GetType(C1FlexGrid).GetMethod("ToggleCheck", Flags).Invoke(g, New Object() {row, col})
+    End Sub
+
     Private Shared Function Count(ByVal f As FormItem, ByVal table As String, Optional ByVal where As String = "1 = 1") As Integer
         Return Convert.ToInt32(SqlHelper.ExecuteScalar(f.TheItem.Connection, CommandType.Text, "SELECT COUNT(*) FROM dbo." & table & " WHERE " & where))
     End Function
@@ -133,6 +146,35 @@ Public Class BillTests
         Grid(page, "m_GridList").Row = 1
         Answer(f, "COMM_DELETE_NODE", DialogResult.Yes)
         Assert.Equal(0, Count(f, "ProjTable"))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub PricesAreAddedEditedLockedAndDeleted()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenBill(f)
+        Dim g As C1FlexGrid = Grid(page, "m_GridPrice")
+        ' Job 8 / 18: the window's add makes an empty price the user holds.
+        Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
+        Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
+        Assert.Equal(3, g.Rows.Count)
+        Assert.True(Edit(g, 1, g.Cols.Fixed + ProjPrice.ColPriceCode, "P001"))
+        Assert.True(Edit(g, 1, g.Cols.Fixed + ProjPrice.ColName, "土方开挖"))
+        Assert.Equal(1, Count(f, "ProjPrice", "PriceCode = 'P001' AND Name = '土方开挖'"))
+        ' A refresh (here to the all-prices view) lets the user's prices go: they cannot be edited until locked again.
+        ItemTests.Click(page, "COMM_SHOWPRICE_ALL")
+        Assert.Equal(0, Count(f, "ProjPrice", "UserName = 'admin'"))
+        Assert.False(Edit(g, 2, g.Cols.Fixed + ProjPrice.ColName, "x"))
+        Toggle(g, 1, g.Cols.Fixed)
+        Assert.Equal(1, Count(f, "ProjPrice", "PriceID = 1 AND UserName = 'admin'"))
+        ' Another user takes it: locking it again is refused with a message.
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ProjPrice SET UserName = 'other' WHERE PriceID = 2")
+        Assert.Equal({"提示"}, MessageBoxes.CloseAll(Sub() Toggle(g, 2, g.Cols.Fixed)))
+        Assert.Equal(CheckEnum.Unchecked, g.GetCellCheck(2, g.Cols.Fixed))
+        ' The window's delete removes the selected price.
+        g.Row = 1
+        Answer(f, "COMM_DELETE", DialogResult.Yes)
+        Assert.Equal(0, Count(f, "ProjPrice", "PriceID = 1"))
         ItemTests.Close(f)
     End Sub
 End Class
