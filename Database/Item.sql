@@ -642,6 +642,9 @@ IF @AllowEdit = 1
 BEGIN
     UPDATE dbo.ProjPrice SET UserName = @UserName WHERE PriceID = @PriceID AND (ISNULL(UserName, '') = '' OR UserName = @UserName)
     SET @Ok = CASE WHEN @@ROWCOUNT > 0 THEN 1 ELSE 0 END
+    -- The price's rations are taken with it (the ration and detail commands need both).
+    IF @Ok = 1 UPDATE dbo.ProjRation SET UserName = @UserName WHERE ISNULL(UserName, '') = ''
+        AND RationID IN (SELECT RationID FROM dbo.ProjPriceAndRation WHERE PriceID = @PriceID)
 END
 ELSE
 BEGIN

@@ -25,20 +25,24 @@ Public Class BillTests
     ''' closes it); message boxes get answer. Gives the message boxes' captions.
     ''' </summary>
     Private Shared Function Drive(Of T As Form)(ByVal owner As Object, ByVal command As String, ByVal fill As Action(Of T), Optional ByVal answer As DialogResult = DialogResult.No) As List(Of String)
+        Dim cmd As C1Command = CType(M(owner, command), C1Command)
+        Return Drive(Sub() GetType(C1Command).GetMethod("OnClick", Flags).Invoke(cmd, New Object() {Nothing}), fill, answer)
+    End Function
+
+    Private Shared Function Drive(Of T As Form)(ByVal run As Action, ByVal fill As Action(Of T), Optional ByVal answer As DialogResult = DialogResult.No) As List(Of String)
         Dim seen As New List(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If TypeOf f Is T AndAlso f.Visible AndAlso Not seen.Contains(f) Then
+                                       If TypeOf f Is T AndAlso f.Visible AndAlso f.Modal AndAlso Not seen.Contains(f) Then
                                            seen.Add(f)
                                            fill(CType(f, T))
                                        End If
                                    Next
                                End Sub
-        Dim cmd As C1Command = CType(M(owner, command), C1Command)
         timer.Start()
         Try
-            Return MessageBoxes.CloseAll(Sub() GetType(C1Command).GetMethod("OnClick", Flags).Invoke(cmd, New Object() {Nothing}), answer)
+            Return MessageBoxes.CloseAll(run, answer)
         Finally
             timer.Dispose()
         End Try
@@ -175,6 +179,74 @@ Public Class BillTests
         g.Row = 1
         Answer(f, "COMM_DELETE", DialogResult.Yes)
         Assert.Equal(0, Count(f, "ProjPrice", "PriceID = 1"))
+        ItemTests.Close(f)
+    End Sub
+    ''' <summary>Resources and a supplementary ration (B001: 2 工日 R001, 3 t M001) in the project.</summary>
+    Private Shared Sub AddResources(ByVal f As FormItem)
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, _
+            "INSERT dbo.PriceManual (ManualCode, Name, Unit, Price) VALUES ('R001', '工长', '工日', 12.5) " & _
+            "INSERT dbo.PriceMaterial (MaterialCode, Name, Unit, Price) VALUES ('M001', '水泥', 't', 300) " & _
+            "INSERT dbo.AppendRation VALUES ('B001', '土方开挖', 'tfkw', '100m3') " & _
+            "INSERT dbo.AppendRationDetail (AppendRationCode, DetailCode, Unit, Amount, GljType) VALUES ('B001', 'R001', '工日', 2, 1) " & _
+            "INSERT dbo.AppendRationDetail (AppendRationCode, DetailCode, Unit, Amount, GljType) VALUES ('B001', 'M001', 't', 3, 2)")
+    End Sub
+
+    ''' <summary>
+    ''' Job 20 behind the dongle gate of the add-ration command: what it shows next, RationDlg, here
+    ''' taking the supplementary ration B001.
+    ''' </summary>
+    Private Shared Sub AddRation(ByVal page As PPriceCtr, ByVal f As FormItem)
+        Dim dlg As New RationDlg(CType(M(page, "m_HelperRation"), GridDataHelper), CType(M(page, "m_HelperDetail"), GridDataHelper), f, False, False, "")
+        Drive(Of RationDlg)(Sub() Assert.Equal(DialogResult.OK, dlg.ShowDialog()), _
+                            Sub(d)
+                                Dim added As C1FlexGrid = CType(M(d, "m_GridAdded"), C1FlexGrid)
+                                added.Row = added.FindRow("B001", added.Rows.Fixed, added.Cols.Fixed, False)
+                                d.GetType().GetMethod("InsertAppend", Flags).Invoke(d, Nothing)
+                                Press(d, "ButtonOk")
+                            End Sub)
+        For Each load As String In {"LoadRation", "LoadDetail"}
+            page.GetType().GetMethod(load, Flags).Invoke(page, New Object() {True})
+        Next
+    End Sub
+
+    ''' <summary>A project on the bill page with one price, shown among all prices and locked by the user.</summary>
+    Private Shared Function OpenPrice(ByRef f As FormItem) As PPriceCtr
+        Dim page As PPriceCtr = OpenBill(f)
+        AddResources(f)
+        ItemTests.Click(f, "COMM_ADD")
+        ItemTests.Click(page, "COMM_SHOWPRICE_ALL")
+        Dim prices As C1FlexGrid = Grid(page, "m_GridPrice")
+        Toggle(prices, 1, prices.Cols.Fixed)
+        Return page
+    End Function
+
+    <Fact>
+    Public Sub RationsAreAddedEditedAndDeleted()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenPrice(f)
+        AddRation(page, f)
+        Assert.Equal(1, Count(f, "ProjPriceAndRation", "PriceID = 1"))
+        Assert.Equal(1, Count(f, "ProjRation", "RationCode = 'B001' AND Name = '土方开挖' AND UserName = 'admin'"))
+        Assert.Equal(2, Count(f, "ProjRationDetail"))
+        Dim rations As C1FlexGrid = Grid(page, "m_GridRation")
+        Assert.Equal(2, rations.Rows.Count)
+        Assert.Equal(3, Grid(page, "m_GridDetail").Rows.Count)
+        ' A new empty ration.
+        Assert.Empty(ItemTests.Click(page, "COMM_NEWRATION"))
+        Assert.Equal(3, rations.Rows.Count)
+        ' The quantity is refused while the price is locked, and taken once it is let go.
+        Assert.False(Edit(rations, 1, rations.Cols.Fixed + ProjRation.ColChangeFormula, "2.5"))
+        Dim prices As C1FlexGrid = Grid(page, "m_GridPrice")
+        Toggle(prices, 1, prices.Cols.Fixed)
+        Assert.True(Edit(rations, 1, rations.Cols.Fixed + ProjRation.ColChangeFormula, "2.5"))
+        Assert.Equal(1, Count(f, "ProjPriceAndRation", "Amount = 2.5"))
+        ' Deleted: the ration and its lines go.
+        Toggle(prices, 1, prices.Cols.Fixed)
+        rations.Row = 1
+        Answer(page, "COMM_DELETERATION", DialogResult.Yes)
+        Assert.Equal(0, Count(f, "ProjRation", "RationCode = 'B001'"))
+        Assert.Equal(0, Count(f, "ProjRationDetail"))
+        Assert.Equal(2, rations.Rows.Count)
         ItemTests.Close(f)
     End Sub
 End Class

@@ -475,7 +475,7 @@ Public Class RationDlg
             NowIdDo = n.Key
             LabelChapter.Text = m_GridChapter(m_GridChapter.Row, 2).ToString & Environment.NewLine & m_GridChapter(m_GridChapter.Row, 3).ToString
         End If
-        If must OrElse Not NowIdDo.Equals(_NowTreeId) Then
+        If ComboBoxRation.SelectedItem IsNot Nothing AndAlso (must OrElse Not NowIdDo.Equals(_NowTreeId)) Then
             m_GridBase.Redraw = False
             _NowTreeId = NowIdDo
             Dim dtSource As DataTable = FoundationRation.GetRationList(CType(ComboBoxRation.SelectedItem, CRationSort).ID, _NowTreeId)
@@ -483,6 +483,7 @@ Public Class RationDlg
             ' The captions and widths are read once and then kept. Resizing a column updates
             ' Widths, so a reload keeps the user's widths.
             If Widths Is Nothing Then
+                If Win.Setting.WidthGroup("BASE_RATION_CAPTION") Is Nothing Then Win.Setting.WidthGroup("BASE_RATION_CAPTION") = New Integer() {16, 0, 75, 240, 50, 60, 60, 0}
                 Widths = CType(Win.Setting.WidthGroup("BASE_RATION_CAPTION"), Integer())
                 Captions = Resource.Items("BASE_RATION_CAPTION", "|"c)
             End If
@@ -535,6 +536,7 @@ Public Class RationDlg
         Dim dt As DataTable = AppendRation.GetTable(_Parent.TheItem.Connection)
         m_GridAdded.DataSource = dt.DefaultView
         If AppendWidths Is Nothing Then
+            If Win.Setting.WidthGroup("ITEM_APPENDRATION") Is Nothing Then Win.Setting.WidthGroup("ITEM_APPENDRATION") = New Integer() {16, 120, 400, 0, 100}
             AppendWidths = CType(Win.Setting.WidthGroup("ITEM_APPENDRATION"), Integer())
             AppendCaptions = "|定额号|名称|Spell|单位".Split("|")
         End If
