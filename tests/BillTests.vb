@@ -249,4 +249,68 @@ Public Class BillTests
         Assert.Equal(2, rations.Rows.Count)
         ItemTests.Close(f)
     End Sub
+    ''' <summary>The ration's lines as the detail grid shows them: code × quantity.</summary>
+    Private Shared Function Lines(ByVal page As PPriceCtr) As String
+        Dim g As C1FlexGrid = Grid(page, "m_GridDetail")
+        Return String.Join(" ", Enumerable.Range(g.Rows.Fixed, g.Rows.Count - g.Rows.Fixed).Select( _
+            Function(r) g(r, g.Cols.Fixed + ProjRationDetail.ColGljCode).ToString & "×" & Convert.ToDecimal(g(r, g.Cols.Fixed + ProjRationDetail.ColNewAmount)).ToString("0.##")))
+    End Function
+
+    <Fact>
+    Public Sub DetailsAreAddedEditedMovedReplacedCopiedDeletedAndRestored()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenPrice(f)
+        AddRation(page, f)
+        ' A refresh lets the price and its ration go; locking the price again takes both.
+        ItemTests.Click(page, "COMM_SHOWPRICE_ALL")
+        Assert.Equal(0, Count(f, "ProjRation", "UserName = 'admin'"))
+        Dim prices As C1FlexGrid = Grid(page, "m_GridPrice")
+        Toggle(prices, 1, prices.Cols.Fixed)
+        Assert.Equal(1, Count(f, "ProjRation", "UserName = 'admin'"))
+        Dim details As C1FlexGrid = Grid(page, "m_GridDetail")
+        Assert.Equal("R001×2 M001×3", Lines(page))
+        ' Job 13: a material line through DetailDlg.
+        Drive(Of DetailDlg)(f, "COMM_DETAIL_ADD", Sub(d)
+                                                      CType(M(d, "ComboBoxKind"), ComboBox).SelectedIndex = 1
+                                                      CType(M(d, "m_Grid"), C1FlexGrid).Row = 1
+                                                      Press(d, "ButtonOk")
+                                                  End Sub)
+        Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = 'M001' AND Unit = 't' AND Price = 300 AND GljSort = 2 AND RationID = 1 AND GljID = 3"))
+        Assert.Equal(4, details.Rows.Count)
+        ' Job 21: a factor on the labour line, then it moves below the cement.
+        Assert.True(Edit(details, 1, details.Cols.Fixed + ProjRationDetail.ColChangeFormula, "1.5"))
+        details.Row = 1
+        ItemTests.Click(page, "COMM_DOWN")
+        Assert.Equal(2, details.Row)
+        Assert.Equal("M001×3 R001×3 M001×0", Lines(page))
+        ' Replaced in this line only: the new cement line becomes labour.
+        details.Row = 3
+        Drive(Of DetailDlg)(f, "COMM_DETAIL_REPLACE", Sub(d)
+                                                          CType(M(d, "ComboBoxKind"), ComboBox).SelectedIndex = 0
+                                                          CType(M(d, "m_Grid"), C1FlexGrid).Row = 1
+                                                          Press(d, "ButtonOk")
+                                                      End Sub)
+        Assert.Equal("M001×3 R001×3 R001×0", Lines(page))
+        ' Job 8: the window's copy and paste repeat the selected line.
+        details.Row = 1
+        ItemTests.Click(f, "COMM_COPY")
+        ItemTests.Click(f, "COMM_PASTE")
+        Assert.Equal(2, Count(f, "ProjRationDetail", "GljCode = 'M001' AND NewAmount = 3 AND Symbol = 0"))
+        ' Deleted lines are kept for the change log, where they are restored.
+        details.Row = 1
+        Answer(f, "COMM_DETAIL_DEL", DialogResult.Yes)
+        Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = 'M001' AND NewAmount = 3 AND Symbol = 0"))
+        Assert.Equal(4, details.Rows.Count)
+        Drive(Of DetailLogDlg)(page, "COMM_LOG", Sub(d)
+                                                     Dim tabs As TabControl = CType(M(d, "TabControlLog"), TabControl)
+                                                     Assert.Equal(1, CType(M(d, "m_GridEdit"), C1FlexGrid).Rows.Count - 2)
+                                                     tabs.SelectedIndex = 2
+                                                     CType(M(d, "m_GridDelete"), C1FlexGrid).Row = 1
+                                                     Press(d, "ButtonRestore")
+                                                     Press(d, "ButtonClose")
+                                                 End Sub)
+        Assert.Equal(0, Count(f, "ProjRationDetail", "Symbol = 4"))
+        Assert.Equal(5, details.Rows.Count)
+        ItemTests.Close(f)
+    End Sub
 End Class
