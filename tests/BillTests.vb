@@ -313,4 +313,47 @@ Public Class BillTests
         Assert.Equal(5, details.Rows.Count)
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub MixRatioOfALineIsReplacedAndRemembered()
+        Dim c20 As String = "H" & Guid.NewGuid.ToString("N").Substring(0, 8), c25 As String = "H" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenPrice(f)
+        SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, String.Format( _
+            "INSERT WaterCostFoundation.dbo.GljAssort (RationSort, GljCode, Name, Unit) VALUES (0, '{0}', 'C20混凝土', 'm3') " & _
+            "INSERT WaterCostFoundation.dbo.GljAssort (RationSort, GljCode, Name, Unit) VALUES (0, '{1}', 'C25混凝土', 'm3') " & _
+            "INSERT WaterCostFoundation.dbo.GljAssortDetail VALUES (0, '{1}', 'M001', 't', 0.35)", c20, c25))
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "INSERT dbo.AppendRationDetail (AppendRationCode, DetailCode, Unit, Amount, GljType) VALUES ('B001', '" & c20 & "', 'm3', 1.03, 2)")
+        AddRation(page, f)
+        Drive(Of ReplaceAssort)(page, "COMM_RATION_REPLACEASSORT", Sub(d)
+                                                                       ' The ration's one mix-ratio line, none chosen for it yet.
+                                                                       Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                                                       Assert.Equal(2, g.Rows.Count)
+                                                                       Assert.Equal(c20, g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeNow))
+                                                                       Assert.Equal("C20混凝土", g(1, g.Cols.Fixed + ReplaceAssort.ColAssortNameNow))
+                                                                       Assert.Equal(DBNull.Value, g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeChange))
+                                                                       g(1, g.Cols.Fixed + ReplaceAssort.ColIsSelect) = True
+                                                                       g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeChange) = c25
+                                                                       Press(d, "ButtonOk")
+                                                                   End Sub)
+        ' The line takes the new mix, which the project gets from the library with its lines; the choice is kept.
+        Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = '" & c25 & "'"))
+        Assert.Equal(0, Count(f, "ProjRationDetail", "GljCode = '" & c20 & "'"))
+        Assert.Equal(1, Count(f, "PriceAssort", "AssortCode = '" & c25 & "' AND Name = 'C25混凝土'"))
+        Assert.Equal(1, Count(f, "PriceAssortDetail", "AssortCode = '" & c25 & "' AND DetailCode = 'M001' AND NewAmount = 0.35"))
+        Assert.Equal(1, Count(f, "ItemAssortChange", "RationSort = 0 AND RationCode = 'B001' AND AssortCode = '" & c20 & "' AND AssortCodeChange = '" & c25 & "'"))
+        Assert.Equal(c25, Lines(page).Split(" "c)(2).Split("×"c)(0))
+        ' The same ration in another price is offered the kept choice.
+        ItemTests.Click(f, "COMM_ADD")
+        Dim prices As C1FlexGrid = Grid(page, "m_GridPrice")
+        prices.Row = 2
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "DELETE dbo.ProjRationDetail WHERE GljCode = '" & c25 & "'")
+        AddRation(page, f)
+        Drive(Of ReplaceAssort)(page, "COMM_RATION_REPLACEASSORT", Sub(d)
+                                                                       Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                                                       Assert.Equal(c25, g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeChange))
+                                                                       Assert.Equal("C25混凝土", g(1, g.Cols.Fixed + ReplaceAssort.ColAssortNameChange))
+                                                                       Press(d, "ButtonOk")
+                                                                   End Sub)
+        ItemTests.Close(f)
+    End Sub
 End Class
