@@ -356,4 +356,35 @@ Public Class BillTests
                                                                    End Sub)
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub PriceIsAppliedToAListRowAndCancelledAndRefusedOnSumRows()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenPrice(f)
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ProjPrice SET PriceCode = 'P001', Unit = 'm3', Price = 12.5")
+        page.XRefresh()
+        AddList(page, "建筑工程")
+        Dim list As C1FlexGrid = Grid(page, "m_GridList")
+        list.Row = 1
+        ' Job 17: the row's name, unit and quantity.
+        Assert.True(Edit(list, 1, list.Cols.Fixed + 4, "土方开挖"))
+        Assert.True(Edit(list, 1, list.Cols.Fixed + 5, "m3"))
+        Assert.True(Edit(list, 1, list.Cols.Fixed + 7, "100"))
+        ' Job 19: the price goes into the row; the row and the list total follow.
+        Grid(page, "m_GridPrice").Row = 1
+        Assert.Empty(ItemTests.Click(page, "COMM_MATCHFEE"))
+        Assert.Equal(1, Count(f, "ProjTable", "Name = '土方开挖' AND PriceID = 1 AND Price = 12.5 AND Total = 1250"))
+        Assert.Equal(1250D, Convert.ToDecimal(CType(CType(M(page, "COMBO_LIST"), ComboBox).SelectedItem, PPriceCtr.CListSort).Row(5)))
+        ' Applying again asks first; No keeps it.
+        Assert.Equal({"确认"}, ItemTests.Click(page, "COMM_MATCHFEE"))
+        ' Cancelled with the row's button.
+        Dim cancel As MethodInfo = page.GetType().GetMethod("m_GridList_CellButtonClick", Flags)
+        MessageBoxes.CloseAll(Sub() cancel.Invoke(page, New Object() {list, New RowColEventArgs(1, list.Cols.Fixed + 20)}), DialogResult.Yes)
+        Assert.Equal(1, Count(f, "ProjTable", "PriceID = -1 AND Price = 0 AND Total = 0"))
+        ' A sum row (after asking) takes no price.
+        Answer(page, "COMM_LISTSETSUM", DialogResult.Yes)
+        Assert.Equal(1, Count(f, "ProjTable", "IsSum = 1"))
+        Assert.Equal({"提示"}, ItemTests.Click(page, "COMM_MATCHFEE"))
+        Assert.Equal(0, Count(f, "ProjTable", "PriceID = 1"))
+        ItemTests.Close(f)
+    End Sub
 End Class
