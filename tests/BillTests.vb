@@ -387,4 +387,61 @@ Public Class BillTests
         Assert.Equal(0, Count(f, "ProjTable", "PriceID = 1"))
         ItemTests.Close(f)
     End Sub
+    Private Shared Sub Handler(ByVal page As PPriceCtr, ByVal name As String, ByVal answer As DialogResult)
+        MessageBoxes.CloseAll(Sub() page.GetType().GetMethod(name, Flags).Invoke(page, New Object() {Nothing, EventArgs.Empty}), answer)
+    End Sub
+
+    Private Shared Function Column(ByVal f As FormItem, ByVal col As String) As String
+        Dim t As DataTable = SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, "SELECT " & col & " FROM dbo.ProjTable ORDER BY TreeCode").Tables(0)
+        Return String.Join(" ", t.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString))
+    End Function
+
+    <Fact>
+    Public Sub ListRowsArePastedRenumberedSwappedFoundFilteredAndSplit()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenBill(f)
+        AddList(page, "建筑工程")
+        ItemTests.Click(f, "COMM_INSERT_SUBFIRST")
+        Dim list As C1FlexGrid = Grid(page, "m_GridList")
+        For Each cell As String() In {New String() {"1", "2", "一"}, New String() {"2", "2", "2"}, New String() {"2", "3", "500101001"}, New String() {"2", "4", "土方开挖"}}
+            Assert.True(Edit(list, CInt(cell(0)), list.Cols.Fixed + CInt(cell(1)), cell(2)))
+        Next
+        ' The child is copied and pasted as its sibling (dlgTableCopyOption).
+        list.Row = 2
+        ItemTests.Click(page, "COMM_LIST_COPY")
+        Drive(Of dlgTableCopyOption)(page, "COMM_LIST_PASTE", Sub(d)
+                                                                  CType(M(d, "RadioBrother"), RadioButton).Checked = True
+                                                                  Press(d, "ButtonOk")
+                                                              End Sub)
+        Assert.Equal("0001 00010001 00010002", Column(f, "TreeCode"))
+        Assert.Equal("一 2 2", Column(f, "Code"))
+        ' Tree codes from the code column: "2" is a top-level row, "2.1" its child.
+        list.Row = 3
+        Assert.True(Edit(list, 3, list.Cols.Fixed + 2, "2.1"))
+
+        Handler(page, "btnSetTree_Click", DialogResult.Yes)
+        Assert.Equal("一 2 2.1", Column(f, "Code"))
+        Assert.Equal("0001 0002 00020001", Column(f, "TreeCode"))
+        ' 编号 and 项目编号 swap.
+        Handler(page, "BtnChangePostion_Click", DialogResult.Yes)
+        Assert.Equal("500101001", Column(f, "Code").Split(" "c)(1))
+        ' The filter hides rows without the text; find selects the next row holding it.
+        CType(M(page, "TextBoxFilter"), TextBox).Text = "土方"
+        CType(M(page, "CkbboxFilter"), CheckBox).Checked = True
+        Assert.Equal({False, True, True}, Enumerable.Range(1, 3).Select(Function(r) list.Rows(r).Visible).ToArray())
+        CType(M(page, "CkbboxFilter"), CheckBox).Checked = False
+        list.Row = 1
+        ItemTests.Click(page, "COMM_FINDLIST")
+        Dim find As FindDlg = Application.OpenForms.OfType(Of FindDlg)().Single()
+        CType(M(find, "TextBoxFind"), TextBox).Text = "土方"
+        Press(find, "ButtonFind")
+        Assert.Equal(2, list.Row)
+        find.Close()
+        ' Split: the second top-level row becomes a list of its own, with its child.
+        list.Row = 2
+        Answer(page, "COMM_LIST_DISMERGE", DialogResult.Yes)
+        Assert.Equal(1, Count(f, "ProjTableSort", "SortID = 2 AND SortName = '土方开挖'"))
+        Assert.Equal("1 2 2", Column(f, "SortID"))
+        ItemTests.Close(f)
+    End Sub
 End Class

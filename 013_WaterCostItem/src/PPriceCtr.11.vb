@@ -112,9 +112,11 @@ Partial Public Class PPriceCtr
       m_GridListCopy.Rows(i)(1) = m_GridList.Item(i, m_GridList.Cols.Fixed + 2)
     Next
     SetTreeCode(0, 1)
-    ' Write-back starts at row 2, so row 1 keeps its stored tree code.
+    ' Write-back starts at row 2, so row 1 keeps its stored tree code. The rows are taken first:
+    ' the grid's view is sorted by the tree code, so each write moves rows.
+    Dim rows As DataRow() = Enumerable.Range(0, lCount).Select(Function(r) TryCast(m_GridList.Rows(r).UserData, DataRow)).ToArray()
     For irow As Integer = 2 To m_GridListCopy.Rows.Count - 1
-      Dim dr As DataRow = m_GridList.Rows(irow).UserData
+      Dim dr As DataRow = rows(irow)
       dr.Item(1) = m_GridListCopy.Rows(irow).UserData
       ' AcceptChanges marks the row Unchanged, so the new tree code is not left as a pending edit.
       dr.AcceptChanges()
