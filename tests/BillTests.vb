@@ -444,4 +444,47 @@ Public Class BillTests
         Assert.Equal("1 2 2", Column(f, "SortID"))
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub PricesAreSetInBulkLocatedInListsAndMerged()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenPrice(f)
+        ' With a fee category a price computes at each change (another part's procedures): off here.
+        CType(M(page, "COMM_JUST_COMPUTED"), C1Command).Checked = False
+        ItemTests.Click(f, "COMM_ADD")
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ProjPrice SET PriceCode = 'P00' + CAST(PriceID AS varchar), Unit = 'm3', " & _
+            "Price = 10 * PriceID INSERT dbo.ItemFetchFeeSort (FeeSort) VALUES ('建筑工程')")
+        page.XRefresh()
+        Dim prices As C1FlexGrid = Grid(page, "m_GridPrice")
+        ' Bulk set: both prices locked, then given the fee category.
+        prices.Select(1, 1, 2, 1)
+        Drive(Of PriceSetAll)(page, "COMM_ADJUST_SELECTALL", Sub(d) Press(d, "btnOK"))
+        Assert.Equal(2, Count(f, "ProjPrice", "UserName = 'admin'"))
+        prices.Select(1, 1, 2, 1)
+        Drive(Of PriceSetAll)(page, "COMM_ADJUST_SELECTALL", Sub(d)
+                                                                 CType(M(d, "RbtnFeeAll"), RadioButton).Checked = True
+                                                                 CType(M(d, "cboxAllFee"), ComboBox).SelectedIndex = 0
+                                                                 Press(d, "btnOK")
+                                                             End Sub)
+        Assert.Equal(2, Count(f, "ProjPrice", "FeeSortID = 1"))
+        ' P002 goes into a list row, which another row then precedes.
+        AddList(page, "建筑工程")
+        Dim list As C1FlexGrid = Grid(page, "m_GridList")
+        Assert.True(Edit(list, 1, list.Cols.Fixed + 7, "3"))
+        prices.Row = 2
+        ItemTests.Click(page, "COMM_MATCHFEE")
+        ItemTests.Click(f, "COMM_INSERT_BROTHERFIRST")
+        ' Locate: the row using the price is selected.
+        list.Row = 1
+        ItemTests.Click(page, "COMM_FINDPRICEINLIST")
+        Assert.Equal(2, list.Row)
+        ' Merge P002 into P001: the list row takes P001 and P002 goes.
+        prices.Row = 1
+        Drive(Of MergePriceDlg)(page, "COMM_PRICE_MERGE", Sub(d)
+                                                              CType(M(d, "m_Table"), DataTable).Rows(0)(0) = True
+                                                              Press(d, "ButtonOk")
+                                                          End Sub, DialogResult.OK)
+        Assert.Equal(0, Count(f, "ProjPrice", "PriceID = 2"))
+        Assert.Equal(1, Count(f, "ProjTable", "PriceID = 1 AND Price = 10 AND Total = 30"))
+        ItemTests.Close(f)
+    End Sub
 End Class
