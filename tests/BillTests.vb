@@ -487,4 +487,51 @@ Public Class BillTests
         Assert.Equal(1, Count(f, "ProjTable", "PriceID = 1 AND Price = 10 AND Total = 30"))
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub TeamIsPickedAndAMaterialReplacedInEveryPrice()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenPrice(f)
+        AddRation(page, f)
+        ' A second price with the same ration.
+        ItemTests.Click(f, "COMM_ADD")
+        Dim prices As C1FlexGrid = Grid(page, "m_GridPrice")
+        prices.Row = 2
+        AddRation(page, f)
+        ' Two labour lines of ration 1 form team T1, the first one counted.
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "INSERT dbo.PriceManual (ManualCode, Name, Unit, Price) VALUES ('R002', '普工', '工日', 8) " & _
+            "UPDATE dbo.ProjRationDetail SET Team = 'T1', CalState = 1 WHERE GljID = 1 " & _
+            "INSERT dbo.ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, NewAmount, ChangeFormula, Team, CalState, GljSort) VALUES (1, 3, 'R002', '工日', 8, 2, '*1', 'T1', 0, 1)")
+        prices.Row = 1
+        page.GetType().GetMethod("LoadDetail", Flags).Invoke(page, New Object() {True})
+        Dim details As C1FlexGrid = Grid(page, "m_GridDetail")
+        Assert.Equal("R001×2 M001×3 R002×2", Lines(page))
+        ' A click on the team cell drops the team's lines; picking R002 makes it the counted one.
+        Dim mouse As Action(Of String, Integer) = Sub(name, v) GetType(C1FlexGrid).GetField(name, Flags).SetValue(details, v)
+        mouse("mouseRow", 1)
+        mouse("mouseCol", details.Cols.Fixed + 3)
+        page.GetType().GetMethod("m_GridDetail_Click", Flags).Invoke(page, New Object() {details, EventArgs.Empty})
+        Dim drop As DropGridDlg = Application.OpenForms.OfType(Of DropGridDlg)().Single()
+        Dim teamGrid As C1FlexGrid = CType(M(drop, "m_Grid"), C1FlexGrid)
+        Assert.Equal(3, teamGrid.Rows.Count)
+        Assert.Equal(1, teamGrid.Row)
+        teamGrid.Row = 2
+        drop.GetType().GetMethod("Pick", Flags).Invoke(drop, Nothing)
+        Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = 'R002' AND CalState = 1"))
+        Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = 'R001' AND Team = 'T1' AND CalState = 0"))
+        ' The cement of this price is replaced by R002 in every price.
+        details.Row = 2
+        Drive(Of Form)(f, "COMM_DETAIL_REPLACE", Sub(d)
+                                                     If TypeOf d Is DetailDlg Then
+                                                         CType(M(d, "ComboBoxKind"), ComboBox).SelectedIndex = 0
+                                                         CType(M(d, "m_Grid"), C1FlexGrid).Row = 2
+                                                         Press(d, "ButtonAll")
+                                                     ElseIf TypeOf d Is dlgReplaceContent Then
+                                                         CType(M(d, "Rbtn02"), RadioButton).Checked = True
+                                                         Press(d, "BtnOk")
+                                                     End If
+                                                 End Sub)
+        Assert.Equal(0, Count(f, "ProjRationDetail", "GljCode = 'M001'"))
+        Assert.Equal(2, Count(f, "ProjRationDetail", "GljCode = 'R002' AND Unit = '工日' AND Price = 8 AND Team = ''"))
+        ItemTests.Close(f)
+    End Sub
 End Class
