@@ -534,4 +534,35 @@ Public Class BillTests
         Assert.Equal(2, Count(f, "ProjRationDetail", "GljCode = 'R002' AND Unit = '工日' AND Price = 8 AND Team = ''"))
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub BillIsImportedFromAnExcelSheetAndShownAgain()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenBill(f)
+        Dim book As String = "<?xml version=""1.0""?><Workbook xmlns=""urn:schemas-microsoft-com:office:spreadsheet"" " & _
+            "xmlns:ss=""urn:schemas-microsoft-com:office:spreadsheet""><Worksheet ss:Name=""清单""><Table>" & _
+            "<Row><Cell ss:MergeAcross=""4""><Data ss:Type=""String"">分类分项工程量清单</Data></Cell></Row>" & _
+            "<Row><Cell><Data ss:Type=""String"">编号</Data></Cell><Cell><Data ss:Type=""String"">名称</Data></Cell><Cell><Data ss:Type=""String"">单位</Data></Cell>" & _
+            "<Cell><Data ss:Type=""String"">数量</Data></Cell><Cell><Data ss:Type=""String"">单价</Data></Cell></Row>" & _
+            "<Row><Cell><Data ss:Type=""String"">1</Data></Cell><Cell><Data ss:Type=""String"">土方开挖</Data></Cell><Cell><Data ss:Type=""String"">m3</Data></Cell>" & _
+            "<Cell><Data ss:Type=""Number"">100</Data></Cell><Cell><Data ss:Type=""Number"">12.5</Data></Cell></Row>" & _
+            "<Row><Cell><Data ss:Type=""String"">2</Data></Cell><Cell><Data ss:Type=""String"">石方开挖</Data></Cell><Cell><Data ss:Type=""String"">m3</Data></Cell>" & _
+            "<Cell><Data ss:Type=""Number"">20</Data></Cell><Cell><Data ss:Type=""Number"">40</Data></Cell></Row></Table></Worksheet></Workbook>"
+        ' The title row is found (row 2); the rows under it make a new list named as the sheet's file.
+        Assert.Equal({"提示"}, Drive(Of ExcelDlg)(page, "COMM_LISTEXCEL", Sub(d)
+                                                                               d.GetType().GetMethod("OpenBook", Flags).Invoke(d, New Object() {Text.Encoding.UTF8.GetBytes(book), "开挖"})
+                                                                               Assert.Equal(3D, CType(M(d, "NumBegin"), NumericUpDown).Value)
+                                                                               Press(d, "ButtonImport")
+                                                                           End Sub, DialogResult.OK))
+        Assert.Equal(1, Count(f, "ProjTableSort", "SortName = '开挖' AND RowBegin = 3 AND RowEnd = 4"))
+        Assert.Equal("0001 0002", Column(f, "TreeCode"))
+        Assert.Equal(1, Count(f, "ProjTable", "Name = '石方开挖' AND Amount = 20 AND Price = 40 AND Total = 800"))
+        Assert.Equal(3, Grid(page, "m_GridList").Rows.Count)
+        ' Opened again on that list, the dialog shows the kept sheet and rows.
+        Drive(Of ExcelDlg)(page, "COMM_LISTEXCEL", Sub(d)
+                                                       Assert.Equal(5, CType(M(d, "m_Grid"), C1FlexGrid).Rows.Count)
+                                                       Assert.Equal(4D, CType(M(d, "NumEnd"), NumericUpDown).Value)
+                                                       d.Close()
+                                                   End Sub)
+        ItemTests.Close(f)
+    End Sub
 End Class
