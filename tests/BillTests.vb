@@ -565,4 +565,30 @@ Public Class BillTests
                                                    End Sub)
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub RoadProjectSummaryListGetsItsFormulaRows()
+        Dim f As FormItem = Nothing
+        Dim page As PPriceCtr = OpenBill(f)
+        ' What the key gives a road project (ADLL.Itemtype); the summary type is then offered once.
+        Dim keyType As Integer = ItemProperty.m_ItemType_ADll
+        ItemProperty.m_ItemType_ADll = 4
+        Try
+            Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
+                                                           CType(M(d, "TextBoxName"), TextBox).Text = "投标报价汇总"
+                                                           Dim types As ComboBox = CType(M(d, "CboxSortType"), ComboBox)
+                                                           types.SelectedIndex = types.Items.Count - 1
+                                                           Press(d, "ButtonOk")
+                                                       End Sub)
+            Assert.Equal(1, Count(f, "ProjTableSort", "SortType = 10"))
+            ' The five formula rows stay; the empty first row is removed.
+            Assert.Equal("{专项暂定小计} {合计减去专项暂定} {计日工合计} {不可预见费} {投标价}", Column(f, "Name"))
+            Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
+                                                           Assert.Equal(3, CType(M(d, "CboxSortType"), ComboBox).Items.Count)
+                                                           Press(d, "ButtonCancel")
+                                                       End Sub)
+        Finally
+            ItemProperty.m_ItemType_ADll = keyType
+        End Try
+        ItemTests.Close(f)
+    End Sub
 End Class
