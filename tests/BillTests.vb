@@ -224,6 +224,8 @@ Public Class BillTests
     Public Sub RationsAreAddedEditedAndDeleted()
         Dim f As FormItem = Nothing
         Dim page As PPriceCtr = OpenPrice(f)
+        ' The add-ration command stays behind the key's version check (the stand-in key refuses).
+        Assert.Equal({"提示"}, ItemTests.Click(page, "COMM_ADDRATION"))
         AddRation(page, f)
         Assert.Equal(1, Count(f, "ProjPriceAndRation", "PriceID = 1"))
         Assert.Equal(1, Count(f, "ProjRation", "RationCode = 'B001' AND Name = '土方开挖' AND UserName = 'admin'"))
@@ -477,6 +479,21 @@ Public Class BillTests
         list.Row = 1
         ItemTests.Click(page, "COMM_FINDPRICEINLIST")
         Assert.Equal(2, list.Row)
+        ' Views: the prices of this list, the unused ones, all in small order; find selects by code.
+        ItemTests.Click(page, "COMM_SHOWPRICE_NOWLIST")
+        Assert.Equal({"P002"}, Enumerable.Range(1, prices.Rows.Count - 1).Select(Function(r) prices(r, prices.Cols.Fixed + 2).ToString).ToArray())
+        ItemTests.Click(page, "COMM_SHOWPRICE_NOTUSED")
+        Assert.Equal({"P001"}, Enumerable.Range(1, prices.Rows.Count - 1).Select(Function(r) prices(r, prices.Cols.Fixed + 2).ToString).ToArray())
+        ItemTests.Click(page, "COMM_SHOWPRICE_ALL")
+        CType(M(page, "CheckBoxSmallorder"), CheckBox).Checked = True
+        Assert.Equal(3, prices.Rows.Count)
+        prices.Row = 1
+        ItemTests.Click(page, "COMM_FINDPRICE")
+        Dim find As FindDlg = Application.OpenForms.OfType(Of FindDlg)().Single()
+        CType(M(find, "TextBoxFind"), TextBox).Text = "P002"
+        Press(find, "ButtonFind")
+        Assert.Equal(2, prices.Row)
+        find.Close()
         ' Merge P002 into P001: the list row takes P001 and P002 goes.
         prices.Row = 1
         Drive(Of MergePriceDlg)(page, "COMM_PRICE_MERGE", Sub(d)
