@@ -971,6 +971,8 @@ INSERT dbo.ProjTableSort (UserName, SmallOrder, SortCode, SortName, SortTotalPro
 VALUES (ISNULL(@UserName, ''), @SmallOrder, @SortCode, @SortName, @SortTotalProce, @IsFixture, @SortFixtureTotal, @IsDrive, @SortDriveTotal, @IsOther,
     @SortOtherTotal, @IsTypeName, @SortType)
 SET @SortID = SCOPE_IDENTITY()
+-- A new list comes last (the list management moves lists by SmallOrder).
+UPDATE dbo.ProjTableSort SET SmallOrder = @SortID WHERE SortID = @SortID AND ISNULL(SmallOrder, 0) = 0
 GO
 CREATE PROCEDURE dbo.PR_ProjTableSort_Update @UserName varchar(50), @SortID int, @SmallOrder int, @SortCode varchar(50), @SortName varchar(120),
     @SortTotalProce decimal(18,2), @IsFixture bit, @SortFixtureTotal decimal(18,2), @IsDrive bit, @SortDriveTotal decimal(18,2), @IsOther bit,

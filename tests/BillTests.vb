@@ -105,15 +105,20 @@ Public Class BillTests
         Dim combo As ComboBox = CType(M(page, "COMBO_LIST"), ComboBox)
         Assert.Equal("建筑工程", CType(combo.SelectedItem, PPriceCtr.CListSort).Row(4))
         Assert.Equal(2, Grid(page, "m_GridList").Rows.Count)
-        ' Job 15: deleted with its rows in the list management.
+        ' Job 15: in the list management a second list moves up, and the first is deleted with its rows.
+        AddList(page, "安装工程")
+        Assert.Equal({"建筑工程", "安装工程"}, combo.Items.Cast(Of PPriceCtr.CListSort)().Select(Function(l) l.Name).ToArray())
         Drive(Of ListMangeDlg)(page, "COMM_LISTMANAGE", Sub(d)
-                                                            CType(M(d, "m_Grid"), C1FlexGrid).Row = 1
+                                                            Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                                            g.Row = 2
+                                                            Press(d, "ButtonUp")
+                                                            g.Row = 2
                                                             Press(d, "ButtonDelete")
                                                             Press(d, "ButtonClose")
                                                         End Sub, DialogResult.OK)
-        Assert.Equal(0, Count(f, "ProjTableSort"))
-        Assert.Equal(0, Count(f, "ProjTable"))
-        Assert.Equal(0, combo.Items.Count)
+        Assert.Equal(0, Count(f, "ProjTableSort", "SortName = '建筑工程'"))
+        Assert.Equal(1, Count(f, "ProjTable"))
+        Assert.Equal({"安装工程"}, combo.Items.Cast(Of PPriceCtr.CListSort)().Select(Function(l) l.Name).ToArray())
         ItemTests.Close(f)
     End Sub
 
@@ -382,6 +387,17 @@ Public Class BillTests
         Dim cancel As MethodInfo = page.GetType().GetMethod("m_GridList_CellButtonClick", Flags)
         MessageBoxes.CloseAll(Sub() cancel.Invoke(page, New Object() {list, New RowColEventArgs(1, list.Cols.Fixed + 20)}), DialogResult.Yes)
         Assert.Equal(1, Count(f, "ProjTable", "PriceID = -1 AND Price = 0 AND Total = 0"))
+        ' Its fee-base column: "..." opens the price types (CommDialogDic), where a new one is added and picked.
+        Drive(Of CommDialogDic)(Sub() Edit(list, 1, list.Cols.Fixed + 19, "..."), _
+                                Sub(d)
+                                    Press(d, "ButtonAdd")
+                                    Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                    g.Editor.Text = "土石方"
+                                    g.FinishEditing()
+                                    Press(d, "ButtonOk")
+                                End Sub)
+        Assert.Equal(1, Count(f, "PriceType", "TypeName = '土石方' AND Sort = 1"))
+        Assert.Equal(1, Count(f, "ProjTable", "Sort = (SELECT PriceType FROM dbo.PriceType WHERE TypeName = '土石方')"))
         ' A sum row (after asking) takes no price.
         Answer(page, "COMM_LISTSETSUM", DialogResult.Yes)
         Assert.Equal(1, Count(f, "ProjTable", "IsSum = 1"))
@@ -444,6 +460,9 @@ Public Class BillTests
         Answer(page, "COMM_LIST_DISMERGE", DialogResult.Yes)
         Assert.Equal(1, Count(f, "ProjTableSort", "SortID = 2 AND SortName = '土方开挖'"))
         Assert.Equal("1 2 2", Column(f, "SortID"))
+        ' Job 15: choosing the new list shows its rows.
+        CType(M(page, "COMBO_LIST"), ComboBox).SelectedIndex = 1
+        Assert.Equal(3, list.Rows.Count)
         ItemTests.Close(f)
     End Sub
     <Fact>
@@ -468,6 +487,11 @@ Public Class BillTests
                                                                  Press(d, "btnOK")
                                                              End Sub)
         Assert.Equal(2, Count(f, "ProjPrice", "FeeSortID = 1"))
+        ' The construction plan of the current price is kept when the box is left.
+        prices.Row = 1
+        CType(M(page, "TextBoxConsPlane"), TextBox).Text = "人工配合挖掘机开挖"
+        page.GetType().GetMethod("TextBoxConsPlane_Leave", Flags).Invoke(page, New Object() {Nothing, EventArgs.Empty})
+        Assert.Equal(1, Count(f, "ProjPrice", "PriceID = 1 AND ConstructPlan = '人工配合挖掘机开挖'"))
         ' P002 goes into a list row, which another row then precedes.
         AddList(page, "建筑工程")
         Dim list As C1FlexGrid = Grid(page, "m_GridList")
