@@ -642,6 +642,9 @@ IF @AllowEdit = 1
 BEGIN
     UPDATE dbo.ProjPrice SET UserName = @UserName WHERE PriceID = @PriceID AND (ISNULL(UserName, '') = '' OR UserName = @UserName)
     SET @Ok = CASE WHEN @@ROWCOUNT > 0 THEN 1 ELSE 0 END
+    -- The price's rations are taken with it (the ration and detail commands need both).
+    IF @Ok = 1 UPDATE dbo.ProjRation SET UserName = @UserName WHERE ISNULL(UserName, '') = ''
+        AND RationID IN (SELECT RationID FROM dbo.ProjPriceAndRation WHERE PriceID = @PriceID)
 END
 ELSE
 BEGIN
@@ -968,6 +971,8 @@ INSERT dbo.ProjTableSort (UserName, SmallOrder, SortCode, SortName, SortTotalPro
 VALUES (ISNULL(@UserName, ''), @SmallOrder, @SortCode, @SortName, @SortTotalProce, @IsFixture, @SortFixtureTotal, @IsDrive, @SortDriveTotal, @IsOther,
     @SortOtherTotal, @IsTypeName, @SortType)
 SET @SortID = SCOPE_IDENTITY()
+-- A new list comes last (the list management moves lists by SmallOrder).
+UPDATE dbo.ProjTableSort SET SmallOrder = @SortID WHERE SortID = @SortID AND ISNULL(SmallOrder, 0) = 0
 GO
 CREATE PROCEDURE dbo.PR_ProjTableSort_Update @UserName varchar(50), @SortID int, @SmallOrder int, @SortCode varchar(50), @SortName varchar(120),
     @SortTotalProce decimal(18,2), @IsFixture bit, @SortFixtureTotal decimal(18,2), @IsDrive bit, @SortDriveTotal decimal(18,2), @IsOther bit,
@@ -1320,4 +1325,10 @@ UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.Materia
 UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.MachineCode), 0) FROM dbo.PriceMachine X
 UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.AssortCode), 0) FROM dbo.PriceAssort X
 UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.PriceCode), 0) FROM dbo.ProjSemiPrice X
+GO
+
+-- Issue 10: bill of quantities page (PPriceCtr)
+-- ReplaceAssort: per library and ration code, each mix ratio the project's rations use and the one chosen to replace it.
+CREATE TABLE dbo.ItemAssortChange (RationSort int NOT NULL, RationCode varchar(50) NOT NULL, AssortCode varchar(20) NOT NULL,
+    AssortCodeChange varchar(20) NULL, PRIMARY KEY (RationSort, RationCode, AssortCode))
 GO
