@@ -1,0 +1,165 @@
+Imports System.Reflection
+
+''' <summary>
+''' The project window's import/export jobs and the semi-finished, mix-ratio, supplementary and
+''' about pages (013 FormItem with its pages and dialogs, 014 ImportsDBTable/TablesFile).
+''' </summary>
+Public Class ItemFilesTests
+    ''' <summary>
+    ''' Each page that imports and exports: its tab and its tables, first the key table.
+    ''' </summary>
+    Private Shared ReadOnly Pages()() As String = {
+        New String() {"PageManual", "PriceManual"},
+        New String() {"PageMaterial", "PriceMaterial"},
+        New String() {"PageAssort", "PriceAssort", "PriceAssortDetail"},
+        New String() {"PageMachine", "PriceMachine", "PriceMachineDetail"},
+        New String() {"PagePriceFee", "ItemFetchFeeSort", "ItemFetchFee"},
+        New String() {"PageAppend", "AppendRation", "AppendRationDetail"},
+        New String() {"PagePrice", "ProjPrice", "ProjPriceAndRation", "ProjRation", "ProjRationDetail"},
+        New String() {"PageSemiPrice", "ProjSemiPrice", "ProjSemiRation", "ProjSemiRationDetail"}}
+
+    ''' <summary>
+    ''' A registered project (so 打开 lists it) with a row or two on each of those pages.
+    ''' </summary>
+    Private Shared Function SourceProject() As String
+        Dim dbName As String = NewRegistered()
+        Using item As New ItemModule(dbName, CanDoEnum.AllEnum)
+            SqlHelper.ExecuteNonQuery(item.Connection, CommandType.Text,
+                "INSERT dbo.PriceManual (ManualCode, Name, Unit, Price) VALUES ('R001', '工长', '工时', 12.5) " &
+                "INSERT dbo.PriceMaterial (MaterialCode, Name, Unit, Price) VALUES ('C001', '水泥', 't', 300) " &
+                "INSERT dbo.PriceAssort (AssortCode, Name, Unit, Price) VALUES ('H001', '混凝土C20', 'm3', 250) " &
+                "INSERT dbo.PriceAssortDetail (AssortCode, DetailCode, Unit, Price, OldAmount, ChangeFormula, NewAmount) VALUES ('H001', 'C001', 't', 300, 0.3, '*1', 0.3) " &
+                "INSERT dbo.PriceMachine (MachineCode, Name, Unit, Price) VALUES ('J001', '搅拌机', '台时', 30) " &
+                "INSERT dbo.PriceMachineDetail (MachineCode, DetailCode, Unit, Price, OldAmount, ChangeFormula, NewAmount, Type) VALUES ('J001', 'R001', '工时', 12.5, 1.3, '*1', 1.3, 1) " &
+                "INSERT dbo.ItemFetchFeeSort (FeeSort, CalFormula) VALUES ('建筑工程', '') " &
+                "INSERT dbo.ItemFetchFee (FeeSortID, TreeCode, UserCode, Name, CalBase, Fee, IsShow) VALUES (SCOPE_IDENTITY(), '0001', '1', '直接费', '', 0, 1) " &
+                "INSERT dbo.AppendRation (AppendRationCode, Name, Unit) VALUES ('B001', '补充定额', 'm3') " &
+                "INSERT dbo.AppendRationDetail (AppendRationCode, DetailCode, Unit, Amount, GljType) VALUES ('B001', 'C001', 't', 0.5, 2) " &
+                "INSERT dbo.ProjPrice (PriceCode, Name, Unit, Price, UserName) VALUES ('1', '土方开挖', 'm3', 10, 'admin') " &
+                "INSERT dbo.ProjRation (RationCode, Name, Unit, UserName) VALUES ('10001', '挖土', '100m3', 'admin') " &
+                "INSERT dbo.ProjPriceAndRation (PriceID, RationID, ChangeFormula, Amount) VALUES (1, 1, '*0.01', 0.01) " &
+                "INSERT dbo.ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, OldAmount, ChangeFormula, NewAmount, GljSort) VALUES (1, 1, 'R001', '工时', 12.5, 10, '*1', 10, 1) " &
+                "INSERT dbo.ProjSemiPrice (PriceCode, Name, Unit) VALUES ('Z001', '砂浆', 'm3') " &
+                "INSERT dbo.ProjSemiRation (PriceCode, RationCode, Name, Unit, ChangeFormula, Amount) VALUES ('Z001', 'B001', '补充定额', 'm3', '*1', 1) " &
+                "INSERT dbo.ProjSemiRationDetail (RationID, SmallOrder, GljCode, Unit, Price, OldAmount, ChangeFormula, NewAmount, GljSort) VALUES (SCOPE_IDENTITY(), 1, 'C001', 't', 300, 0.5, '*1', 0.5, 2)")
+        End Using
+        Return dbName
+    End Function
+
+    Private Shared Function NewRegistered() As String
+        Dim dbName As String = ModuleTests.NewProject()
+        Dim name As String = "项目" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        DBUtility.TalreliaMasterDetailNew(dbName, DBUtility.GetDataDir(), name, 0, FoundationConnstr.UserName, CanDoEnum.AllEnum)
+        ItemProperty.ReName(dbName, name)
+        Return dbName
+    End Function
+
+    ''' <summary>
+    ''' Runs a click of the window while each dialog it opens (not a message or input box) gets
+    ''' the next of the answers.
+    ''' </summary>
+    Private Shared Function WithDialogs(ByVal click As Func(Of List(Of String)), ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
+        Dim seen As New List(Of Form)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If f.Modal AndAlso f.Visible AndAlso f.GetType() IsNot GetType(Form) AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso Not seen.Contains(f) Then
+                                           seen.Add(f)
+                                           If seen.Count <= answers.Length Then answers(seen.Count - 1)(f)
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            Return click()
+        Finally
+            timer.Dispose()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Answers a file dialog of the window's FormMain with the file, as typed into its name box.
+    ''' </summary>
+    Private Shared Function PickFile(ByVal dialog As FileDialog, ByVal file As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   Dim t As Type = GetType(FileDialog)
+                   CType(t.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), ComboBox).Text = file
+                   CType(t.GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), Button).PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Ticks every row of ImportsDlg and presses OK.
+    ''' </summary>
+    Private Shared Sub ImportAll(ByVal f As Form)
+        Press(f, "全选")
+        Press(f, "确定")
+    End Sub
+
+    ''' <summary>
+    ''' Chooses the project in OpenItemDlg.
+    ''' </summary>
+    Private Shared Function PickProject(ByVal dbName As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = CType(f.Controls.Find("ItemListGrid", True)(0), C1.Win.C1FlexGrid.C1FlexGrid)
+                   For i As Integer = grid.Rows.Fixed To grid.Rows.Count - 1
+                       If dbName.Equals(grid.Rows(i).UserData) Then grid.Row = i
+                   Next
+                   ' A double click, as OK is enabled only on the next idle pass.
+                   GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {EventArgs.Empty})
+               End Sub
+    End Function
+
+    Private Shared Sub Press(ByVal f As Form, ByVal text As String)
+        f.Controls.OfType(Of Button)().First(Function(b) b.Text.StartsWith(text)).PerformClick()
+    End Sub
+
+    Private Shared Function Counts(ByVal dbName As String, ByVal tables() As String) As Integer()
+        Return tables.Skip(1).Select(Function(t) ItemTests.Count(dbName, t)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub EachPageExportedToAFileImportsBackIntoAnotherProject()
+        Dim source As String = SourceProject()
+        Dim target As String = NewRegistered()
+        Dim fs As FormItem = ItemTests.Open(source)
+        Dim ft As FormItem = ItemTests.Open(target)
+        For Each page As String() In Pages
+            Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & "." & page(0))
+            ItemTests.Show(fs, page(0))
+            Assert.Empty(WithDialogs(Function() ItemTests.Click(fs, "COMM_EXPORTFILE"), PickFile(CType(fs.MdiParent, FormMain).m_SaveFileDialog, file)))
+            ItemTests.Show(ft, page(0))
+            Dim before() As Integer = Counts(target, page)
+            Assert.Equal({"完成"}, WithDialogs(Function() ItemTests.Click(ft, "COMM_IMPORTFILE"), PickFile(CType(ft.MdiParent, FormMain).m_OpenFileDialog, file), AddressOf ImportAll))
+            Assert.Equal(Counts(source, page).Zip(before, Function(a, b) a + b), Counts(target, page))
+            ' Again: codes already there are asked about and, answered No, kept; fee sorts and
+            ' prices get new ids and arrive a second time.
+            Dim newIds As Boolean = page(1) = "ItemFetchFeeSort" OrElse page(1) = "ProjPrice"
+            before = Counts(target, page)
+            Assert.Equal(If(newIds, {"完成"}, {"确认", "完成"}), WithDialogs(Function() ItemTests.Click(ft, "COMM_IMPORTFILE"), PickFile(CType(ft.MdiParent, FormMain).m_OpenFileDialog, file), AddressOf ImportAll))
+            Assert.Equal(If(newIds, Counts(source, page).Zip(before, Function(a, b) a + b).ToArray(), before), Counts(target, page))
+        Next
+        ItemTests.Close(ft)
+        ItemTests.Close(fs)
+    End Sub
+
+    <Fact>
+    Public Sub EachPageImportsRowsFromAnotherProjectOnce()
+        Dim source As String = SourceProject()
+        Dim target As String = NewRegistered()
+        Dim ft As FormItem = ItemTests.Open(target)
+        For Each page As String() In Pages
+            ItemTests.Show(ft, page(0))
+            Dim before() As Integer = Counts(target, page)
+            Assert.Equal(page(0) & " 完成", page(0) & " " & String.Join(" ", WithDialogs(Function() ItemTests.Click(ft, "COMM_IMPORTOTHER"), PickProject(source), AddressOf ImportAll)))
+            Assert.Equal(Counts(source, page).Zip(before, Function(a, b) a + b), Counts(target, page))
+            ' Again: keys already there are asked about (fee sorts are not); answered No, codes are
+            ' kept, while prices and fee sorts get new ids and arrive a second time.
+            before = Counts(target, page)
+            Dim fee As Boolean = page(1) = "ItemFetchFeeSort"
+            Assert.Equal(page(0) & If(fee, "", " 确认") & " 完成", page(0) & " " & String.Join(" ", WithDialogs(Function() ItemTests.Click(ft, "COMM_IMPORTOTHER"), PickProject(source), AddressOf ImportAll)))
+            Assert.Equal(If(fee OrElse page(1) = "ProjPrice", Counts(source, page).Zip(before, Function(a, b) a + b).ToArray(), before), Counts(target, page))
+        Next
+        ItemTests.Close(ft)
+    End Sub
+End Class
