@@ -118,6 +118,15 @@ Public Class ItemFilesTests
         Return tables.Skip(1).Select(Function(t) ItemTests.Count(dbName, t)).ToArray()
     End Function
 
+    ''' <summary>
+    ''' The table's rows as text, without the ids the server gives and the price locks (UserName).
+    ''' </summary>
+    Private Shared Function Rows(ByVal dbName As String, ByVal table As String) As String()
+        Dim dt As DataTable = SqlHelper.ExecuteDataset(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT * FROM [{0}].dbo.{1}", dbName, table)).Tables(0)
+        Dim ids() As String = {"GljID", "RationID", "PriceID", "FeeSortID", "TreeID", "UserName"}
+        Return dt.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", dt.Columns.Cast(Of DataColumn)().Where(Function(c) Not ids.Contains(c.ColumnName, StringComparer.OrdinalIgnoreCase)).Select(Function(c) r(c).ToString()))).OrderBy(Function(t) t).ToArray()
+    End Function
+
     <Fact>
     Public Sub EachPageExportedToAFileImportsBackIntoAnotherProject()
         Dim source As String = SourceProject()
@@ -131,7 +140,9 @@ Public Class ItemFilesTests
             ItemTests.Show(ft, page(0))
             Dim before() As Integer = Counts(target, page)
             Assert.Equal({"完成"}, WithDialogs(Function() ItemTests.Click(ft, "COMM_IMPORTFILE"), PickFile(CType(ft.MdiParent, FormMain).m_OpenFileDialog, file), AddressOf ImportAll))
-            Assert.Equal(Counts(source, page).Zip(before, Function(a, b) a + b), Counts(target, page))
+            For Each table As String In page.Skip(1)
+                Assert.Equal(Rows(source, table), Rows(target, table))
+            Next
             ' Again: codes already there are asked about and, answered No, kept; fee sorts and
             ' prices get new ids and arrive a second time.
             Dim newIds As Boolean = page(1) = "ItemFetchFeeSort" OrElse page(1) = "ProjPrice"
@@ -152,7 +163,9 @@ Public Class ItemFilesTests
             ItemTests.Show(ft, page(0))
             Dim before() As Integer = Counts(target, page)
             Assert.Equal(page(0) & " 完成", page(0) & " " & String.Join(" ", WithDialogs(Function() ItemTests.Click(ft, "COMM_IMPORTOTHER"), PickProject(source), AddressOf ImportAll)))
-            Assert.Equal(Counts(source, page).Zip(before, Function(a, b) a + b), Counts(target, page))
+            For Each table As String In page.Skip(1)
+                Assert.Equal(Rows(source, table), Rows(target, table))
+            Next
             ' Again: keys already there are asked about (fee sorts are not); answered No, codes are
             ' kept, while prices and fee sorts get new ids and arrive a second time.
             before = Counts(target, page)
@@ -161,5 +174,40 @@ Public Class ItemFilesTests
             Assert.Equal(If(fee OrElse page(1) = "ProjPrice", Counts(source, page).Zip(before, Function(a, b) a + b).ToArray(), before), Counts(target, page))
         Next
         ItemTests.Close(ft)
+    End Sub
+
+    <Fact>
+    Public Sub ABadFileAnotherPagesFileOrNothingChosenImportsNothing()
+        Dim dbName As String = SourceProject()
+        Dim f As FormItem = ItemTests.Open(dbName)
+        Dim main As FormMain = CType(f.MdiParent, FormMain)
+        Dim bad As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".rgj")
+        IO.File.WriteAllText(bad, "not a tables file")
+        ItemTests.Show(f, "PageManual")
+        Assert.Equal({"错误"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, bad)))
+        ' A material file on the labour page is refused the same way.
+        Dim material As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".rgj")
+        ItemTests.Show(f, "PageMaterial")
+        WithDialogs(Function() ItemTests.Click(f, "COMM_EXPORTFILE"), PickFile(main.m_SaveFileDialog, material))
+        ItemTests.Show(f, "PageManual")
+        Assert.Equal({"错误"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, material)))
+        ' The project's own file with no row ticked: the choice is cancelled without a message.
+        Dim own As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".rgj")
+        WithDialogs(Function() ItemTests.Click(f, "COMM_EXPORTFILE"), PickFile(main.m_SaveFileDialog, own))
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, own), Sub(d) Press(d, "确定")))
+        Assert.Equal(1, ItemTests.Count(dbName, "PriceManual"))
+        ' Another project: the list leaves this one out.
+        Dim listed As New List(Of Object)
+        WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTOTHER"),
+                    Sub(d)
+                        Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = CType(d.Controls.Find("ItemListGrid", True)(0), C1.Win.C1FlexGrid.C1FlexGrid)
+                        For i As Integer = grid.Rows.Fixed To grid.Rows.Count - 1
+                            listed.Add(grid.Rows(i).UserData)
+                        Next
+                        d.Close()
+                    End Sub)
+        Assert.NotEmpty(listed)
+        Assert.DoesNotContain(dbName, listed)
+        ItemTests.Close(f)
     End Sub
 End Class
