@@ -210,4 +210,54 @@ Public Class ItemFilesTests
         Assert.DoesNotContain(dbName, listed)
         ItemTests.Close(f)
     End Sub
+
+    ''' <summary>
+    ''' Fills an insert dialog's boxes by their names and saves once (连续添加 unticked).
+    ''' </summary>
+    Private Shared Function Save(ByVal ParamArray boxes() As String) As Action(Of Form)
+        Return Sub(d As Form)
+                   For i As Integer = 0 To boxes.Length - 1 Step 2
+                       d.Controls.Find(boxes(i), True)(0).Text = boxes(i + 1)
+                   Next
+                   d.Controls.OfType(Of CheckBox)().First(Function(c) c.Text = "连续添加").Checked = False
+                   Press(d, "保存")
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Picks the resource of the code in DetailDlg and presses OK.
+    ''' </summary>
+    Private Shared Function Pick(ByVal code As String) As Action(Of Form)
+        Return Sub(d As Form)
+                   Choose(d, "", code, 1)
+                   Press(d, "确定")
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Makes the row whose column (after the fixed ones) holds the text the current one.
+    ''' </summary>
+    Private Shared Sub Choose(ByVal owner As Control, ByVal gridName As String, ByVal text As String, Optional ByVal col As Integer = 0)
+        Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = If(gridName = "", owner.Controls.OfType(Of C1.Win.C1FlexGrid.C1FlexGrid)().First(), CType(owner.Controls.Find(gridName, True)(0), C1.Win.C1FlexGrid.C1FlexGrid))
+        Dim r As Integer = grid.FindRow(text, grid.Rows.Fixed, grid.Cols.Fixed + col, False, True, False)
+        Assert.True(r >= grid.Rows.Fixed, text)
+        grid.Row = r
+    End Sub
+
+    Private Shared Function Lines(ByVal f As FormItem, ByVal sql As String) As String()
+        Return SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, sql).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub SupplementaryRationIsAddedWithAResourceAndASemiPriceLine()
+        Dim f As FormItem = ItemTests.Open(SourceProject())
+        Dim page As Control = CType(ItemTests.Show(f, "PageAppend"), Control)
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_ADD"), Save("VEditBoxCode", "B002", "VEditBoxName", "浆砌石", "VComboBoxUnit", "100m3")))
+        Choose(page, "m_GridRation", "B002")
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_DETAIL_ADD"), Pick("R001")))
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(page, "COMM_ADDFROMSEMI"), Pick("Z001")))
+        Assert.Equal({"浆砌石|100m3"}, Lines(f, "SELECT Name, Unit FROM dbo.AppendRation WHERE AppendRationCode = 'B002'"))
+        Assert.Equal({"R001|工时|1", "Z001|m3|16"}, Lines(f, "SELECT DetailCode, Unit, GljType FROM dbo.AppendRationDetail WHERE AppendRationCode = 'B002' ORDER BY GljId"))
+        ItemTests.Close(f)
+    End Sub
 End Class

@@ -46,7 +46,7 @@ Public Class ItemTests
     ''' Clicks a command of the window as its menu link does, answering each input box with the next
     ''' of the answers and each message box with No; gives the message boxes' captions.
     ''' </summary>
-    Friend Shared Function Click(ByVal f As FormItem, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
+    Friend Shared Function Click(ByVal f As Control, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
         Dim cmd As C1Command = CType(f.GetType().GetProperty(command, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), C1Command)
         Dim onClick As MethodInfo = GetType(C1Command).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim queue As New Queue(Of String)(answers)

@@ -50,17 +50,20 @@ Public Class AppendRationDlg
             label.Text = captions(i)
             Me.Controls.Add(label)
         Next
+        Me.VEditBoxCode.Name = "VEditBoxCode"
         Me.VEditBoxCode.SetBounds(6, 15, 120, 21)
         Me.VEditBoxCode.MaxLength = 20
         Me.VEditBoxCode.TabIndex = 0
         Me.VEditBoxCode.XKey = "定额号"
         Me.VEditBoxCode.XPrifix = "B"c
         Me.VEditBoxCode.XRowIndex = AppendRation.ColAppendRationCode
+        Me.VEditBoxName.Name = "VEditBoxName"
         Me.VEditBoxName.SetBounds(6, 65, 260, 21)
         Me.VEditBoxName.MaxLength = 200
         Me.VEditBoxName.TabIndex = 1
         Me.VEditBoxName.XKey = "名称"
         Me.VEditBoxName.XRowIndex = AppendRation.ColName
+        Me.VComboBoxUnit.Name = "VComboBoxUnit"
         Me.VComboBoxUnit.SetBounds(6, 115, 120, 20)
         Me.VComboBoxUnit.MaxLength = 40
         Me.VComboBoxUnit.TabIndex = 2
