@@ -59,11 +59,16 @@ Public Class ItemFilesTests
     ''' the next of the answers.
     ''' </summary>
     Private Shared Function WithDialogs(ByVal click As Func(Of List(Of String)), ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
-        Dim seen As New List(Of Form)
+        Dim seen As New List(Of Form), shown As New List(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                        If f.Modal AndAlso f.Visible AndAlso f.GetType() IsNot GetType(Form) AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso Not seen.Contains(f) Then
+                                           ' Answered on the next tick, once its modal loop runs.
+                                           If Not shown.Contains(f) Then
+                                               shown.Add(f)
+                                               Continue For
+                                           End If
                                            seen.Add(f)
                                            If seen.Count <= answers.Length Then answers(seen.Count - 1)(f)
                                        End If
@@ -258,6 +263,51 @@ Public Class ItemFilesTests
         Assert.Empty(WithDialogs(Function() ItemTests.Click(page, "COMM_ADDFROMSEMI"), Pick("Z001")))
         Assert.Equal({"浆砌石|100m3"}, Lines(f, "SELECT Name, Unit FROM dbo.AppendRation WHERE AppendRationCode = 'B002'"))
         Assert.Equal({"R001|工时|1", "Z001|m3|16"}, Lines(f, "SELECT DetailCode, Unit, GljType FROM dbo.AppendRationDetail WHERE AppendRationCode = 'B002' ORDER BY GljId"))
+        ItemTests.Close(f)
+    End Sub
+
+    ''' <summary>
+    ''' Adds the project's supplementary ration of the code in RationDlg (its 补充定额 tab, which the
+    ''' licence does not filter) and presses OK.
+    ''' </summary>
+    Private Shared Function AddSupplementary(ByVal code As String) As Action(Of Form)
+        Return Sub(d As Form)
+                   Choose(d, "m_GridAdded", code)
+                   Dim grid As Control = d.Controls.Find("m_GridAdded", True)(0)
+                   GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {EventArgs.Empty})
+                   ' OK is enabled only on the next idle pass.
+                   d.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(d, New Object() {Nothing, Nothing})
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub SemiPriceGetsARationWithItsLinesWhichMoveAndItsUseIsFound()
+        Dim f As FormItem = ItemTests.Open(SourceProject())
+        ' RationDlg takes its 补充定额 column widths from the settings, kept once that page was shown.
+        ItemTests.Show(f, "PageAppend")
+        Dim page As Control = CType(ItemTests.Show(f, "PageSemiPrice"), Control)
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_ADD"), Save("VEditBoxGljCode", "R901", "VEditBoxName", "砂浆M10")))
+        Choose(page, "m_GridPrice", "R901")
+        ' 添加定额 as COMM_ADDRATION_Click does, up to the semi-price compute that follows it.
+        Dim helper As Func(Of String, GridDataHelper) = Function(name) CType(page.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(page), GridDataHelper)
+        Dim dlg As New RationDlg(helper("m_HelperRation"), helper("m_HelperDetail"), f, True, False, "")
+        Assert.Empty(WithDialogs(Function() MessageBoxes.CloseAll(Sub() Assert.Equal(DialogResult.OK, dlg.ShowDialog())), AddSupplementary("B001")))
+        CType(helper("m_HelperDetail").Data, ProjSemiRationDetail).UpdateOrder()
+        CType(page, IPageControls).XRefresh()
+        Assert.Equal({"B001|补充定额|m3|{补}"}, Lines(f, "SELECT RationCode, Name, Unit, Memo FROM dbo.ProjSemiRation WHERE PriceCode = 'R901'"))
+        ' The ration's line, then one more added after it and moved up: the two swap their order.
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_DETAIL_ADD"), Pick("R001")))
+        Assert.Equal({"C001|t|300.0000|0.5000", "R001|工时|12.5000|0.0000"}, Lines(f, "SELECT D.GljCode, D.Unit, D.Price, D.NewAmount FROM dbo.ProjSemiRationDetail D, dbo.ProjSemiRation R WHERE D.RationID = R.RationID AND R.PriceCode = 'R901' ORDER BY D.GljID"))
+        Choose(page, "m_GridDetail", "R001", 2)
+        ItemTests.Click(page, "COMM_UP")
+        Assert.Equal({"R001|2", "C001|3"}, Lines(f, "SELECT D.GljCode, D.SmallOrder FROM dbo.ProjSemiRationDetail D, dbo.ProjSemiRation R WHERE D.RationID = R.RationID AND R.PriceCode = 'R901' ORDER BY D.SmallOrder"))
+        ' Used by the unit price 1 (through its ration): 在清单或单价中查找 lists it.
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "INSERT dbo.ProjRationDetail (RationID, GljCode, Unit, NewAmount, Team, CalState) VALUES (1, 'R901', 'm3', 1, '', 1)")
+        Choose(page, "m_GridPrice", "R901")
+        ItemTests.Click(page, "COMM_FINDINPROJ")
+        Dim found As Form = Application.OpenForms.OfType(Of FindMateInProj)().Single()
+        Choose(found, "m_GridPrice", "1", 2)
+        found.Close()
         ItemTests.Close(f)
     End Sub
 End Class

@@ -59,7 +59,9 @@ Public Class FindMateInProj
         Me.m_GridList = New C1.Win.C1FlexGrid.C1FlexGrid
         Me.m_GridPrice = New C1.Win.C1FlexGrid.C1FlexGrid
         Me.SuspendLayout()
+        Me.m_GridList.Name = "m_GridList"
         Me.m_GridList.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.m_GridPrice.Name = "m_GridPrice"
         Me.m_GridPrice.Dock = System.Windows.Forms.DockStyle.Fill
         Me.PageList.Controls.Add(Me.m_GridList)
         Me.PagePrice.Controls.Add(Me.m_GridPrice)

@@ -463,6 +463,8 @@ Public Class RationDlg
     ''' view.
     ''' </summary>
     Private Sub LoadRation(ByVal must As Boolean)
+        ' As in LoadChapter: no library listed (none licensed) leaves the base tab empty.
+        If ComboBoxRation.SelectedItem Is Nothing Then Return
         Dim findNode As C1.Win.C1FlexGrid.Node
         Dim NowIdDo As Object = -1
         If m_GridChapter.Row >= m_GridChapter.Rows.Fixed AndAlso m_GridChapter.Row < m_GridChapter.Rows.Count Then
