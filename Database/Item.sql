@@ -1127,3 +1127,15 @@ UPDATE dbo.ProjSemiRationDetail SET CalState = 1 WHERE GljID IN (SELECT MIN(GljI
     WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND Team <> '' GROUP BY RationID, Team)
 UPDATE dbo.ProjSemiRationDetail SET SmallOrder = GljID WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND SmallOrder IS NULL
 GO
+-- Issue 10: import/export and the semi-finished, mix-ratio and supplementary pages
+-- The number a unit starts with ('100m3' gives 100); 1 when it starts with none.
+CREATE FUNCTION dbo.FUN_GetUnitPreNum (@Unit nvarchar(50)) RETURNS decimal(18,4) AS
+BEGIN
+    DECLARE @i int
+    SET @i = 1
+    WHILE @i <= LEN(ISNULL(@Unit, '')) AND CHARINDEX(SUBSTRING(@Unit, @i, 1), '0123456789.') > 0
+        SET @i = @i + 1
+    IF @i = 1 RETURN 1
+    RETURN CAST(LEFT(@Unit, @i - 1) AS decimal(18,4))
+END
+GO

@@ -39,7 +39,7 @@ Public Class ItemFilesTests
                 "INSERT dbo.ProjRation (RationCode, Name, Unit, UserName) VALUES ('10001', '挖土', '100m3', 'admin') " &
                 "INSERT dbo.ProjPriceAndRation (PriceID, RationID, ChangeFormula, Amount) VALUES (1, 1, '*0.01', 0.01) " &
                 "INSERT dbo.ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, OldAmount, ChangeFormula, NewAmount, GljSort) VALUES (1, 1, 'R001', '工时', 12.5, 10, '*1', 10, 1) " &
-                "INSERT dbo.ProjSemiPrice (PriceCode, Name, Unit) VALUES ('Z001', '砂浆', 'm3') " &
+                "INSERT dbo.ProjSemiPrice (PriceCode, Name, Unit, Price) VALUES ('Z001', '砂浆', 'm3', 50) " &
                 "INSERT dbo.ProjSemiRation (PriceCode, RationCode, Name, Unit, ChangeFormula, Amount) VALUES ('Z001', 'B001', '补充定额', 'm3', '*1', 1) " &
                 "INSERT dbo.ProjSemiRationDetail (RationID, SmallOrder, GljCode, Unit, Price, OldAmount, ChangeFormula, NewAmount, GljSort) VALUES (SCOPE_IDENTITY(), 1, 'C001', 't', 300, 0.5, '*1', 0.5, 2)")
         End Using
@@ -308,6 +308,61 @@ Public Class ItemFilesTests
         Dim found As Form = Application.OpenForms.OfType(Of FindMateInProj)().Single()
         Choose(found, "m_GridPrice", "1", 2)
         found.Close()
+        ' A remark {C001} on a semi price gives that material its price.
+        Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = CType(page.Controls.Find("m_GridPrice", True)(0), C1.Win.C1FlexGrid.C1FlexGrid)
+        Choose(page, "m_GridPrice", "Z001")
+        grid.StartEditing(grid.Row, grid.Cols.Fixed + 11)
+        grid.Editor.Text = "{C001}"
+        grid.FinishEditing()
+        Assert.Equal({"50.0000"}, Lines(f, "SELECT Price FROM dbo.PriceMaterial WHERE MaterialCode = 'C001'"))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub MixPricesComeFromTheLibraryOrAreAddedAndTheirUseIsFound()
+        Dim library As Integer = FoundationTests.NewLibrary()
+        SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text,
+            "INSERT dbo.GljAssort (RationSort, GljCode, Name, Unit, Price) VALUES (@RationSort, 'H101', '混凝土C25', 'm3', 260) " &
+            "INSERT dbo.GljAssortDetail (RationSort, AssortCode, DetailCode, Unit, Amount) VALUES (@RationSort, 'H101', 'C001', 't', 0.35)", New SqlParameter("@RationSort", library))
+        Dim dbName As String = SourceProject()
+        SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, String.Format("UPDATE [{0}].dbo.ItemSetup SET RationSort = {1}", dbName, library))
+        Dim f As FormItem = ItemTests.Open(dbName)
+        Dim page As Control = CType(ItemTests.Show(f, "PageAssort"), Control)
+        ' 从定额选择 as COMM_SEL_RATION_Click does, up to the mix-price compute that follows it.
+        Dim dlg As New AssortListDlg(f.TheItem.TheProperty.RationSort)
+        Assert.Empty(WithDialogs(Function() MessageBoxes.CloseAll(Sub() Assert.Equal(DialogResult.OK, dlg.ShowDialog())),
+                                 Sub(d)
+                                     Choose(d, "", "H101", 1)
+                                     Dim list As C1.Win.C1FlexGrid.C1FlexGrid = d.Controls.OfType(Of C1.Win.C1FlexGrid.C1FlexGrid)().First()
+                                     list(list.Row, list.Cols.Fixed) = True
+                                     Press(d, "确定")
+                                 End Sub))
+        Assert.Equal(1, New PriceAssort(f.TheItem.Connection).ImportsRation(dlg.SelectedCodes, f.TheItem.TheProperty.RationSort))
+        Assert.Equal({"混凝土C25|m3|260.0000"}, Lines(f, "SELECT Name, Unit, Price FROM dbo.PriceAssort WHERE AssortCode = 'H101'"))
+        Assert.Equal({"C001|t|0.3500"}, Lines(f, "SELECT DetailCode, Unit, NewAmount FROM dbo.PriceAssortDetail WHERE AssortCode = 'H101'"))
+        ' Taken again, the mix already there is skipped.
+        Assert.Equal(0, New PriceAssort(f.TheItem.Connection).ImportsRation(dlg.SelectedCodes, f.TheItem.TheProperty.RationSort))
+        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_ADD"), Save("VEditBoxGljCode", "H102", "VEditBoxName", "砂浆M7.5")))
+        Assert.Equal({"砂浆M7.5"}, Lines(f, "SELECT Name FROM dbo.PriceAssort WHERE AssortCode = 'H102'"))
+        ' Used by the unit price 1 (through its ration): 在清单或单价中查找 lists it.
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "INSERT dbo.ProjRationDetail (RationID, GljCode, Unit, NewAmount, Team, CalState) VALUES (1, 'H001', 'm3', 1, '', 1)")
+        Choose(page, "m_GridAssort", "H001")
+        ItemTests.Click(page, "COMM_FINDINPROJ")
+        Dim found As Form = Application.OpenForms.OfType(Of FindMateInProj)().Single()
+        Choose(found, "m_GridPrice", "1", 2)
+        found.Close()
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub MaintenancePageOpensAndStaysLockedForAWrongPassword()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As Control = CType(ItemTests.Show(f, "PageTalrelia"), Control)
+        Dim panel As Control = page.Controls.Find("Panel1", True)(0)
+        Assert.False(panel.Enabled)
+        page.Controls.Find("TextBoxPW", True)(0).Text = "admin"
+        CType(page.Controls.Find("ButtonConfig", True)(0), Button).PerformClick()
+        Assert.False(panel.Enabled)
         ItemTests.Close(f)
     End Sub
 End Class
