@@ -283,8 +283,6 @@ Public Class ItemFilesTests
     <Fact>
     Public Sub SemiPriceGetsARationWithItsLinesWhichMoveAndItsUseIsFound()
         Dim f As FormItem = ItemTests.Open(SourceProject())
-        ' RationDlg takes its 补充定额 column widths from the settings, kept once that page was shown.
-        ItemTests.Show(f, "PageAppend")
         Dim page As Control = CType(ItemTests.Show(f, "PageSemiPrice"), Control)
         Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_ADD"), Save("VEditBoxGljCode", "R901", "VEditBoxName", "砂浆M10")))
         Choose(page, "m_GridPrice", "R901")

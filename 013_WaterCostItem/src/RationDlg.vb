@@ -544,8 +544,8 @@ Public Class RationDlg
         For i As Integer = 1 To m_GridAdded.Cols.Count - 1
             m_GridAdded.Cols(i).Caption = AppendCaptions(i)
             ' Stored widths are scaled to 60 percent with integer division. For example, 205
-            ' becomes 123.
-            m_GridAdded.Cols(i).Width = AppendWidths(i) * 60 \ 100
+            ' becomes 123. None are stored before the 补充定额 page was first shown.
+            If AppendWidths IsNot Nothing Then m_GridAdded.Cols(i).Width = AppendWidths(i) * 60 \ 100
         Next
     End Sub
     Private Sub InsertAppend()
