@@ -213,6 +213,10 @@ Public Class ItemFilesTests
                     End Sub)
         Assert.NotEmpty(listed)
         Assert.DoesNotContain(dbName, listed)
+        ' One on another ration library is refused (labour is no material or fee page).
+        Dim other As String = NewRegistered()
+        SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, String.Format("UPDATE [{0}].dbo.ItemSetup SET RationSort = 99", other))
+        Assert.Equal({"警告"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTOTHER"), PickProject(other)))
         ItemTests.Close(f)
     End Sub
 
