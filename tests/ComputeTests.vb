@@ -80,8 +80,6 @@ Public Class ComputeTests
         Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
         Dim sortId As Integer = NewProject(f.TheItem)
         Dim priceId As Integer = NewPrice(f.TheItem, sortId)
-        ' Widths as the start gives them (theApp.Intial).
-        If Setting.WidthGroup("ITEM_PRICE_FEE") Is Nothing Then Setting.WidthGroup("ITEM_PRICE_FEE") = New Integer() {16, 0, 60, 150, 50, 70, 70, 80, 40, 0, 0, 0, 0, 0, 0, 0}
         ' As the one-price compute (PPriceCtr.9.vb:60) and the analysis command build it.
         Dim dlg As New PriceFeeDlg(priceId, "土方开挖", sortId, f)
         Assert.Equal(110D, dlg.ResultPrice)

@@ -11,7 +11,7 @@ Public Class ItemTests
     ''' the project as an MDI child of the main window.
     ''' </summary>
     Friend Shared Function Open(ByVal dbName As String) As FormItem
-        Setting.Read("WidthGroupItem")
+        theApp.ReadWidths()
         If ConfigManager.Read("LoginConfig") Is Nothing Then ConfigManager.Write("LoginConfig", New LoginConfig(), True)
         Dim main As New FormMain(False)
         main.Show()
@@ -68,7 +68,7 @@ Public Class ItemTests
         End Try
     End Function
 
-    Private Shared Function Count(ByVal dbName As String, ByVal table As String) As Integer
+    Friend Shared Function Count(ByVal dbName As String, ByVal table As String) As Integer
         Return Convert.ToInt32(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT COUNT(*) FROM [{0}].dbo.{1}", dbName, table)))
     End Function
 

@@ -463,6 +463,8 @@ Public Class RationDlg
     ''' view.
     ''' </summary>
     Private Sub LoadRation(ByVal must As Boolean)
+        ' As in LoadChapter: no library listed (none licensed) leaves the base tab empty.
+        If ComboBoxRation.SelectedItem Is Nothing Then Return
         Dim findNode As C1.Win.C1FlexGrid.Node
         Dim NowIdDo As Object = -1
         If m_GridChapter.Row >= m_GridChapter.Rows.Fixed AndAlso m_GridChapter.Row < m_GridChapter.Rows.Count Then
@@ -475,7 +477,7 @@ Public Class RationDlg
             NowIdDo = n.Key
             LabelChapter.Text = m_GridChapter(m_GridChapter.Row, 2).ToString & Environment.NewLine & m_GridChapter(m_GridChapter.Row, 3).ToString
         End If
-        If ComboBoxRation.SelectedItem IsNot Nothing AndAlso (must OrElse Not NowIdDo.Equals(_NowTreeId)) Then
+        If must OrElse Not NowIdDo.Equals(_NowTreeId) Then
             m_GridBase.Redraw = False
             _NowTreeId = NowIdDo
             Dim dtSource As DataTable = FoundationRation.GetRationList(CType(ComboBoxRation.SelectedItem, CRationSort).ID, _NowTreeId)
@@ -483,7 +485,6 @@ Public Class RationDlg
             ' The captions and widths are read once and then kept. Resizing a column updates
             ' Widths, so a reload keeps the user's widths.
             If Widths Is Nothing Then
-                If Win.Setting.WidthGroup("BASE_RATION_CAPTION") Is Nothing Then Win.Setting.WidthGroup("BASE_RATION_CAPTION") = New Integer() {16, 0, 75, 240, 50, 60, 60, 0}
                 Widths = CType(Win.Setting.WidthGroup("BASE_RATION_CAPTION"), Integer())
                 Captions = Resource.Items("BASE_RATION_CAPTION", "|"c)
             End If
@@ -536,7 +537,6 @@ Public Class RationDlg
         Dim dt As DataTable = AppendRation.GetTable(_Parent.TheItem.Connection)
         m_GridAdded.DataSource = dt.DefaultView
         If AppendWidths Is Nothing Then
-            If Win.Setting.WidthGroup("ITEM_APPENDRATION") Is Nothing Then Win.Setting.WidthGroup("ITEM_APPENDRATION") = New Integer() {16, 120, 400, 0, 100}
             AppendWidths = CType(Win.Setting.WidthGroup("ITEM_APPENDRATION"), Integer())
             AppendCaptions = "|定额号|名称|Spell|单位".Split("|")
         End If

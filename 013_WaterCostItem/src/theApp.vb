@@ -72,11 +72,25 @@ Public Class theApp
     ''' default widths (DataHelper).
     ''' </summary>
     Private Shared Sub Intial()
-        Setting.Read("WidthGroupItem")
-        ' The price analysis reads its widths itself (one per column of its grid, the hidden ones 0).
-        If Setting.WidthGroup("ITEM_PRICE_FEE") Is Nothing Then Setting.WidthGroup("ITEM_PRICE_FEE") = New Integer() {16, 0, 60, 150, 50, 70, 70, 80, 40, 0, 0, 0, 0, 0, 0, 0}
+        ReadWidths()
         AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf OnException)
         AddHandler Application.ApplicationExit, AddressOf ExitAppHandler
+    End Sub
+
+    ''' <summary>
+    ''' The width group, with defaults for the dialogs that read their widths themselves.
+    ''' </summary>
+    Public Shared Sub ReadWidths()
+        Setting.Read("WidthGroupItem")
+        ' One width per column of their grid, the hidden ones 0.
+        Dim defaults As New Hashtable()
+        defaults("ITEM_PRICE_FEE") = New Integer() {16, 0, 60, 150, 50, 70, 70, 80, 40, 0, 0, 0, 0, 0, 0, 0}
+        defaults("ITEM_RATION_FEE") = New Integer() {16, 70, 180, 50, 70, 70, 80, 0, 0, 0, 0, 0}
+        defaults("BASE_RATION_CAPTION") = New Integer() {16, 0, 75, 240, 50, 60, 60, 0}
+        defaults("ITEM_APPENDRATION") = New Integer() {16, 120, 400, 0, 100}
+        For Each key As String In defaults.Keys
+            If Setting.WidthGroup(key) Is Nothing Then Setting.WidthGroup(key) = defaults(key)
+        Next
     End Sub
 
     Private Shared Sub OnException(ByVal sender As Object, ByVal e As ThreadExceptionEventArgs)
