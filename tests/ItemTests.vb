@@ -11,7 +11,7 @@ Public Class ItemTests
     ''' the project as an MDI child of the main window.
     ''' </summary>
     Friend Shared Function Open(ByVal dbName As String) As FormItem
-        theApp.ReadWidths()
+        WaterCost.Item.theApp.ReadWidths()
         If ConfigManager.Read("LoginConfig") Is Nothing Then ConfigManager.Write("LoginConfig", New LoginConfig(), True)
         Dim main As New FormMain(False)
         main.Show()
