@@ -10,7 +10,7 @@ Public Class ItemTests
     ''' What FormMain.OpenItem does (after theApp's Setting.Read and login, which stores the LoginConfig):
     ''' the project as an MDI child of the main window.
     ''' </summary>
-    Private Shared Function Open(ByVal dbName As String) As FormItem
+    Friend Shared Function Open(ByVal dbName As String) As FormItem
         Setting.Read("WidthGroupItem")
         If ConfigManager.Read("LoginConfig") Is Nothing Then ConfigManager.Write("LoginConfig", New LoginConfig(), True)
         Dim main As New FormMain(False)
@@ -24,7 +24,7 @@ Public Class ItemTests
     ''' <summary>
     ''' Closes the main window; each project offers its backup first, answered No.
     ''' </summary>
-    Private Shared Sub Close(ByVal f As FormItem)
+    Friend Shared Sub Close(ByVal f As FormItem)
         Assert.Equal({"项目管理"}, MessageBoxes.CloseAll(Sub() f.MdiParent.Close(), DialogResult.No))
     End Sub
 
@@ -32,7 +32,7 @@ Public Class ItemTests
         Return CType(f.Controls.Find("TabControlItem", True)(0), TabControl)
     End Function
 
-    Private Shared Function Show(ByVal f As FormItem, ByVal name As String) As IPageControls
+    Friend Shared Function Show(ByVal f As FormItem, ByVal name As String) As IPageControls
         Dim tab As TabPage = Tabs(f).TabPages.Cast(Of TabPage)().Single(Function(p) p.Name = name)
         Tabs(f).SelectedTab = tab
         Return Page(tab)
@@ -43,11 +43,15 @@ Public Class ItemTests
     End Function
 
     ''' <summary>
-    ''' Clicks a command of the window as its menu link does, answering each input box with the next
-    ''' of the answers and each message box with No; gives the message boxes' captions.
+    ''' Clicks a command of the window (or of a page) as its menu link does, answering each input box
+    ''' with the next of the answers and each message box with No; gives the message boxes' captions.
     ''' </summary>
-    Private Shared Function Click(ByVal f As FormItem, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
-        Dim cmd As C1Command = CType(f.GetType().GetProperty(command, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), C1Command)
+    Friend Shared Function Click(ByVal owner As Object, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
+        Return ClickAnswering(DialogResult.No, owner, command, answers)
+    End Function
+
+    Friend Shared Function ClickAnswering(ByVal answer As DialogResult, ByVal owner As Object, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
+        Dim cmd As C1Command = CType(owner.GetType().GetProperty(command, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner), C1Command)
         Dim onClick As MethodInfo = GetType(C1Command).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim queue As New Queue(Of String)(answers)
         Dim timer As New Timer With {.Interval = 50}
@@ -62,13 +66,13 @@ Public Class ItemTests
                                End Sub
         timer.Start()
         Try
-            Return MessageBoxes.CloseAll(Sub() onClick.Invoke(cmd, New Object() {Nothing}), DialogResult.No)
+            Return MessageBoxes.CloseAll(Sub() onClick.Invoke(cmd, New Object() {Nothing}), answer)
         Finally
             timer.Dispose()
         End Try
     End Function
 
-    Private Shared Function Count(ByVal dbName As String, ByVal table As String) As Integer
+    Friend Shared Function Count(ByVal dbName As String, ByVal table As String) As Integer
         Return Convert.ToInt32(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT COUNT(*) FROM [{0}].dbo.{1}", dbName, table)))
     End Function
 
