@@ -96,4 +96,136 @@ Public Class ItemPagesTests
         Assert.Equal(1, ItemTests.Count(f.TheItem.DBName, "ItemFetchFeeSort"))
         ItemTests.Close(f)
     End Sub
+    ''' <summary>
+    ''' A fee category of the project added on the page, with items given as name/calculation-base
+    ''' pairs (rate 8%) added through the page's table class; the page shows them after F5.
+    ''' </summary>
+    Private Shared Function FeeCategory(ByVal f As FormItem, ByVal name As String, ByVal ParamArray items() As String) As Integer
+        ItemTests.Click(f, "COMM_ADD", name)
+        Dim id As Integer = CInt(Scalar(f, "SELECT FeeSortID FROM dbo.ItemFetchFeeSort WHERE FeeSort = @N", New SqlParameter("@N", name)))
+        Dim fees As New ItemFetchFee(f.TheItem.Connection, id)
+        For i As Integer = 0 To items.Length - 1 Step 2
+            FoundationTests.Add(fees, ItemFetchFee.ColTreeCode, (i \ 2 + 1).ToString("0000"), ItemFetchFee.ColName, items(i), ItemFetchFee.ColUnit, "%",
+                                ItemFetchFee.ColCalBase, items(i + 1), ItemFetchFee.ColFee, 8D)
+        Next
+        ItemTests.Click(f, "COMM_VIEW_REFRESH")
+        Return id
+    End Function
+
+    <Fact>
+    Public Sub FeeTemplateOfAnEngineeringTypeLoadsThatTypeAndItsPartner()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PFeeCtr = CType(ItemTests.Show(f, "PagePriceFee"), PFeeCtr)
+        Dim rationSort As Integer = f.TheItem.TheProperty.RationSort
+        Dim egType As Integer = New Random().Next(1000, 1000000)
+        SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, "INSERT dbo.FetchFeeEgTypeDic VALUES (@R, @E, @S, '枢纽工程')",
+                                  New SqlParameter("@R", rationSort), New SqlParameter("@E", egType), New SqlParameter("@S", egType + 1))
+        For Each t As Integer In {egType, egType + 1, egType + 2}
+            Dim sort As DataRow = FoundationTests.Add(New FetchFeeSort(rationSort), FetchFeeSort.ColFeeSort, "类别" & t, FetchFeeSort.ColFeeSortType, 1)
+            SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, "UPDATE dbo.FetchFeeSort SET EgType = @E WHERE FeeSortID = @ID",
+                                      New SqlParameter("@E", t), New SqlParameter("@ID", sort(FetchFeeSort.ColFeeSortID)))
+        Next
+        Using WhenShown(Of FeeSortEtypeAdd)(Sub(d)
+                                                 Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_GridSort")
+                                                 grid(grid.FindRow(egType.ToString(), grid.Rows.Fixed, 2, False, True, False), 1) = True
+                                                 Member(Of Button)(d, "btnOK").PerformClick()
+                                             End Sub)
+            Assert.Single(ItemTests.ClickAnswering(DialogResult.Yes, page, "COMM_ADDOTHER_E"))
+        End Using
+        Dim names As DataTable = SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, "SELECT FeeSort FROM dbo.ItemFetchFeeSort ORDER BY FeeSort").Tables(0)
+        Assert.Equal({"类别" & egType, "类别" & (egType + 1)}, names.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray())
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub FeeCheckFindsANameNoItemDefinesAndPassesOnceItIsDefined()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PFeeCtr = CType(ItemTests.Show(f, "PagePriceFee"), PFeeCtr)
+        FeeCategory(f, "土方工程", "直接费", "{人工费}+{材料费}", "间接费", "直接费+利润")
+        Assert.Empty(ItemTests.Click(page, "COMM_CHECKFEE"))
+        Dim check As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridCheck")
+        Assert.Equal(2, check.Rows.Count)
+        Assert.Equal("土方工程", check(1, 1))
+        Assert.Equal("取费基础【直接费+利润】中用到的【利润】没有定义", check(1, 2))
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemFetchFee SET CalBase = '直接费*0.1' WHERE Name = '间接费'")
+        Assert.Single(ItemTests.Click(page, "COMM_CHECKFEE"))
+        Assert.False(Member(Of Panel)(page, "PanelCheck").Visible)
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub UnitPriceFormulaTakesTheCategorysItemsAndRefusesAnUnknownName()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PFeeCtr = CType(ItemTests.Show(f, "PagePriceFee"), PFeeCtr)
+        Dim id As Integer = FeeCategory(f, "土方工程", "直接费", "{人工费}", "合计", "直接费*1.1")
+        Dim calc As Button = Member(Of Button)(page, "ButtonCal")
+        ' An unknown name is refused with a message and the dialog stays; Cancel keeps the formula.
+        Dim refused As New List(Of String)
+        Using WhenShown(Of FormulaEditDlg)(Sub(d)
+                                                Member(Of TextBox)(d, "m_TextBoxFormula").Text = "合计+税金"
+                                                refused = MessageBoxes.CloseAll(Sub() Member(Of Button)(d, "ButtonOk").PerformClick(), DialogResult.OK)
+                                                d.DialogResult = DialogResult.Cancel
+                                            End Sub)
+            calc.PerformClick()
+        End Using
+        Assert.Single(refused)
+        Assert.Equal("", Convert.ToString(Scalar(f, "SELECT CalFormula FROM dbo.ItemFetchFeeSort WHERE FeeSortID = " & id)))
+        Using WhenShown(Of FormulaEditDlg)(Sub(d)
+                                                Member(Of TextBox)(d, "m_TextBoxFormula").Text = "合计"
+                                                Member(Of Button)(d, "ButtonOk").PerformClick()
+                                            End Sub)
+            calc.PerformClick()
+        End Using
+        Assert.Equal("合计", Scalar(f, "SELECT CalFormula FROM dbo.ItemFetchFeeSort WHERE FeeSortID = " & id))
+        Assert.Equal("合计", Member(Of TextBox)(page, "TextBoxCal").Text)
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub BuildingTypeAndSyncGiveTheSelectedCategorysRatesToTheOthersOfItsType()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PFeeCtr = CType(ItemTests.Show(f, "PagePriceFee"), PFeeCtr)
+        Dim first As Integer = FeeCategory(f, "土方工程", "间接费", "{人工费}")
+        Dim second As Integer = FeeCategory(f, "石方工程", "间接费", "{人工费}")
+        Dim sorts As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridSort")
+        ' Both categories become building works (1), the first installation works (2) and back.
+        sorts.Select(sorts.Rows.Fixed, 1, sorts.Rows.Count - 1, 1)
+        ItemTests.Click(page, "COMM_ALLFOUND")
+        Assert.Equal(2, CInt(Scalar(f, "SELECT COUNT(*) FROM dbo.ItemFetchFeeSort WHERE FetchFeeSortType = 1")))
+        sorts.Select(sorts.Rows.Fixed, 1, sorts.Rows.Fixed, 1)
+        ItemTests.Click(page, "COMM_ALLFIX")
+        Assert.Equal(2, CInt(Scalar(f, "SELECT FetchFeeSortType FROM dbo.ItemFetchFeeSort WHERE FeeSortID = " & first)))
+        ItemTests.Click(page, "COMM_ALLFOUND")
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemFetchFee SET Fee = 12 WHERE FeeSortID = " & first)
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemFetchFeeSort SET CalFormula = '间接费' WHERE FeeSortID = " & first)
+        ' The page sets BtnMatch when the message loop goes idle, as it does while a box is shown.
+        MessageBoxes.CloseAll(Sub() MessageBox.Show(""))
+        Dim match As Button = Member(Of Button)(page, "BtnMatch")
+        Assert.True(match.Enabled)
+        Assert.Single(MessageBoxes.CloseAll(Sub() match.PerformClick(), DialogResult.Yes))
+        Assert.Equal(12D, CDec(Scalar(f, "SELECT Fee FROM dbo.ItemFetchFee WHERE FeeSortID = " & second)))
+        Assert.Equal("间接费", Scalar(f, "SELECT CalFormula FROM dbo.ItemFetchFeeSort WHERE FeeSortID = " & second))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub SpecialItemsShowEachCategorysRatesAndSaveAnEditedOne()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PFeeCtr = CType(ItemTests.Show(f, "PagePriceFee"), PFeeCtr)
+        Dim id As Integer = FeeCategory(f, "土方工程", "直接费", "{人工费}", "利润", "直接费")
+        Using WhenShown(Of FetchFeeShowSpecial)(Sub(d)
+                                                     Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_Grid")
+                                                     Dim r As Integer = grid.FindRow(id.ToString(), grid.Rows.Fixed, 1, False, True, False)
+                                                     Dim c As Integer = grid.Cols("利润").Index
+                                                     Assert.Equal(8D, CDec(grid(r, c)))
+                                                     grid(r, c) = 7D
+                                                     Assert.Single(MessageBoxes.CloseAll(Sub() Member(Of Button)(d, "BtnSave").PerformClick()))
+                                                     d.Close()
+                                                 End Sub)
+            Member(Of Button)(page, "BtnSetAll").PerformClick()
+        End Using
+        Assert.Equal(7D, CDec(Scalar(f, "SELECT Fee FROM dbo.ItemFetchFee WHERE Name = '利润'")))
+        Assert.Equal(8D, CDec(Scalar(f, "SELECT Fee FROM dbo.ItemFetchFee WHERE Name = '直接费'")))
+        ItemTests.Close(f)
+    End Sub
 End Class
