@@ -31,6 +31,10 @@ Public Class ItemPagesTests
         Return timer
     End Function
 
+    Private Shared Function Codes(ByVal f As FormItem, ByVal sql As String) As String()
+        Return SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, sql).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray()
+    End Function
+
     Private Shared Function Scalar(ByVal f As FormItem, ByVal sql As String, ByVal ParamArray ps() As SqlParameter) As Object
         Return SqlHelper.ExecuteScalar(f.TheItem.Connection, CommandType.Text, sql, ps)
     End Function
@@ -132,8 +136,7 @@ Public Class ItemPagesTests
                                              End Sub)
             Assert.Single(ItemTests.ClickAnswering(DialogResult.Yes, page, "COMM_ADDOTHER_E"))
         End Using
-        Dim names As DataTable = SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, "SELECT FeeSort FROM dbo.ItemFetchFeeSort ORDER BY FeeSort").Tables(0)
-        Assert.Equal({"类别" & egType, "类别" & (egType + 1)}, names.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray())
+        Assert.Equal({"类别" & egType, "类别" & (egType + 1)}, Codes(f, "SELECT FeeSort FROM dbo.ItemFetchFeeSort ORDER BY FeeSort"))
         ItemTests.Close(f)
     End Sub
 
@@ -198,8 +201,8 @@ Public Class ItemPagesTests
         ItemTests.Click(page, "COMM_ALLFOUND")
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemFetchFee SET Fee = 12 WHERE FeeSortID = " & first)
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemFetchFeeSort SET CalFormula = '间接费' WHERE FeeSortID = " & first)
-        ' The page sets BtnMatch when the message loop goes idle, as it does while a box is shown.
-        MessageBoxes.CloseAll(Sub() MessageBox.Show(""))
+        ' The page sets BtnMatch when the message loop goes idle.
+        Idle()
         Dim match As Button = Member(Of Button)(page, "BtnMatch")
         Assert.True(match.Enabled)
         Assert.Single(MessageBoxes.CloseAll(Sub() match.PerformClick(), DialogResult.Yes))
@@ -226,6 +229,45 @@ Public Class ItemPagesTests
         End Using
         Assert.Equal(7D, CDec(Scalar(f, "SELECT Fee FROM dbo.ItemFetchFee WHERE Name = '利润'")))
         Assert.Equal(8D, CDec(Scalar(f, "SELECT Fee FROM dbo.ItemFetchFee WHERE Name = '直接费'")))
+        ItemTests.Close(f)
+    End Sub
+    ''' <summary>
+    ''' Lets the message loop go idle once, as it does between a user's clicks: the window and its
+    ''' pages set their commands' states then.
+    ''' </summary>
+    Private Shared Sub Idle()
+        MessageBoxes.CloseAll(Sub() MessageBox.Show(""))
+    End Sub
+
+    <Fact>
+    Public Sub DayworkRowsAreAddedFromTheResourceListMovedAndPricedByACoefficient()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        For Each code As String In {"A001", "A002"}
+            FoundationTests.Add(New PriceManual(f.TheItem.Connection), PriceManual.ColManualCode, code, PriceManual.ColName, "工" & code, PriceManual.ColPrice, 10D)
+        Next
+        Dim page As PTimeManul = CType(ItemTests.Show(f, "PageTimeManul"), PTimeManul)
+        Dim list As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridGlj")
+        list.Select(list.Rows.Fixed, 1, list.Rows.Fixed + 1, 1)
+        Idle()
+        Member(Of Button)(page, "ButtonAdd").PerformClick()
+        Dim order As String = "SELECT Code FROM dbo.PriceTime ORDER BY SmallOrderID, GljID"
+        Assert.Equal({"A001", "A002"}, Codes(f, order))
+        Assert.Equal(10D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceTime WHERE Code = 'A001'")))
+
+        ' The second row moves up.
+        Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridTimeManual")
+        grid.Select(grid.Rows.Fixed + 1, 3, grid.Rows.Fixed + 1, 3)
+        Idle()
+        ItemTests.Click(page, "COMM_UP")
+        Assert.Equal({"A002", "A001"}, Codes(f, order))
+
+        ' A coefficient prices the selected row only.
+        grid.Select(grid.Rows.Fixed, 3, grid.Rows.Fixed, 3)
+        Idle()
+        ItemTests.Click(page, "COMM_SETNUM", "1.2")
+        Assert.Equal(12D, CDec(Scalar(f, "SELECT TimePrice FROM dbo.PriceTime WHERE Code = 'A002'")))
+        Assert.Equal(1.2D, CDec(Scalar(f, "SELECT AdjustNum FROM dbo.PriceTime WHERE Code = 'A002'")))
+        Assert.Equal(0D, CDec(Scalar(f, "SELECT TimePrice FROM dbo.PriceTime WHERE Code = 'A001'")))
         ItemTests.Close(f)
     End Sub
 End Class
