@@ -270,4 +270,62 @@ Public Class ItemPagesTests
         Assert.Equal(0D, CDec(Scalar(f, "SELECT TimePrice FROM dbo.PriceTime WHERE Code = 'A001'")))
         ItemTests.Close(f)
     End Sub
+    ''' <summary>
+    ''' A bill row of amount 4 priced by a unit price whose one ration uses 2.5 of material C001 per
+    ''' unit, as the bill page leaves them; C002 is another material of the project.
+    ''' </summary>
+    Private Shared Sub BillUsingCement(ByVal dbName As String)
+        Using item As New ItemModule(dbName, CanDoEnum.AllEnum)
+            SqlHelper.ExecuteNonQuery(item.Connection, CommandType.Text,
+                "INSERT dbo.PriceMaterial (MaterialCode, Name, Unit, Price) VALUES ('C001', '水泥', 't', 300) " &
+                "INSERT dbo.PriceMaterial (MaterialCode, Name, Unit, Price) VALUES ('C002', '砂', 'm3', 50) " &
+                "INSERT dbo.ProjTableSort (SortName) VALUES ('清单') " &
+                "INSERT dbo.ProjPrice (PriceCode, Name, Unit) VALUES ('1', '混凝土浇筑', 'm3') " &
+                "INSERT dbo.ProjRation (RationCode, Name, Unit) VALUES ('40001', '混凝土', 'm3') " &
+                "INSERT dbo.ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1) " &
+                "INSERT dbo.ProjRationDetail (RationID, GljCode, Unit, NewAmount, GljSort, Team, CalState) VALUES (1, 'C001', 't', 2.5, 2, '', 1) " &
+                "INSERT dbo.ProjTable (SortID, TreeCode, Code, Name, Unit, Amount, PriceID) VALUES (1, '0001', '1', '浇筑', 'm3', 4, 1)")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResourceSummaryListsTheMaterialsARationUsesAndAReplacedCodeGoesIntoEveryTable()
+        Dim dbName As String = ModuleTests.NewProject()
+        BillUsingCement(dbName)
+        Dim f As FormItem = ItemTests.Open(dbName)
+        Dim page As PGljSum = CType(ItemTests.Show(f, "PageGljSum"), PGljSum)
+        Dim kinds As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridSumType")
+        kinds.Select(kinds.Rows.Fixed, 1, kinds.Rows.Fixed, 1)
+        ItemTests.Click(page, "COMM_CREAT")
+        Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_Grid")
+        Assert.Equal(2, grid.Rows.Count)
+        Assert.Equal("C001", grid(1, 1))
+        Assert.Equal(10D, CDec(grid(1, 6)))
+
+        ' Where C001 is used: the bill row and the unit price.
+        grid.Select(1, 1, 1, 1)
+        ItemTests.Click(page, "COMM_FIND")
+        Dim found As FindMateInProj = Application.OpenForms.OfType(Of FindMateInProj)().Single()
+        Assert.Equal("浇筑", Member(Of C1FlexGrid)(found, "m_GridList")(1, 4))
+        Assert.Equal("混凝土浇筑", Member(Of C1FlexGrid)(found, "m_GridPrice")(1, 4))
+        found.Close()
+
+        ' C001 replaced by C002: not when the confirmation is cancelled, then everywhere.
+        Dim pickSand As Action(Of DetailDlg) = Sub(d)
+                                                   Dim list As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_Grid")
+                                                   list.Row = list.FindRow("C002", list.Rows.Fixed, list.Cols.Fixed + 1, False, True, False)
+                                                   Member(Of Button)(d, "ButtonOk").PerformClick()
+                                               End Sub
+        Using WhenShown(pickSand)
+            Assert.Single(ItemTests.ClickAnswering(DialogResult.Cancel, page, "COMM_REPLACE"))
+        End Using
+        Assert.Equal("C001", Scalar(f, "SELECT GljCode FROM dbo.ProjRationDetail"))
+        Using WhenShown(pickSand)
+            Assert.Single(ItemTests.ClickAnswering(DialogResult.OK, page, "COMM_REPLACE"))
+        End Using
+        Assert.Equal("C002", Scalar(f, "SELECT GljCode FROM dbo.ProjRationDetail"))
+        ItemTests.Click(page, "COMM_CREAT")
+        Assert.Equal("C002", grid(1, 1))
+        ItemTests.Close(f)
+    End Sub
 End Class
