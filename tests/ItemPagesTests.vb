@@ -328,4 +328,112 @@ Public Class ItemPagesTests
         Assert.Equal("C002", grid(1, 1))
         ItemTests.Close(f)
     End Sub
+    ''' <summary>
+    ''' Types text into a cell of a grid and leaves it, as the user does.
+    ''' </summary>
+    Private Shared Sub Edit(ByVal grid As C1FlexGrid, ByVal row As Integer, ByVal col As Integer, ByVal text As String)
+        Assert.True(grid.StartEditing(row, col))
+        grid.Editor.Text = text
+        grid.FinishEditing()
+    End Sub
+
+    <Fact>
+    Public Sub PropertiesEditedOnTheirPageAreSavedWhenThePageIsLeft()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PPropertyCtr = CType(ItemTests.Show(f, "PageProperty"), PPropertyCtr)
+        ' Label and box per field: the name (read-only), ..., 建设单位 third, 清单合价小数位数 eighth.
+        Dim boxes As Control.ControlCollection = Member(Of TableLayoutPanel)(page, "PanelFields").Controls
+        Assert.True(CType(boxes(1), TextBox).ReadOnly)
+        boxes(5).Text = "某水利局"
+        boxes(15).Text = "3"
+        ItemTests.Show(f, "PageManual")
+        Assert.Equal("某水利局", Scalar(f, "SELECT ConstructUnit FROM dbo.ItemSetup"))
+        Assert.Equal(3, f.TheItem.TheProperty.TableDig)
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialAddedInItsDialogTakesItsNewUnitAndItsPriceEditedOnThePageIsSaved()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PMaterialCtr = CType(ItemTests.Show(f, "PageMaterial"), PMaterialCtr)
+        Dim fill As Action(Of PriceMaterialDlg) = Sub(d)
+                                                      Member(Of CheckBox)(d, "CheckBoxAdd").Checked = False
+                                                      ' An empty list proposes no code.
+                                                      Member(Of Control)(d, "VEditBoxGljCode").Text = "C0001"
+                                                      Member(Of Control)(d, "VEditBoxName").Text = "水泥"
+                                                      Member(Of Control)(d, "VComboBoxUnit").Text = "袋"
+                                                      Member(Of Control)(d, "VEditBoxPrice").Text = "300"
+                                                      Member(Of Button)(d, "SaveAdd").PerformClick()
+                                                      If d.DialogResult <> DialogResult.OK Then d.Close()
+                                                  End Sub
+        Using WhenShown(fill)
+            Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
+        End Using
+        ' The same name and unit a second time: a message, and the dialog stays.
+        Using WhenShown(fill)
+            Assert.Single(ItemTests.Click(f, "COMM_ADD"))
+        End Using
+        Assert.Equal("C0001", Scalar(f, "SELECT MaterialCode FROM dbo.PriceMaterial WHERE Name = '水泥' AND Unit = '袋'"))
+        Assert.Equal(1, ItemTests.Count(f.TheItem.DBName, "PriceMaterial"))
+        Assert.Contains("袋", Member(Of ComboBox)(page, "VComboBoxUnit").Items.Cast(Of String)())
+
+        Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridMaterial")
+        Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + Member(Of PriceMaterial)(page, "m_Material").ColPrice, "320")
+        Assert.Equal(320D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceMaterial WHERE Name = '水泥'")))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub LabourAddedInItsDialogAndItsPriceEditedOnThePageAreSaved()
+        Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
+        Dim page As PManualCtr = CType(ItemTests.Show(f, "PageManual"), PManualCtr)
+        Using WhenShown(Of PriceManualDlg)(Sub(d)
+                                                Member(Of CheckBox)(d, "CheckBoxAdd").Checked = False
+                                                Member(Of Control)(d, "VEditBoxGljCode").Text = "A0001"
+                                                Member(Of Control)(d, "VEditBoxName").Text = "工长"
+                                                Dim unit As ComboBox = Member(Of ComboBox)(d, "VComboBoxUnit")
+                                                unit.SelectedIndex = 0
+                                                Member(Of Control)(d, "VEditBoxPrice").Text = "12.5"
+                                                Member(Of Button)(d, "SaveAdd").PerformClick()
+                                            End Sub)
+            Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
+        End Using
+        Assert.Equal(12.5D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceManual WHERE ManualCode = 'A0001' AND Name = '工长'")))
+        Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridManual")
+        Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + PriceManual.ColPrice, "13")
+        Assert.Equal(13D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceManual WHERE Name = '工长'")))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub MachineAddedInItsDialogAndACategoryCoefficientGoesToItsSubcategories()
+        Dim dbName As String = ModuleTests.NewProject()
+        Using item As New ItemModule(dbName, CanDoEnum.AllEnum)
+            SqlHelper.ExecuteNonQuery(item.Connection, CommandType.Text,
+                "INSERT dbo.PriceMachineSort VALUES (1, '0001', '土石方机械', 1) INSERT dbo.PriceMachineSort VALUES (2, '00010001', '挖掘机', 1) " &
+                "INSERT dbo.PriceMachineSort VALUES (3, '00010002', '推土机', 1) INSERT dbo.PriceMachineSort VALUES (4, '0002', '混凝土机械', 1)")
+        End Using
+        Dim f As FormItem = ItemTests.Open(dbName)
+        Dim page As PMachineCtr = CType(ItemTests.Show(f, "PageMachine"), PMachineCtr)
+        Using WhenShown(Of PriceMachineDlg)(Sub(d)
+                                                 Member(Of CheckBox)(d, "CheckBoxAdd").Checked = False
+                                                 Member(Of Control)(d, "VEditBoxGljCode").Text = "J0001"
+                                                 Member(Of Control)(d, "VEditBoxName").Text = "挖掘机 1m3"
+                                                 Member(Of ComboBox)(d, "VComboBoxUnit").SelectedIndex = 0
+                                                 Member(Of Button)(d, "SaveAdd").PerformClick()
+                                             End Sub)
+            Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
+        End Using
+        Assert.Equal("挖掘机 1m3", Scalar(f, "SELECT Name FROM dbo.PriceMachine WHERE MachineCode = 'J0001'"))
+
+        Using WhenShown(Of PriceMachineSortDlg)(Sub(d)
+                                                     Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_Grid")
+                                                     Assert.Single(MessageBoxes.CloseAll(Sub() Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + 3, "1.1"), DialogResult.Yes))
+                                                     d.Close()
+                                                 End Sub)
+            ItemTests.Click(page, "COMM_SORT")
+        End Using
+        Assert.Equal({"1.0000", "1.1000", "1.1000", "1.0000"}, Codes(f, "SELECT CAST(ItemPriceNum AS varchar(20)) FROM dbo.PriceMachineSort ORDER BY TreeID"))
+        ItemTests.Close(f)
+    End Sub
 End Class

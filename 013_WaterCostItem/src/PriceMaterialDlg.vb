@@ -53,7 +53,7 @@ Public Class PriceMaterialDlg
     Protected Overrides Sub AfterAdd(ByVal row As System.Data.DataRow)
 
         Dim u As String
-        u = CStr(row(6))
+        u = CStr(row(PriceMaterial.ColUnit))
         ' Empty or already known units are skipped, so no list gains a duplicate; a new unit goes
         ' to the shared list, this dialog's box and the caller's combo together.
         If u.Length > 0 AndAlso Not GljMaterial.Units.Contains(u) Then
