@@ -393,15 +393,17 @@ Public Class ItemPagesTests
                                                 Member(Of Control)(d, "VEditBoxName").Text = "工长"
                                                 Dim unit As ComboBox = Member(Of ComboBox)(d, "VComboBoxUnit")
                                                 unit.SelectedIndex = 0
-                                                Member(Of Control)(d, "VEditBoxPrice").Text = "12.5"
+                                                ' The dialog's price box takes whole numbers only.
+                                                Member(Of Control)(d, "VEditBoxPrice").Text = "12"
                                                 Member(Of Button)(d, "SaveAdd").PerformClick()
+                                                If d.DialogResult <> DialogResult.OK Then d.Close()
                                             End Sub)
             Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
         End Using
-        Assert.Equal(12.5D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceManual WHERE ManualCode = 'A0001' AND Name = '工长'")))
+        Assert.Equal(12D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceManual WHERE ManualCode = 'A0001' AND Name = '工长'")))
         Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridManual")
-        Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + PriceManual.ColPrice, "13")
-        Assert.Equal(13D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceManual WHERE Name = '工长'")))
+        Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + PriceManual.ColPrice, "12.5")
+        Assert.Equal(12.5D, CDec(Scalar(f, "SELECT Price FROM dbo.PriceManual WHERE Name = '工长'")))
         ItemTests.Close(f)
     End Sub
 
@@ -421,6 +423,7 @@ Public Class ItemPagesTests
                                                  Member(Of Control)(d, "VEditBoxName").Text = "挖掘机 1m3"
                                                  Member(Of ComboBox)(d, "VComboBoxUnit").SelectedIndex = 0
                                                  Member(Of Button)(d, "SaveAdd").PerformClick()
+                                                 If d.DialogResult <> DialogResult.OK Then d.Close()
                                              End Sub)
             Assert.Empty(ItemTests.Click(f, "COMM_ADD"))
         End Using
@@ -428,12 +431,13 @@ Public Class ItemPagesTests
 
         Using WhenShown(Of PriceMachineSortDlg)(Sub(d)
                                                      Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_Grid")
-                                                     Assert.Single(MessageBoxes.CloseAll(Sub() Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + 3, "1.1"), DialogResult.Yes))
+                                                     Edit(grid, grid.Rows.Fixed, grid.Cols.Fixed + 3, "1.1")
                                                      d.Close()
                                                  End Sub)
-            ItemTests.Click(page, "COMM_SORT")
+            ' Asked whether the subcategories take it too: Yes.
+            Assert.Single(ItemTests.ClickAnswering(DialogResult.Yes, page, "COMM_SORT"))
         End Using
-        Assert.Equal({"1.0000", "1.1000", "1.1000", "1.0000"}, Codes(f, "SELECT CAST(ItemPriceNum AS varchar(20)) FROM dbo.PriceMachineSort ORDER BY TreeID"))
+        Assert.Equal({1D, 1.1D, 1.1D, 1D}, Codes(f, "SELECT ItemPriceNum FROM dbo.PriceMachineSort ORDER BY TreeID").Select(Function(v) CDec(v)))
         ItemTests.Close(f)
     End Sub
 End Class
