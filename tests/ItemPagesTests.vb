@@ -440,4 +440,67 @@ Public Class ItemPagesTests
         Assert.Equal({1D, 1.1D, 1.1D, 1D}, Codes(f, "SELECT ItemPriceNum FROM dbo.PriceMachineSort ORDER BY TreeID").Select(Function(v) CDec(v)))
         ItemTests.Close(f)
     End Sub
+    <Fact>
+    Public Sub ProjectUsersAreAddedGivenARightAndRemovedOnlyByTheOwner()
+        Dim dbName As String = ModuleTests.NewProject()
+        Dim other As String = "u" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        FoundationTests.Add(New SystemUser(), SystemUser.ColUserName, other, SystemUser.ColPassW, "pw")
+        ' Anyone but the owner is refused.
+        Dim f As FormItem = ItemTests.Open(dbName, CanDoEnum.ManualEnum)
+        Assert.Single(ItemTests.Click(f, "COMM_FILE_USERS"))
+        ItemTests.Close(f)
+
+        f = ItemTests.Open(dbName)
+        Using WhenShown(Of ItemUserDlg)(Sub(d)
+                                             Using WhenShown(Of AddItemUser)(Sub(a)
+                                                                                 Dim users As C1FlexGrid = Member(Of C1FlexGrid)(a, "m_Grid")
+                                                                                 Dim r As Integer = users.FindRow(other, 0, 0, False, True, False)
+                                                                                 users.Select(r, 0, r, 0)
+                                                                                 Member(Of Button)(a, "ButtonOk").PerformClick()
+                                                                             End Sub)
+                                                 Member(Of Button)(d, "ButtonAdd").PerformClick()
+                                             End Using
+                                             ' The right of the material page (third column of rights).
+                                             Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_Grid")
+                                             Dim row As Integer = grid.FindRow(other, grid.Rows.Fixed, 1, False, True, False)
+                                             ' Ticked as a click on its check box does.
+                                             grid.GetType().GetMethod("ToggleCheck", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {row, 4})
+                                             d.Close()
+                                         End Sub)
+            Assert.Empty(ItemTests.Click(f, "COMM_FILE_USERS"))
+        End Using
+        Assert.Equal(CInt(CanDoEnum.MaterialEnum), CInt(Scalar(f, "SELECT Ability FROM dbo.ItemUser WHERE UserName = @U", New SqlParameter("@U", other))))
+        Using WhenShown(Of ItemUserDlg)(Sub(d)
+                                             Dim grid As C1FlexGrid = Member(Of C1FlexGrid)(d, "m_Grid")
+                                             grid.Row = grid.FindRow(other, grid.Rows.Fixed, 1, False, True, False)
+                                             Member(Of Button)(d, "ButtonDelete").PerformClick()
+                                             d.Close()
+                                         End Sub)
+            ItemTests.Click(f, "COMM_FILE_USERS")
+        End Using
+        Assert.Equal(0, ItemTests.Count(dbName, "ItemUser"))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub RefreshShowsRowsAnotherWindowAddedAndTitlesHideAndShow()
+        Dim dbName As String = ModuleTests.NewProject()
+        Dim f As FormItem = ItemTests.Open(dbName)
+        Dim page As PTimeManul = CType(ItemTests.Show(f, "PageTimeManul"), PTimeManul)
+        Dim list As C1FlexGrid = Member(Of C1FlexGrid)(page, "m_GridGlj")
+        Assert.Equal(1, list.Rows.Count)
+        Using item As New ItemModule(dbName, CanDoEnum.AllEnum)
+            FoundationTests.Add(New PriceManual(item.Connection), PriceManual.ColManualCode, "A001", PriceManual.ColName, "工长", PriceManual.ColPrice, 10D)
+        End Using
+        ItemTests.Click(f, "COMM_VIEW_REFRESH")
+        Assert.Equal(2, list.Rows.Count)
+
+        Dim title As Panel = Member(Of Panel)(page, "PanelRightTop")
+        Assert.True(title.Visible)
+        ItemTests.Click(f, "COMM_TOOL_TITLE")
+        Assert.False(title.Visible)
+        ItemTests.Click(f, "COMM_TOOL_TITLE")
+        Assert.True(title.Visible)
+        ItemTests.Close(f)
+    End Sub
 End Class

@@ -10,12 +10,12 @@ Public Class ItemTests
     ''' What FormMain.OpenItem does (after theApp's Setting.Read and login, which stores the LoginConfig):
     ''' the project as an MDI child of the main window.
     ''' </summary>
-    Friend Shared Function Open(ByVal dbName As String) As FormItem
+    Friend Shared Function Open(ByVal dbName As String, Optional ByVal canDo As Integer = CanDoEnum.AllEnum) As FormItem
         Setting.Read("WidthGroupItem")
         If ConfigManager.Read("LoginConfig") Is Nothing Then ConfigManager.Write("LoginConfig", New LoginConfig(), True)
         Dim main As New FormMain(False)
         main.Show()
-        Dim f As New FormItem(main, New ItemModule(dbName, CanDoEnum.AllEnum))
+        Dim f As New FormItem(main, New ItemModule(dbName, canDo))
         f.MdiParent = main
         f.Show()
         Return f
