@@ -10,12 +10,12 @@ Public Class ItemTests
     ''' What FormMain.OpenItem does (after theApp's Setting.Read and login, which stores the LoginConfig):
     ''' the project as an MDI child of the main window.
     ''' </summary>
-    Friend Shared Function Open(ByVal dbName As String) As FormItem
+    Friend Shared Function Open(ByVal dbName As String, Optional ByVal canDo As Integer = CanDoEnum.AllEnum) As FormItem
         WaterCost.Item.theApp.ReadWidths()
         If ConfigManager.Read("LoginConfig") Is Nothing Then ConfigManager.Write("LoginConfig", New LoginConfig(), True)
         Dim main As New FormMain(False)
         main.Show()
-        Dim f As New FormItem(main, New ItemModule(dbName, CanDoEnum.AllEnum))
+        Dim f As New FormItem(main, New ItemModule(dbName, canDo))
         f.MdiParent = main
         f.Show()
         Return f
@@ -43,11 +43,15 @@ Public Class ItemTests
     End Function
 
     ''' <summary>
-    ''' Clicks a command of the window (or of a page) as its menu link does, answering each input box with the next
-    ''' of the answers and each message box with No; gives the message boxes' captions.
+    ''' Clicks a command of the window (or of a page) as its menu link does, answering each input box
+    ''' with the next of the answers and each message box with No; gives the message boxes' captions.
     ''' </summary>
-    Friend Shared Function Click(ByVal f As Object, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
-        Dim cmd As C1Command = CType(f.GetType().GetProperty(command, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), C1Command)
+    Friend Shared Function Click(ByVal owner As Object, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
+        Return ClickAnswering(DialogResult.No, owner, command, answers)
+    End Function
+
+    Friend Shared Function ClickAnswering(ByVal answer As DialogResult, ByVal owner As Object, ByVal command As String, ByVal ParamArray answers() As String) As List(Of String)
+        Dim cmd As C1Command = CType(owner.GetType().GetProperty(command, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner), C1Command)
         Dim onClick As MethodInfo = GetType(C1Command).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim queue As New Queue(Of String)(answers)
         Dim timer As New Timer With {.Interval = 50}
@@ -62,7 +66,7 @@ Public Class ItemTests
                                End Sub
         timer.Start()
         Try
-            Return MessageBoxes.CloseAll(Sub() onClick.Invoke(cmd, New Object() {Nothing}), DialogResult.No)
+            Return MessageBoxes.CloseAll(Sub() onClick.Invoke(cmd, New Object() {Nothing}), answer)
         Finally
             timer.Dispose()
         End Try
