@@ -201,7 +201,8 @@ Public Class ItemFilesTests
         WithDialogs(Function() ItemTests.Click(f, "COMM_EXPORTFILE"), PickFile(main.m_SaveFileDialog, own))
         Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, own), Sub(d) Press(d, "确定")))
         Assert.Equal(1, ItemTests.Count(dbName, "PriceManual"))
-        ' Another project: the list leaves this one out.
+        ' Another project: the list holds it and leaves this one out.
+        Dim other As String = NewRegistered()
         Dim listed As New List(Of Object)
         WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTOTHER"),
                     Sub(d)
@@ -211,10 +212,9 @@ Public Class ItemFilesTests
                         Next
                         d.Close()
                     End Sub)
-        Assert.NotEmpty(listed)
+        Assert.Contains(other, listed)
         Assert.DoesNotContain(dbName, listed)
         ' One on another ration library is refused (labour is no material or fee page).
-        Dim other As String = NewRegistered()
         SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, String.Format("UPDATE [{0}].dbo.ItemSetup SET RationSort = 99", other))
         Assert.Equal({"警告"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTOTHER"), PickProject(other)))
         ItemTests.Close(f)

@@ -78,7 +78,8 @@ Public Class theApp
     End Sub
 
     ''' <summary>
-    ''' The width group, with defaults for the dialogs that read their widths themselves.
+    ''' The width group, with defaults for the dialogs that read their widths themselves and for the
+    ''' bill page's grids, whose key columns are hidden.
     ''' </summary>
     Public Shared Sub ReadWidths()
         Setting.Read("WidthGroupItem")
@@ -88,6 +89,10 @@ Public Class theApp
         defaults("ITEM_RATION_FEE") = New Integer() {16, 70, 180, 50, 70, 70, 80, 0, 0, 0, 0, 0}
         defaults("BASE_RATION_CAPTION") = New Integer() {16, 0, 75, 240, 50, 60, 60, 0}
         defaults("ITEM_APPENDRATION") = New Integer() {16, 120, 400, 0, 100}
+        defaults("ITEM_PROJTABLE") = New Integer() {16, 0, 0, 75, 75, 150, 50, 75, 75, 75, 75, 75, 75, 75, 75, 75, 90, 75, 60, 0}
+        defaults("ITEM_PROJPRICE") = New Integer() {16, 40, 0, 60, 150, 50, 75, 75, 0}
+        defaults("ITEM_PROJRATION") = New Integer() {16, 0, 0, 0, 75, 150, 0, 50, 80, 0, 60, 60, 60, 75, 50, 75, 50, 0}
+        defaults("ITEM_PROJRATIONDETAIL") = New Integer() {16, 0, 0, 60, 120, 50, 75, 0, 75, 75, 75, 50, 0, 75, 50, 0}
         For Each key As String In defaults.Keys
             If Setting.WidthGroup(key) Is Nothing Then Setting.WidthGroup(key) = defaults(key)
         Next
