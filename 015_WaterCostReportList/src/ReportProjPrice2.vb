@@ -387,7 +387,7 @@ Public Class ReportProjPrice2
         Finally
         End Try
         Dim sp As New SetPage
-        WaterCost.ReportOption.SetPage.setP(cell, iPageCount, RowPageCount)
+        SetPage.setP(cell, iPageCount, RowPageCount)
         If (iPageCount > 0) Then
             cell.DeleteRow(1, RowPageCount, 0)
         End If

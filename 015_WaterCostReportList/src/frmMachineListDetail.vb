@@ -1,0 +1,34 @@
+''' <summary>
+''' NotShow: each second-class cost pair shows its amount column instead of its total.
+''' </summary>
+Public Class frmMachineListDetail
+    Inherits Win.InheritsForms
+
+    Public NotShow As Boolean = False
+    Private CheckBox1 As New CheckBox
+    Private WithEvents btnOK As New Button
+
+    Public Sub New()
+        CheckBox1.Text = "二类费用显示数量(不显示合计)"
+        CheckBox1.SetBounds(32, 24, 260, 24)
+        btnOK.Text = "确定"
+        btnOK.SetBounds(232, 112, 75, 23)
+        Controls.AddRange(New Control() {CheckBox1, btnOK})
+        ClientSize = New Size(330, 152)
+        FormBorderStyle = FormBorderStyle.FixedSingle
+        MaximizeBox = False
+        MinimizeBox = False
+        ShowInTaskbar = False
+        StartPosition = FormStartPosition.CenterScreen
+        Text = "机械台时费报表设置"
+    End Sub
+
+    Private Sub frm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        CheckBox1.Checked = NotShow
+    End Sub
+
+    Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
+        NotShow = CheckBox1.Checked
+        Me.Close()
+    End Sub
+End Class
