@@ -1332,3 +1332,13 @@ GO
 CREATE TABLE dbo.ItemAssortChange (RationSort int NOT NULL, RationCode varchar(50) NOT NULL, AssortCode varchar(20) NOT NULL,
     AssortCodeChange varchar(20) NULL, PRIMARY KEY (RationSort, RationCode, AssortCode))
 GO
+
+-- Issue 11: ItemReports rows of 002 and 011 (a report is listed only when its Name has a row)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B04、价差明细', 40, 1)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B04、价差明细（甲供材料明细）', 41, 1)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B04-05、价差明细(表尾增加主材)', 45, 1)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B06、价差明细(电价差,油料价差,不计费机械燃油价差,其他价差)及单耗表格 格式1', 60, 1)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B07、价差明细(电价差,油料价差,不计费机械燃油价差,其他价差)及单耗表格 格式2', 70, 1)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B09、子单价分析表', 90, 1)
+INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B10、单价分析表(定额单列，主材单列)', 100, 1)
+GO
