@@ -59,18 +59,25 @@ Public Class ItemFilesTests
     ''' the next of the answers.
     ''' </summary>
     Private Shared Function WithDialogs(ByVal click As Func(Of List(Of String)), ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
-        Dim seen As New List(Of Form), shown As New List(Of Form)
+        Dim seen As New List(Of Form), shown As New List(Of Form), waited As New Dictionary(Of Form, Integer)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.Modal AndAlso f.Visible AndAlso f.GetType() IsNot GetType(Form) AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso Not seen.Contains(f) Then
+                                       If f.Modal AndAlso f.Visible AndAlso f.GetType() IsNot GetType(Form) AndAlso f.GetType().Name <> "MessageBoxForm" Then
                                            ' Answered on the next tick, once its modal loop runs.
                                            If Not shown.Contains(f) Then
                                                shown.Add(f)
                                                Continue For
                                            End If
-                                           seen.Add(f)
-                                           If seen.Count <= answers.Length Then answers(seen.Count - 1)(f)
+                                           If Not seen.Contains(f) Then
+                                               seen.Add(f)
+                                           Else
+                                               ' A file dialog still open a second after its answer (its loop was not ready) gets it again.
+                                               waited(f) = waited(f) + 1
+                                               If f.GetType().Name <> "DialogForm" OrElse waited(f) < 20 Then Continue For
+                                           End If
+                                           waited(f) = 0
+                                           If seen.IndexOf(f) < answers.Length Then answers(seen.IndexOf(f))(f)
                                        End If
                                    Next
                                End Sub
