@@ -98,8 +98,8 @@ Public Class ReportProjPrice02
             With frmTableSort
                 .SQLCON = _item.Connection
                 .ShowDialog()
-                intProjID = .ProjectID
-                TemplatePriceType = .PriceType
+                intProjID = .lX
+                TemplatePriceType = .iD
             End With
             frmTableSort.Close()
         End If

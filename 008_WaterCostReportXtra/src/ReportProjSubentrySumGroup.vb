@@ -86,7 +86,7 @@ Public Class ReportProjSubentrySumGroup
                 Dim FillRowPage As Integer
                 Dim FillCell() As String
                 Dim FillNCell() As Integer
-                Dim HeadSheetStamp As String
+                Dim HeadSheetStamp As DataRow
                 '获取模板的相关属性
                 ReportCommon.ReportGetTableProperty(cell, i, pageRow, FillRows, rowBegin, HeadRows, FillCell, FillNCell, True)
                 '填写表的页头页脚

@@ -95,7 +95,7 @@ Public Class ReportProjTable
                 sotid = drSort("Sortid")
 
                 '插入block
-                InsertCopy(cell, SheetIndex, rowNum, -1, BlockRows, PageRows, FixedRows, intCols)
+                InsertCopy(cell, SheetIndex, rowNum, -1, BlockRows, PageRows, FixedRows, intCols, True)
 
 
                 '填充内容

@@ -108,7 +108,7 @@ Public Class ReportProjTableContract
 
 
                 '插入block
-                InsertCopy(cell, SheetIndex, rowNum, -1, BlockRows, PageRows, FixedRows, intCols)
+                InsertCopy(cell, SheetIndex, rowNum, -1, BlockRows, PageRows, FixedRows, intCols, True)
 
 
                 '填充内容
