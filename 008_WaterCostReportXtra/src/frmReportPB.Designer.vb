@@ -24,12 +24,14 @@
     '不要使用代码编辑器修改它。
     Friend WithEvents ReportPB As System.Windows.Forms.ProgressBar
     Friend WithEvents lblTitle As System.Windows.Forms.Label
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
     'Windows 窗体设计器所必需的
     Private components As System.ComponentModel.IContainer
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.ReportPB = New System.Windows.Forms.ProgressBar
         Me.lblTitle = New System.Windows.Forms.Label
+        Me.btnCancel = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
         'ReportPB
@@ -48,12 +50,21 @@
         Me.lblTitle.Text = "请稍候,系统正准备数据..."
         Me.lblTitle.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
+        'btnCancel
+        '
+        Me.btnCancel.Location = New System.Drawing.Point(376, 70)
+        Me.btnCancel.Name = "btnCancel"
+        Me.btnCancel.Size = New System.Drawing.Size(80, 23)
+        Me.btnCancel.TabIndex = 2
+        Me.btnCancel.Text = "取消"
+        '
         'frmReportPB
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(6, 14)
-        Me.ClientSize = New System.Drawing.Size(464, 88)
+        Me.ClientSize = New System.Drawing.Size(464, 100)
         Me.Controls.Add(Me.lblTitle)
         Me.Controls.Add(Me.ReportPB)
+        Me.Controls.Add(Me.btnCancel)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "frmReportPB"
         Me.ShowInTaskbar = False

@@ -1,3 +1,4 @@
+' Copy of 013's frmReportPB for this DLL; btnCancel added for the Handles on btnCancel_Click.
 Public Class frmReportPB
     Inherits WaterCost.Win.InheritsForms
     Dim _Pause As Boolean = False
@@ -24,7 +25,7 @@ Public Class frmReportPB
         Return _Pause
     End Function
 
-    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         If MessageBox.Show("是否中止报表？", "信息", MessageBoxButtons.YesNo, _
         MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
             _Pause = True
