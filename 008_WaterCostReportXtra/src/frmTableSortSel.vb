@@ -13,6 +13,17 @@ Public Class frmTableSortSel
     ''' left unchanged when lX is 0.
     ''' </summary>
     Public iD As Integer
+    ' ReportProjPrice02 reads the choice as ProjectID (lX) and PriceType (iD).
+    Public ReadOnly Property ProjectID() As Integer
+        Get
+            Return lX
+        End Get
+    End Property
+    Public ReadOnly Property PriceType() As Integer
+        Get
+            Return iD
+        End Get
+    End Property
     ''' <summary>
     ''' Each array runs parallel to its combo, so element k is the ID of item k.
     ''' </summary>
