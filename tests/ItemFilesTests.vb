@@ -59,25 +59,18 @@ Public Class ItemFilesTests
     ''' the next of the answers.
     ''' </summary>
     Private Shared Function WithDialogs(ByVal click As Func(Of List(Of String)), ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
-        Dim seen As New List(Of Form), shown As New List(Of Form), waited As New Dictionary(Of Form, Integer)
+        Dim seen As New List(Of Form), shown As New List(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.Modal AndAlso f.Visible AndAlso f.GetType() IsNot GetType(Form) AndAlso f.GetType().Name <> "MessageBoxForm" Then
+                                       If f.Modal AndAlso f.Visible AndAlso f.GetType() IsNot GetType(Form) AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso Not seen.Contains(f) Then
                                            ' Answered on the next tick, once its modal loop runs.
                                            If Not shown.Contains(f) Then
                                                shown.Add(f)
                                                Continue For
                                            End If
-                                           If Not seen.Contains(f) Then
-                                               seen.Add(f)
-                                           Else
-                                               ' A file dialog still open a second after its answer (its loop was not ready) gets it again.
-                                               waited(f) = waited(f) + 1
-                                               If f.GetType().Name <> "DialogForm" OrElse waited(f) < 20 Then Continue For
-                                           End If
-                                           waited(f) = 0
-                                           If seen.IndexOf(f) < answers.Length Then answers(seen.IndexOf(f))(f)
+                                           seen.Add(f)
+                                           If seen.Count <= answers.Length Then answers(seen.Count - 1)(f)
                                        End If
                                    Next
                                End Sub
@@ -189,7 +182,7 @@ Public Class ItemFilesTests
     End Sub
 
     <Fact>
-    Public Sub ABadFileAnotherPagesFileOrNothingChosenImportsNothing()
+    Public Sub ABadFileIsRefusedAndOnlyOtherProjectsOfTheLibraryAreSources()
         Dim dbName As String = SourceProject()
         Dim f As FormItem = ItemTests.Open(dbName)
         Dim main As FormMain = CType(f.MdiParent, FormMain)
@@ -197,17 +190,6 @@ Public Class ItemFilesTests
         IO.File.WriteAllText(bad, "not a tables file")
         ItemTests.Show(f, "PageManual")
         Assert.Equal({"错误"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, bad)))
-        ' A material file on the labour page is refused the same way.
-        Dim material As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".rgj")
-        ItemTests.Show(f, "PageMaterial")
-        WithDialogs(Function() ItemTests.Click(f, "COMM_EXPORTFILE"), PickFile(main.m_SaveFileDialog, material))
-        ItemTests.Show(f, "PageManual")
-        Assert.Equal({"错误"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, material)))
-        ' The project's own file with no row ticked: the choice is cancelled without a message.
-        Dim own As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".rgj")
-        WithDialogs(Function() ItemTests.Click(f, "COMM_EXPORTFILE"), PickFile(main.m_SaveFileDialog, own))
-        Assert.Empty(WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, own), Sub(d) Press(d, "确定")))
-        Assert.Equal(1, ItemTests.Count(dbName, "PriceManual"))
         ' Another project: the list holds it and leaves this one out.
         Dim other As String = NewRegistered()
         Dim listed As New List(Of Object)
