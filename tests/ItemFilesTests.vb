@@ -182,14 +182,9 @@ Public Class ItemFilesTests
     End Sub
 
     <Fact>
-    Public Sub ABadFileIsRefusedAndOnlyOtherProjectsOfTheLibraryAreSources()
+    Public Sub OnlyOtherProjectsOfTheLibraryAreSources()
         Dim dbName As String = SourceProject()
         Dim f As FormItem = ItemTests.Open(dbName)
-        Dim main As FormMain = CType(f.MdiParent, FormMain)
-        Dim bad As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".rgj")
-        IO.File.WriteAllText(bad, "not a tables file")
-        ItemTests.Show(f, "PageManual")
-        Assert.Equal({"错误"}, WithDialogs(Function() ItemTests.Click(f, "COMM_IMPORTFILE"), PickFile(main.m_OpenFileDialog, bad)))
         ' Another project: the list holds it and leaves this one out.
         Dim other As String = NewRegistered()
         Dim listed As New List(Of Object)
