@@ -23,7 +23,7 @@ Public Class ComputeTests
     ''' Labour R001 at 10 and material M001 at 5; a fee category whose 人工费 and 材料费 are the line totals, 直接费 their sum
     ''' and 利润 10 % of it, the price being 直接费 + 利润; gives its id.
     ''' </summary>
-    Private Shared Function NewProject(ByVal item As ItemModule) As Integer
+    Friend Shared Function NewProject(ByVal item As ItemModule) As Integer
         Ok(FoundationTests.Add(New PriceManual(item.Connection), PriceManual.ColManualCode, "R001", PriceManual.ColName, "工长", PriceManual.ColUnit, "工时", PriceManual.ColPrice, 10D))
         AddMaterial(item, "M001", "t", 5D)
         Dim sortId As Integer = CInt(Ok(FoundationTests.Add(New ItemFetchFeeSort(item.Connection), ItemFetchFeeSort.ColFeeSort, "建筑工程",
@@ -41,7 +41,7 @@ Public Class ComputeTests
     ''' A price of the category with one ration of amount 2 whose lines are 3 of R001 and 4 of M001 (a new empty ration and its
     ''' lines, as the bill page enters them): 2 × (3 × 10 + 4 × 5) = 100, with 利润 110. Gives the price's id.
     ''' </summary>
-    Private Shared Function NewPrice(ByVal item As ItemModule, ByVal sortId As Integer) As Integer
+    Friend Shared Function NewPrice(ByVal item As ItemModule, ByVal sortId As Integer) As Integer
         Dim priceId As Integer = CInt(Ok(FoundationTests.Add(New ProjPrice(item.Connection, False), ProjPrice.ColPriceCode, "1-1", ProjPrice.ColName, "土方开挖",
                                                              ProjPrice.ColUnit, "m3", ProjPrice.ColFeeSortID, sortId))(ProjPrice.ColPriceID))
         Dim rationId As Object = Ok(FoundationTests.Add(New ProjRation(item.Connection, priceId), ProjRation.ColRationCode, "10001", ProjRation.ColAmount, 2D))(ProjRation.ColRationID)
