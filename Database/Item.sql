@@ -11,8 +11,8 @@ INSERT dbo.ItemSetup VALUES (201606, '', 0, 0, 0, 0, 0, '', '', '', '', '', GETD
 GO
 CREATE TABLE dbo.ItemUser (UserName varchar(50) NOT NULL PRIMARY KEY, Ability int NOT NULL DEFAULT 0)
 GO
-CREATE TABLE dbo.ItemReports (Name varchar(100) NOT NULL PRIMARY KEY, SmallOrder int NULL, IsPrint bit NULL, PageBeginID int NULL,
-    PageSum int NULL, exportFileName nvarchar(200) NULL, TempDataFile varchar(200) NULL, ParAdd nvarchar(500) NULL,
+CREATE TABLE dbo.ItemReports (Name varchar(100) NOT NULL PRIMARY KEY, SmallOrder int NULL, IsPrint bit NULL, PageBeginID int NULL DEFAULT 0,
+    PageSum int NULL DEFAULT 0, exportFileName nvarchar(200) NULL DEFAULT '', TempDataFile varchar(200) NULL, ParAdd nvarchar(500) NULL,
     ReportFile image NULL, OptionObject image NULL)
 GO
 CREATE TABLE dbo.ItemFetchFeeSort (FeeSortID int IDENTITY(1,1) NOT NULL, FeeSort varchar(50) NULL, CalFormula varchar(200) NULL,

@@ -1,0 +1,55 @@
+Imports System.Reflection
+Imports C1.Win.C1FlexGrid
+
+''' <summary>
+''' The jobs of the report page itself (013 PReport): the list, its order and print settings, options, batch making,
+''' printing and export.
+''' </summary>
+Public Class ReportPageTests
+    Private Shared Function Grid(ByVal p As PReport) As C1FlexGrid
+        Return CType(ReportTests.Field(p, "m_Flex"), C1FlexGrid)
+    End Function
+
+    Private Shared Function Names(ByVal list As C1FlexGrid) As String()
+        Return Enumerable.Range(list.Rows.Fixed, list.Rows.Count - list.Rows.Fixed).Select(Function(r) CStr(list(r, 1))).ToArray()
+    End Function
+
+    Private Shared Function Setting(ByVal f As FormItem, ByVal name As String) As String
+        Dim r As DataRow = SqlHelper.ExecuteDataset(f.TheItem.Connection, CommandType.Text, "SELECT SmallOrder, IsPrint, PageBeginID, exportFileName FROM dbo.ItemReports WHERE Name = N'" & name & "'").Tables(0).Rows(0)
+        Return String.Join(" ", r.ItemArray.Select(Function(v) Convert.ToString(v)))
+    End Function
+
+    <Fact>
+    Public Sub ReportsAreListedMovedAndTheirPrintSettingsKept()
+        Dim f As FormItem = ReportTests.Open()
+        Dim p As PReport = ReportTests.Page(f)
+        Dim list As C1FlexGrid = Grid(p)
+        ' Every report class of the plug-ins, in SmallOrder order.
+        Dim before As String() = Names(list)
+        Assert.Equal(73, before.Length)
+        ' 下移 swaps the first two, and their orders in ItemReports.
+        Dim secondOrder As String = Setting(f, before(1)).Split(" "c)(0)
+        list.Row = 1
+        ItemTests.Click(p, "COMM_DOWN")
+        Assert.Equal({before(1), before(0)}, Names(list).Take(2).ToArray())
+        Assert.Equal(2, list.Row)
+        ' 打印 off, 表前空页数 2 and 打印表页 "1,2" for the moved report are written at once.
+        GetType(C1FlexGrid).GetMethod("ToggleCheck", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, New Object() {2, 2})
+        list.StartEditing(2, 4) : list.Editor.Text = "2" : list.FinishEditing()
+        list.StartEditing(2, 6) : list.Editor.Text = "1,2" : list.FinishEditing()
+        Assert.Equal(secondOrder & " False 2 1,2", Setting(f, before(0)))
+        ' 上移 on the first row does nothing. Built again, the tree (全部报表) shows every report under its group with its
+        ' settings, and the flat list only those printed, in their order.
+        list.Row = 1
+        ItemTests.Click(p, "COMM_UP")
+        Dim showAll As CheckBox = CType(ReportTests.Field(p, "CkbShowAll"), CheckBox)
+        showAll.Checked = True
+        Dim row As Integer = list.FindRow(before(0), 1, 1, True, True, False)
+        Assert.Equal({"单价分析表", before(0)}, {CStr(list(list.Rows(row).Node.GetNode(NodeTypeEnum.Parent).Row.Index, 1)), CStr(list(row, 1))})
+        Assert.Equal({False, "2", "1,2"}, {list(row, 2), CStr(list(row, 4)), list(row, 6)})
+        showAll.Checked = False
+        Assert.Equal(before(1), Names(list)(0))
+        Assert.DoesNotContain(before(0), Names(list))
+        ItemTests.Close(f)
+    End Sub
+End Class
