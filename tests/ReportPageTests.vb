@@ -10,6 +10,20 @@ Public Class ReportPageTests
         Return CType(ReportTests.Field(p, "m_Flex"), C1FlexGrid)
     End Function
 
+    ''' <summary>Clicks a command of the page as its toolbar link does.</summary>
+    Private Shared Sub Run(ByVal p As PReport, ByVal command As String)
+        Dim cmd As C1.Win.C1Command.C1Command = CType(ReportTests.Field(p, command), C1.Win.C1Command.C1Command)
+        GetType(C1.Win.C1Command.C1Command).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(cmd, New Object() {Nothing})
+    End Sub
+
+    ''' <summary>A left click on the report's name in the list, which makes it the current report.</summary>
+    Private Shared Sub Pick(ByVal p As PReport, ByVal name As String)
+        Dim list As C1FlexGrid = Grid(p)
+        list.Row = list.FindRow(name, list.Rows.Fixed, 1, True, True, False)
+        list.Col = 1
+        p.GetType().GetMethod("m_Flex_MouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p, New Object() {list, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+    End Sub
+
     Private Shared Function Names(ByVal list As C1FlexGrid) As String()
         Return Enumerable.Range(list.Rows.Fixed, list.Rows.Count - list.Rows.Fixed).Select(Function(r) CStr(list(r, 1))).ToArray()
     End Function
@@ -50,6 +64,27 @@ Public Class ReportPageTests
         showAll.Checked = False
         Assert.Equal(before(1), Names(list)(0))
         Assert.DoesNotContain(before(0), Names(list))
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub ReportOptionsAreSetFromThePageAndKept()
+        Dim f As FormItem = ReportTests.Open()
+        Dim p As PReport = ReportTests.Page(f)
+        Const name As String = "D03、施工机械台(组)班(时)费用计算表"
+        Pick(p, name)
+        ' 选项 of the machine table: way 2 is stored for the report, and the rebuild it then offers is declined.
+        Dim way As Integer = 0
+        Dim choose As Action(Of Form) = Sub(d)
+                                            way = {"RadioButton1", "RadioButton2", "RadioButton3"}.ToList().FindIndex(Function(b) CType(ReportTests.Field(d, b), RadioButton).Checked) + 1
+                                            CType(ReportTests.Field(d, "RadioButton2"), RadioButton).Checked = True
+                                            ReportTests.Accept(d)
+                                        End Sub
+        Assert.Equal({"确认"}, ReportTests.WithDialogs(Sub() Run(p, "COMM_OPTION"), choose, DialogResult.No))
+        Assert.Equal(1, CInt(SqlHelper.ExecuteScalar(f.TheItem.Connection, CommandType.Text, "SELECT COUNT(*) FROM dbo.ItemReports WHERE OptionObject IS NOT NULL AND Name = N'" & name & "'")))
+        ' Opened again it shows way 2; left as it is, nothing changed and no rebuild is offered.
+        Assert.Empty(ReportTests.WithDialogs(Sub() Run(p, "COMM_OPTION"), choose, DialogResult.No))
+        Assert.Equal(2, way)
         ItemTests.Close(f)
     End Sub
 End Class

@@ -17,7 +17,10 @@ Public Class ReportTests
         Dim reports As String = IO.Path.Combine(Application.StartupPath, "Reports")
         IO.Directory.CreateDirectory(reports)
         For Each file As String In IO.Directory.GetFiles(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Reports"))
-            IO.File.Copy(file, IO.Path.Combine(reports, IO.Path.GetFileName(file)), True)
+            ' A new file each time: a plug-in already loaded keeps the one it was loaded from.
+            Dim target As String = IO.Path.Combine(reports, IO.Path.GetFileName(file))
+            IO.File.Delete(target)
+            IO.File.Copy(file, target)
         Next
         Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
         Dim item As ItemModule = f.TheItem
@@ -55,6 +58,16 @@ Public Class ReportTests
         Dim row As Integer = list.FindRow(name, list.Rows.Fixed, 1, True, True, False)
         Assert.True(row > 0, name & " is not listed")
         list.Row = row
+        Dim shown As List(Of String) = WithDialogs(Sub() p.GetType().GetMethod("m_Flex_DoubleClick", Flags).Invoke(p, New Object() {list, EventArgs.Empty}), fill, answer)
+        If captions IsNot Nothing Then captions.AddRange(shown)
+        Return CType(Field(p, "m_Grid"), AxCELL50Lib.AxCell)
+    End Function
+
+    ''' <summary>
+    ''' Runs an action; each dialog it opens is given to fill when one is passed, else accepted with its 确定 button;
+    ''' message boxes get answer. Gives the message boxes' captions.
+    ''' </summary>
+    Friend Shared Function WithDialogs(ByVal action As Action, Optional ByVal fill As Action(Of Form) = Nothing, Optional ByVal answer As DialogResult = DialogResult.Yes) As List(Of String)
         Dim seen As New List(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
@@ -71,12 +84,14 @@ Public Class ReportTests
                                End Sub
         timer.Start()
         Try
-            Dim shown As List(Of String) = MessageBoxes.CloseAll(Sub() p.GetType().GetMethod("m_Flex_DoubleClick", Flags).Invoke(p, New Object() {list, EventArgs.Empty}), answer)
-            If captions IsNot Nothing Then captions.AddRange(shown)
+            Return MessageBoxes.CloseAll(action, answer)
         Finally
             timer.Dispose()
+            ' Some dialogs only hide themselves; left open, they crash the test host at its end.
+            For Each d As Form In seen
+                d.Dispose()
+            Next
         End Try
-        Return CType(Field(p, "m_Grid"), AxCELL50Lib.AxCell)
     End Function
 
     ''' <summary>Presses the dialog's 确定 button.</summary>
