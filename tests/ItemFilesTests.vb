@@ -85,7 +85,7 @@ Public Class ItemFilesTests
     ''' <summary>
     ''' Answers a file dialog of the window's FormMain with the file, as typed into its name box.
     ''' </summary>
-    Private Shared Function PickFile(ByVal dialog As FileDialog, ByVal file As String) As Action(Of Form)
+    Friend Shared Function PickFile(ByVal dialog As FileDialog, ByVal file As String) As Action(Of Form)
         Return Sub(f As Form)
                    Dim t As Type = GetType(FileDialog)
                    CType(t.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), ComboBox).Text = file

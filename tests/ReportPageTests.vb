@@ -24,6 +24,11 @@ Public Class ReportPageTests
         p.GetType().GetMethod("m_Flex_MouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p, New Object() {list, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
     End Sub
 
+    ''' <summary>Answers a save dialog with the file, as typed into its name box.</summary>
+    Private Shared Function SaveAs(ByVal file As String) As Action(Of Form)
+        Return Sub(d) ItemFilesTests.PickFile(d.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Select(Function(x) x.GetValue(d)).OfType(Of FileDialog)().First(), file)(d)
+    End Function
+
     Private Shared Function Names(ByVal list As C1FlexGrid) As String()
         Return Enumerable.Range(list.Rows.Fixed, list.Rows.Count - list.Rows.Fixed).Select(Function(r) CStr(list(r, 1))).ToArray()
     End Function
@@ -85,6 +90,49 @@ Public Class ReportPageTests
         ' Opened again it shows way 2; left as it is, nothing changed and no rebuild is offered.
         Assert.Empty(ReportTests.WithDialogs(Sub() Run(p, "COMM_OPTION"), choose, DialogResult.No))
         Assert.Equal(2, way)
+        ItemTests.Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub BatchMakesEachReportMarkedForPrintingWhichIsThenPrintedAndExported()
+        Dim f As FormItem = ReportTests.Open()
+        Const name As String = "D01-1、人工单价表"
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemReports SET IsPrint = 0 WHERE Name <> N'" & name & "'")
+        Dim p As PReport = ReportTests.Page(f)
+        Dim showAll As CheckBox = CType(ReportTests.Field(p, "CkbShowAll"), CheckBox)
+        showAll.Checked = True
+        showAll.Checked = False
+        Assert.Equal({name}, Names(Grid(p)))
+        ' 批量生成 makes it into the project's copy and counts its pages.
+        ReportTests.WithDialogs(Sub() CType(ReportTests.Field(p, "BtnCreateBatch"), Button).PerformClick())
+        Dim copy As String = CStr(SqlHelper.ExecuteScalar(f.TheItem.Connection, CommandType.Text, "SELECT TempDataFile FROM dbo.ItemReports WHERE PageSum = 1 AND Name = N'" & name & "'"))
+        Assert.Contains("= R001", IO.File.ReadAllText(copy))
+        Assert.Equal(1, CInt(Grid(p)(1, 3)))
+        ' 批量打印 lists it as made and prints it; 批量导出 gathers its sheet and exports it to an .xls.
+        Dim seen As New List(Of String)
+        Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), f.TheItem.DBName & ".xls")
+        ReportTests.WithDialogs(Sub() CType(ReportTests.Field(p, "btnPrint"), Button).PerformClick(),
+                                Sub(d)
+                                    Dim g As C1FlexGrid = CType(ReportTests.Field(d, "m_Grid"), C1FlexGrid)
+                                    seen.Add(g(1, 2).ToString & " " & g(1, 1).ToString)
+                                    CType(ReportTests.Field(d, "ButtonPrint"), Button).PerformClick()
+                                End Sub)
+        ReportTests.WithDialogs(Sub() CType(ReportTests.Field(p, "btnExportbatch"), Button).PerformClick(),
+                                Sub(d)
+                                    If TypeOf d Is frmCellBatchExport Then
+                                        seen.Add(ReportTests.Text(CType(ReportTests.Field(d, "m_Grid"), AxCELL50Lib.AxCell)).Split(CChar(vbLf))(3))
+                                        ' Clicked after this tick, so the save dialog it opens is answered too.
+                                        d.BeginInvoke(New Action(AddressOf CType(ReportTests.Field(d, "btnOK"), Button).PerformClick))
+                                    Else
+                                        SaveAs(xls)(d)
+                                    End If
+                                End Sub)
+        Assert.Equal({name & " True", "1|R001|工长|工时|10.00"}, seen)
+        Assert.Contains("工长", IO.File.ReadAllText(xls))
+        ' 另存为 exports the report shown.
+        Dim one As String = IO.Path.ChangeExtension(copy, ".xls")
+        ReportTests.WithDialogs(Sub() Run(p, "COMM_SAVEAS"), SaveAs(one))
+        Assert.Contains("人工单价表", IO.File.ReadAllText(one))
         ItemTests.Close(f)
     End Sub
 End Class

@@ -68,11 +68,16 @@ Public Class ReportTests
     ''' message boxes get answer. Gives the message boxes' captions.
     ''' </summary>
     Friend Shared Function WithDialogs(ByVal action As Action, Optional ByVal fill As Action(Of Form) = Nothing, Optional ByVal answer As DialogResult = DialogResult.Yes) As List(Of String)
-        Dim seen As New List(Of Form)
+        Dim seen As New List(Of Form), shown As New List(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    For Each d As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                        If d.Modal AndAlso d.Visible AndAlso d.GetType().Name <> "MessageBoxForm" AndAlso Not seen.Contains(d) Then
+                                           ' Answered on the next tick, once its modal loop runs.
+                                           If Not shown.Contains(d) Then
+                                               shown.Add(d)
+                                               Continue For
+                                           End If
                                            seen.Add(d)
                                            If fill IsNot Nothing Then
                                                fill(d)
