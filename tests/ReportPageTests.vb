@@ -135,4 +135,23 @@ Public Class ReportPageTests
         Assert.Contains("人工单价表", IO.File.ReadAllText(one))
         ItemTests.Close(f)
     End Sub
+
+    <Fact>
+    Public Sub OrderAndPrintMarksAreTakenFromAnotherProject()
+        Const name As String = "D01-1、人工单价表"
+        Dim other As String = ModuleTests.NewProject()
+        DBUtility.TalreliaMasterDetailNew(other, DBUtility.GetDataDir(), "报表" & other.Substring(4, 8), 0, FoundationConnstr.UserName, CanDoEnum.AllEnum)
+        SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, "UPDATE " & other & ".dbo.ItemReports SET SmallOrder = 0 WHERE Name = N'" & name & "'")
+        Dim f As FormItem = ReportTests.Open()
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemReports SET IsPrint = 0 WHERE Name = N'" & name & "'")
+        Dim p As PReport = ReportTests.Page(f)
+        ' 引用同类项目报表列表: the chosen project's order, and its print mark where this one has none.
+        ReportTests.WithDialogs(Sub() Run(p, "COMM_ListManage"), Sub(d)
+                                                                    Dim g As C1FlexGrid = CType(ReportTests.Field(d, "ItemListGrid"), C1FlexGrid)
+                                                                    g.Row = Enumerable.Range(1, g.Rows.Count - 1).First(Function(r) CStr(g.Rows(r).UserData) = other)
+                                                                    d.GetType().GetMethod("ItemListGrid_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(d, New Object() {g, EventArgs.Empty})
+                                                                End Sub)
+        Assert.Equal(name, Names(Grid(p))(0))
+        ItemTests.Close(f)
+    End Sub
 End Class
