@@ -1412,3 +1412,25 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D07、计日工人�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D08、计日工材料单价计算表', 833, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D09、计日工机械单价计算表', 834, 1)
 GO
+
+-- Issue 11: price analysis reports (008 B01-B05; also called by 011, 015, 002)
+-- The bill lines that use a price, in bill order, for the price analysis reports: @Lx 0 all, 1 the group (ProjTableSort) @Id,
+-- 2 the fee category @Id, 3 the price @Id, 4 the category type (FetchFeeSortType) @Id. @Repeat (each use printed) is the caller's.
+CREATE PROCEDURE dbo.PR_Report_ProjPrice @Repeat int, @Lx int, @Id int AS
+SELECT P.PriceID, P.PriceCode, P.Name, P.Unit, P.Unit AS DeUnit, P.Price, ISNULL(P.FeeSortID, -1) AS FeeSortID, P.ConstructPlan,
+    T.SortID, T.TreeID, T.Code, T.ItemCode, T.Amount
+FROM dbo.ProjTable T JOIN dbo.ProjPrice P ON P.PriceID = T.PriceID JOIN dbo.ProjTableSort S ON S.SortID = T.SortID
+    LEFT JOIN dbo.ItemFetchFeeSort F ON F.FeeSortID = P.FeeSortID
+WHERE @Lx = 0 OR (@Lx = 1 AND T.SortID = @Id) OR (@Lx = 2 AND P.FeeSortID = @Id) OR (@Lx = 3 AND P.PriceID = @Id)
+    OR (@Lx = 4 AND F.FetchFeeSortType = @Id)
+ORDER BY S.SmallOrder, S.SortID, T.TreeCode
+GO
+-- A unit without its leading number ('100m3' gives 'm3').
+CREATE FUNCTION dbo.FUN_GetUnitMain (@Unit varchar(50)) RETURNS varchar(50) AS
+BEGIN
+    DECLARE @i int
+    SET @i = 0
+    WHILE @i < LEN(ISNULL(@Unit, '')) AND CHARINDEX(SUBSTRING(@Unit, @i + 1, 1), '0123456789.') > 0 SET @i = @i + 1
+    RETURN SUBSTRING(ISNULL(@Unit, ''), @i + 1, 50)
+END
+GO
