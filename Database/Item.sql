@@ -1218,10 +1218,11 @@ FROM dbo.ProjPriceDetail PD LEFT JOIN (SELECT ManualCode AS Code, Name, Unit FRO
 WHERE PD.PriceID = @PriceId ORDER BY ISNULL(PD.SmallOrder, 2147483647), PD.GljId
 GO
 -- The shown fees of a price's category (TreeID, UserCode, Name, Unit, Amount = the sum entered by hand or the rate, Price, Total,
--- Custom = entered by hand, GljSort -1).
+-- Custom = entered by hand, GljSort -1, NameNew and NameSort as the lines have them).
 CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectPriceFee @PriceId int AS
 SELECT F.TreeID, F.UserCode, F.Name, F.Unit, CAST(ISNULL(PF.FeeSum, F.Fee) AS decimal(25,4)) AS Amount, CAST(NULL AS decimal(18,4)) AS Price,
-    CAST(0 AS decimal(25,4)) AS Total, CAST(CASE WHEN PF.PriceId IS NULL THEN 0 ELSE 1 END AS bit) AS Custom, -1 AS GljSort
+    CAST(0 AS decimal(25,4)) AS Total, CAST(CASE WHEN PF.PriceId IS NULL THEN 0 ELSE 1 END AS bit) AS Custom, -1 AS GljSort,
+    CAST(NULL AS nvarchar(100)) AS NameNew, CAST(NULL AS nvarchar(100)) AS NameSort
 FROM dbo.ProjPrice P JOIN dbo.ItemFetchFee F ON F.FeeSortID = P.FeeSortID
     LEFT JOIN dbo.ProjPriceFee PF ON PF.PriceId = P.PriceID AND PF.FeeTreeId = F.TreeID
 WHERE P.PriceID = @PriceId AND ISNULL(F.IsShow, 1) = 1 ORDER BY F.TreeCode
