@@ -1412,3 +1412,21 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D07、计日工人�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D08、计日工材料单价计算表', 833, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D09、计日工机械单价计算表', 834, 1)
 GO
+
+-- Issue 11: 分组工程报价组成表 and 工程单价汇总表 (008 C01-C05, 015 5.2.1-08/-10)
+-- A price's machine lines split into their classes (@Kind 1 一类费, 3 三类费, else 二类费), Σ amount × the machine's class total
+-- per unit of the price; and the name of the category's fee on {机械使用费}, which the class totals divide.
+CREATE PROCEDURE dbo.PR_Report_SumProjPriceOnePrice @PriceId int, @Kind int AS
+SELECT SUM(PD.Amount * CASE @Kind WHEN 1 THEN M.OneTotol WHEN 3 THEN M.ThreeTotol ELSE M.TwoTotol END) AS Total,
+    (SELECT TOP 1 F.Name FROM dbo.ProjPrice P, dbo.ItemFetchFee F WHERE P.PriceID = @PriceId AND F.FeeSortID = P.FeeSortID
+        AND F.CalBase = '{机械使用费}' ORDER BY F.TreeCode) AS Name
+FROM dbo.ProjPriceDetail PD, dbo.PriceMachine M WHERE PD.PriceID = @PriceId AND M.MachineCode = PD.GljCode
+GO
+-- The same for a semi-price (砂石料, 中间单价) by its code.
+CREATE PROCEDURE dbo.PR_Report_SumProjPriceOnePrice_semiRation @PriceCode varchar(20), @Kind int AS
+SELECT SUM(ISNULL(D.NewAmount, 0) * ISNULL(R.Amount, 0) * CASE @Kind WHEN 1 THEN M.OneTotol WHEN 3 THEN M.ThreeTotol ELSE M.TwoTotol END) AS Total,
+    (SELECT TOP 1 F.Name FROM dbo.ProjSemiPrice P, dbo.ItemFetchFee F WHERE P.PriceCode = @PriceCode AND F.FeeSortID = P.FeeSortID
+        AND F.CalBase = '{机械使用费}' ORDER BY F.TreeCode) AS Name
+FROM dbo.ProjSemiRation R, dbo.ProjSemiRationDetail D, dbo.PriceMachine M
+WHERE R.PriceCode = @PriceCode AND D.RationID = R.RationID AND M.MachineCode = D.GljCode
+GO
