@@ -212,7 +212,7 @@ Public MustInherit Class ReportBase
     Protected Function GeteOptionAddPar() As String
         Dim SelValue As Object = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, "select ParAdd from  dbo.ItemReports where Name=@Name", _
             New SqlParameter("@Name", SqlDbType.VarChar, 100) With {.Value = If(ReportName, String.Empty)}).Tables(0).Rows(0)(0)
-        Return SelValue
+        Return SelValue & ""
     End Function
 
     Protected Function SaveOptionAddPar(ByVal o As String)

@@ -132,7 +132,7 @@ Public Class ReportProjPrice01_RationDivNum
         ElseIf readValue = "1" Then
             IsShowMatFee = True
         Else
-            If MessageBox.Show("材料费及未计价装置性材料费项目可设置不显示，是否显示？", "打印", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+            If MessageBox.Show("材料费及未计价装置性材料费项目可设置不显示，是否显示？", "打印", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 readValue = "1"
                 IsShowMatFee = True
             Else

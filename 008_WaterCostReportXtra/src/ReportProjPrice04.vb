@@ -420,7 +420,7 @@ Public Class ReportProjPrice04
 
                         '汇总主材
                         Dim sqlSum As String = String.Format(Resource.Items("Report_ProjPrice_SumMaterial"), GLJPriceID, 1)
-                        Dim dsSum As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlSum).Tables(1)
+                        Dim dsSum As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlSum).Tables(0)
                         ' The main-material list is copied so each item starts from zero amounts.
                         ' When blnUsed is off, every main material is listed, and the ones the
                         ' item uses take amount, price, total and unit from the summary, matched

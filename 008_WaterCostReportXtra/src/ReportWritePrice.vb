@@ -1477,7 +1477,7 @@ lab:
                         ' fee rows after it take zcfprice and rgfprice as their totals. A fee row
                         ' whose treeid is missing from ItemFetchFee raises into the outer Catch
                         ' and ends the report.
-                        Dim i_del As Integer = 0
+                        Dim i_del As Integer = -1
                         For k As Integer = 0 To FeeBase.Rows.Count - 1
                             dtFeeChaList.DefaultView.RowFilter = "treeid=" & FeeBase.Rows(k).Item(0)
                             If dtFeeChaList.DefaultView(0).Item("calbase") = "{价差}" Then
@@ -1486,12 +1486,14 @@ lab:
                         Next
                         ' Errors here are ignored. Any assignment made before the error stays, and
                         ' the row is then not removed.
+                        If i_del >= 0 Then
                         Try
                             FeeBase.Rows(i_del + 1).Item("total") = zcfprice
                             FeeBase.Rows(i_del + 2).Item("total") = rgfprice
                             FeeBase.Rows.Remove(FeeBase.Rows(i_del))
                         Catch ex As Exception
                         End Try
+                        End If
 
                         ReportCommon.InsertCopy(cell, curSheet, icm, -1, RowPageCount, RowTextCount, ColCount, ColumnCount, True)
                         ReportCommon.ReportFillHeadBotton_20121119(_item, cell, curSheet, FeeRow, icm * RowPageCount + 1, icm * RowPageCount + ColCount, icm * RowPageCount + ColCount + RowTextCount, (icm + 1) * RowPageCount, intReport <> 0)
