@@ -1,4 +1,4 @@
-Partial Class frmClassList
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmClassList
     Inherits WaterCost.Win.InheritsForms
 
     'Form overrides dispose to clean up the component list.
