@@ -64,7 +64,7 @@ Public Class SumReportTests
     <InlineData("5.2.1-08、工程单价汇总表（仅安装）", "UPDATE dbo.ProjTableSort SET IsFixture = 1", "500101001001||土方开挖|10001|m3|110.00|60|40|||10")>
     <InlineData("5.2.1-08、工程量清单单价组合表", "", "1|500101001001|土方开挖|m3|4.00|110.00|440.00")>
     <InlineData("5.2.1-09、工程单价费(税)率汇总表", "", "|建筑工程||||10")>
-    <InlineData("5.2.1-09、工程单价费(税)率汇总表(格式1)", "", "XXX")>
+    <InlineData("5.2.1-09、工程单价费(税)率汇总表(格式1)", "", "利润|直接费|10")>
     <InlineData("5.2.1-10、投标人生产电、风、水、砂石基础单价汇总表", "", "1|砂浆|M7.5||100m3|2000|500|||250")>
     Public Sub ListSumReportSplitsThePriceIntoItsFees(ByVal name As String, ByVal setup As String, ByVal expected As String)
         Dim f As FormItem = Open()
