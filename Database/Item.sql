@@ -1412,3 +1412,53 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D07、计日工人�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D08、计日工材料单价计算表', 833, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D09、计日工机械单价计算表', 834, 1)
 GO
+
+-- Issue 11: base price reports (mixes and machines)
+-- A mix's lines: DetailCode, Unit, Price, LimitPrice, NewAmount and Total (NewAmount × Price).
+CREATE PROCEDURE dbo.PR_Report_AssortDetail_SelectALL @AssortCode varchar(20) AS
+SELECT DetailCode, Unit, Price, LimitPrice, ISNULL(NewAmount, 0) AS NewAmount, ISNULL(NewAmount, 0) * Price AS Total
+FROM dbo.PriceAssortDetail WHERE AssortCode = @AssortCode
+GO
+-- The materials the mixes use, once per code and unit: DetailCode, Name, Unit.
+CREATE PROCEDURE dbo.PR_Report_AssortSelectDistinctDetail AS
+SELECT DISTINCT D.DetailCode, ISNULL(M.Name, D.DetailCode) AS Name, D.Unit
+FROM dbo.PriceAssortDetail D LEFT JOIN dbo.PriceMaterial M ON M.MaterialCode = D.DetailCode ORDER BY D.DetailCode, D.Unit
+GO
+-- The machines the rations (lines outside a team or of a computed team, not deleted) and semi prices use.
+CREATE PROCEDURE dbo.PR_Report_PriceMachineSelectAllMachineUsed AS
+SELECT * FROM dbo.PriceMachine
+WHERE (MachineCode IN (SELECT GljCode FROM dbo.ProjRationDetail WHERE (Team = '' OR (Team <> '' AND CalState = 1)) AND Symbol <> 4)
+    OR MachineCode IN (SELECT GljCode FROM dbo.ProjSemiRationDetail)) AND Unit NOT IN ('%', '元')
+ORDER BY MachineCode
+GO
+-- The fee columns of the machine reports (Code, Name, Price, Unit, Sort: 10 first class, 20 labour, 30 material, 40 third class).
+-- @lx 1 each line, 2 the first and third class lines with 人工费 (RGF) and 材料费 (CLF) summed, 3 the class totals A, B, C.
+CREATE PROCEDURE dbo.PR_Report_PriceMachineSelectDistinctDetail @lx int AS
+IF @lx = 3
+    SELECT 'A' AS Code, '一类费用' AS Name, 1.0 AS Price, '元' AS Unit, 10 AS Sort
+    UNION ALL SELECT 'B', '二类费用', 1.0, '元', 20 UNION ALL SELECT 'C', '三类费用', 1.0, '元', 40
+ELSE
+    SELECT Code, Name, Price, Unit, Sort FROM (
+        SELECT D.DetailCode AS Code, MAX(ISNULL(R.Name, M.Name)) AS Name, MAX(D.Price) AS Price, MAX(D.Unit) AS Unit,
+            MIN(CASE WHEN D.Type = 1 THEN 10 WHEN D.Type = 3 THEN 40 WHEN R.ManualCode IS NULL THEN 30 ELSE 20 END) AS Sort
+        FROM dbo.PriceMachineDetail D LEFT JOIN dbo.PriceManual R ON R.ManualCode = D.DetailCode
+            LEFT JOIN dbo.PriceMaterial M ON M.MaterialCode = D.DetailCode
+        WHERE @lx = 1 OR D.Type <> 2 GROUP BY D.DetailCode
+        UNION SELECT 'RGF', '人工费', 1.0, '元', 20 FROM dbo.PriceMachineDetail WHERE @lx = 2 AND Type = 2 AND DetailCode IN (SELECT ManualCode FROM dbo.PriceManual)
+        UNION SELECT 'CLF', '材料费', 1.0, '元', 30 FROM dbo.PriceMachineDetail WHERE @lx = 2 AND Type = 2 AND DetailCode NOT IN (SELECT ManualCode FROM dbo.PriceManual)
+    ) F ORDER BY Sort, Code
+GO
+-- A machine's lines: DetailCode, Amount, Total (NewAmount × Price).
+CREATE PROCEDURE dbo.PR_Report_PriceMachineDetail_SelectAll @MachineCode varchar(20) AS
+SELECT DetailCode, ISNULL(NewAmount, 0) AS Amount, ISNULL(NewAmount, 0) * Price AS Total FROM dbo.PriceMachineDetail WHERE MachineCode = @MachineCode
+GO
+-- The same with the second class labour lines summed as RGF and its material lines as CLF.
+CREATE PROCEDURE dbo.PR_Report_PriceMachineDetail_SelectAllSumManualMaterial @MachineCode varchar(20) AS
+SELECT DetailCode, ISNULL(NewAmount, 0) AS Amount, ISNULL(NewAmount, 0) * Price AS Total FROM dbo.PriceMachineDetail
+WHERE MachineCode = @MachineCode AND Type <> 2
+UNION ALL SELECT Code, 0, SUM(Total) FROM (SELECT CASE WHEN DetailCode IN (SELECT ManualCode FROM dbo.PriceManual) THEN 'RGF' ELSE 'CLF' END AS Code,
+    ISNULL(NewAmount, 0) * Price AS Total FROM dbo.PriceMachineDetail WHERE MachineCode = @MachineCode AND Type = 2) S GROUP BY Code
+GO
+-- D02 reads its formula columns with GeteOptionAddPar, which cannot take a NULL.
+UPDATE dbo.ItemReports SET ParAdd = '' WHERE Name = N'D02、材料单价计算表'
+GO

@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmAssortList
     Inherits WaterCost.Win.InheritsForms
 
