@@ -54,13 +54,13 @@ Public Class BasePriceReportTests
     ''' <summary>Reports that list a table's rows under the template's field row.</summary>
     <Theory>
     <InlineData("D01-1、人工单价表", "1|R001|工长|工时|10.00")>
-    <InlineData("D01、人工预算单价计算表", "2|辅助工资||基本工资×25%||2")>
-    <InlineData("D02、材料单价计算表", "2|M002|柴油|kg|6")>
+    <InlineData("D01、人工预算单价计算表", "2|辅助工资||基本工资×25%||2.00")>
+    <InlineData("D02、材料单价计算表", "2|M002|柴油|kg|6.00")>
     <InlineData("D07、计日工人工单价计算表", "1|工长|工时|10.00|12.00|5.00|60.00")>
     <InlineData("D08、计日工材料单价计算表", "1|材料M001|t|5.00|6.00|10.00|60.00")>
     <InlineData("D09、计日工机械单价计算表", "1|单斗挖掘机|台时|100.00|110.00|2.00|220.00")>
-    <InlineData("5.2.1-12、招标人供应材料价格汇总表", "1|砂||m3|50")>
-    <InlineData("5.2.1-13、投标人自行采购主要材料预算价格汇总表", "2|柴油||kg|6")>
+    <InlineData("5.2.1-12、招标人供应材料价格汇总表", "1|砂||m3|50.00")>
+    <InlineData("5.2.1-13、投标人自行采购主要材料预算价格汇总表", "2|柴油||kg|6.00")>
     Public Sub ListReportsShowEachRow(ByVal name As String, ByVal expected As String)
         Shows(name, expected)
     End Sub
