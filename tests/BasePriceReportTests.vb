@@ -47,7 +47,6 @@ Public Class BasePriceReportTests
                                                                               If save Is Nothing Then ReportTests.Accept(d) Else save.PerformClick()
                                                                           End Sub))
         ItemTests.Close(f)
-        Console.WriteLine(name & Environment.NewLine & text)
         Assert.Contains(expected, text)
     End Sub
 
