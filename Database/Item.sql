@@ -1412,3 +1412,12 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D07、计日工人�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D08、计日工材料单价计算表', 833, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D09、计日工机械单价计算表', 834, 1)
 GO
+
+-- Issue 11: bill of quantities reports (工程量清单, A03/A04)
+-- The bill's rows for the bill of quantities: every row of ProjTable but those under a lump-sum (Contract) item, whose
+-- breakdown the 总价承包项目分解表 lists; callers filter on SortID.
+CREATE PROCEDURE dbo.PR_ProjTable_SelectAllContract AS
+SELECT A.* FROM dbo.ProjTable A WHERE NOT EXISTS (SELECT * FROM dbo.ProjTable C WHERE C.SortID = A.SortID AND C.Contract = 1
+    AND LEN(A.TreeCode) > LEN(C.TreeCode) AND LEFT(A.TreeCode, LEN(C.TreeCode)) = C.TreeCode)
+ORDER BY A.SortID, A.TreeCode
+GO

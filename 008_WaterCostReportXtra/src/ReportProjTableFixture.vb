@@ -128,16 +128,16 @@ endWithW:
 				' Page block m1 starts at row m1 * mTotalSheet. Only its rows up to
 				' mPerRowCount are scanned, and a cell is rewritten only when a placeholder
 				' changed it.
-				For m1 = 0 To mTotalSheet - 1
+				For m1 = 1 To m
 					For k = m1 * mTotalSheet To m1 * mTotalSheet + mPerRowCount
 						For m2 = 1 To .GetCols(curSheet) - 1
 							strText = .GetCellString(m2, k, curSheet) & ""
 							strTmp = strText
 							If InStr(strText, "{pageId}") > 0 Then
-								strText = Replace(strText, "{pageId}", CType(m1 + 1, String))
+								strText = Replace(strText, "{pageId}", CType(m1, String))
 							End If
 							If InStr(strText, "{pageCount}") > 0 Then
-								strText = Replace(strText, "{pageCount}", CType(mTotalSheet, String))
+								strText = Replace(strText, "{pageCount}", CType(m, String))
 							End If
 							If strTmp <> strText Then .SetCellString(m2, k, curSheet, strText)
 						Next
