@@ -11,8 +11,8 @@ INSERT dbo.ItemSetup VALUES (201606, '', 0, 0, 0, 0, 0, '', '', '', '', '', GETD
 GO
 CREATE TABLE dbo.ItemUser (UserName varchar(50) NOT NULL PRIMARY KEY, Ability int NOT NULL DEFAULT 0)
 GO
-CREATE TABLE dbo.ItemReports (Name varchar(100) NOT NULL PRIMARY KEY, SmallOrder int NULL, IsPrint bit NULL, PageBeginID int NULL,
-    PageSum int NULL, exportFileName nvarchar(200) NULL, TempDataFile varchar(200) NULL, ParAdd nvarchar(500) NULL,
+CREATE TABLE dbo.ItemReports (Name varchar(100) NOT NULL PRIMARY KEY, SmallOrder int NULL, IsPrint bit NULL, PageBeginID int NULL DEFAULT 0,
+    PageSum int NULL DEFAULT 0, exportFileName nvarchar(200) NULL DEFAULT '', TempDataFile varchar(200) NULL, ParAdd nvarchar(500) NULL,
     ReportFile image NULL, OptionObject image NULL)
 GO
 CREATE TABLE dbo.ItemFetchFeeSort (FeeSortID int IDENTITY(1,1) NOT NULL, FeeSort varchar(50) NULL, CalFormula varchar(200) NULL,
@@ -1218,10 +1218,11 @@ FROM dbo.ProjPriceDetail PD LEFT JOIN (SELECT ManualCode AS Code, Name, Unit FRO
 WHERE PD.PriceID = @PriceId ORDER BY ISNULL(PD.SmallOrder, 2147483647), PD.GljId
 GO
 -- The shown fees of a price's category (TreeID, UserCode, Name, Unit, Amount = the sum entered by hand or the rate, Price, Total,
--- Custom = entered by hand, GljSort -1).
+-- Custom = entered by hand, GljSort -1, NameNew and NameSort as the lines have them).
 CREATE PROCEDURE dbo.PR_ProjRationDetail_SelectPriceFee @PriceId int AS
 SELECT F.TreeID, F.UserCode, F.Name, F.Unit, CAST(ISNULL(PF.FeeSum, F.Fee) AS decimal(25,4)) AS Amount, CAST(NULL AS decimal(18,4)) AS Price,
-    CAST(0 AS decimal(25,4)) AS Total, CAST(CASE WHEN PF.PriceId IS NULL THEN 0 ELSE 1 END AS bit) AS Custom, -1 AS GljSort
+    CAST(0 AS decimal(25,4)) AS Total, CAST(CASE WHEN PF.PriceId IS NULL THEN 0 ELSE 1 END AS bit) AS Custom, -1 AS GljSort,
+    CAST(NULL AS nvarchar(100)) AS NameNew, CAST(NULL AS nvarchar(100)) AS NameSort
 FROM dbo.ProjPrice P JOIN dbo.ItemFetchFee F ON F.FeeSortID = P.FeeSortID
     LEFT JOIN dbo.ProjPriceFee PF ON PF.PriceId = P.PriceID AND PF.FeeTreeId = F.TreeID
 WHERE P.PriceID = @PriceId AND ISNULL(F.IsShow, 1) = 1 ORDER BY F.TreeCode
@@ -1411,6 +1412,46 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D04、混凝土及�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D07、计日工人工单价计算表', 832, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D08、计日工材料单价计算表', 833, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D09、计日工机械单价计算表', 834, 1)
+GO
+
+-- Issue 11: price analysis reports (008 B01-B05; also called by 011, 015, 002)
+-- The bill lines that use a price, in bill order, for the price analysis reports: @Lx 0 all, 1 the group (ProjTableSort) @Id,
+-- 2 the fee category @Id, 3 the price @Id, 4 the category type (FetchFeeSortType) @Id. @Repeat (each use printed) is the caller's.
+CREATE PROCEDURE dbo.PR_Report_ProjPrice @Repeat int, @Lx int, @Id int AS
+SELECT P.PriceID, P.PriceCode, P.Name, P.Unit, P.Unit AS DeUnit, P.Price, ISNULL(P.FeeSortID, -1) AS FeeSortID, P.ConstructPlan,
+    T.SortID, T.TreeID, T.Code, T.ItemCode, T.Amount
+FROM dbo.ProjTable T JOIN dbo.ProjPrice P ON P.PriceID = T.PriceID JOIN dbo.ProjTableSort S ON S.SortID = T.SortID
+    LEFT JOIN dbo.ItemFetchFeeSort F ON F.FeeSortID = P.FeeSortID
+WHERE @Lx = 0 OR (@Lx = 1 AND T.SortID = @Id) OR (@Lx = 2 AND P.FeeSortID = @Id) OR (@Lx = 3 AND P.PriceID = @Id)
+    OR (@Lx = 4 AND F.FetchFeeSortType = @Id)
+ORDER BY S.SmallOrder, S.SortID, T.TreeCode
+GO
+-- A unit without its leading number ('100m3' gives 'm3').
+CREATE FUNCTION dbo.FUN_GetUnitMain (@Unit varchar(50)) RETURNS varchar(50) AS
+BEGIN
+    DECLARE @i int
+    SET @i = 0
+    WHILE @i < LEN(ISNULL(@Unit, '')) AND CHARINDEX(SUBSTRING(@Unit, @i + 1, 1), '0123456789.') > 0 SET @i = @i + 1
+    RETURN SUBSTRING(ISNULL(@Unit, ''), @i + 1, 50)
+END
+GO
+
+-- Issue 11: 分组工程报价组成表 and 工程单价汇总表 (008 C01-C05, 015 5.2.1-08/-10)
+-- A price's machine lines split into their classes (@Kind 1 一类费, 3 三类费, else 二类费), Σ amount × the machine's class total
+-- per unit of the price; and the name of the category's fee on {机械使用费}, which the class totals divide.
+CREATE PROCEDURE dbo.PR_Report_SumProjPriceOnePrice @PriceId int, @Kind int AS
+SELECT SUM(PD.Amount * CASE @Kind WHEN 1 THEN M.OneTotol WHEN 3 THEN M.ThreeTotol ELSE M.TwoTotol END) AS Total,
+    (SELECT TOP 1 F.Name FROM dbo.ProjPrice P, dbo.ItemFetchFee F WHERE P.PriceID = @PriceId AND F.FeeSortID = P.FeeSortID
+        AND F.CalBase = '{机械使用费}' ORDER BY F.TreeCode) AS Name
+FROM dbo.ProjPriceDetail PD, dbo.PriceMachine M WHERE PD.PriceID = @PriceId AND M.MachineCode = PD.GljCode
+GO
+-- The same for a semi-price (砂石料, 中间单价) by its code.
+CREATE PROCEDURE dbo.PR_Report_SumProjPriceOnePrice_semiRation @PriceCode varchar(20), @Kind int AS
+SELECT SUM(ISNULL(D.NewAmount, 0) * ISNULL(R.Amount, 0) * CASE @Kind WHEN 1 THEN M.OneTotol WHEN 3 THEN M.ThreeTotol ELSE M.TwoTotol END) AS Total,
+    (SELECT TOP 1 F.Name FROM dbo.ProjSemiPrice P, dbo.ItemFetchFee F WHERE P.PriceCode = @PriceCode AND F.FeeSortID = P.FeeSortID
+        AND F.CalBase = '{机械使用费}' ORDER BY F.TreeCode) AS Name
+FROM dbo.ProjSemiRation R, dbo.ProjSemiRationDetail D, dbo.PriceMachine M
+WHERE R.PriceCode = @PriceCode AND D.RationID = R.RationID AND M.MachineCode = D.GljCode
 GO
 
 -- Issue 11: bill of quantities reports (工程量清单, A03/A04)

@@ -74,23 +74,24 @@ public sealed class Rewriter : TSqlFragmentVisitor
     }
 
     /// <summary>The table in FROM that an UPDATE/DELETE target names (by alias or table name), if any.</summary>
-    static NamedTableReference FindTarget(TableReference target, FromClause from)
+    static TableReferenceWithAlias FindTarget(TableReference target, FromClause from)
     {
         if (from == null || target is not NamedTableReference t || t.SchemaObject.SchemaIdentifier != null) return null;
         var name = t.SchemaObject.BaseIdentifier.Value;
-        var all = new List<NamedTableReference>();
+        var all = new List<TableReferenceWithAlias>();
         void Walk(TableReference r)
         {
             switch (r)
             {
                 case NamedTableReference n: all.Add(n); break;
+                case VariableTableReference v: all.Add(v); break;
                 case JoinTableReference j: Walk(j.FirstTableReference); Walk(j.SecondTableReference); break;
                 case JoinParenthesisTableReference p: Walk(p.Join); break;
             }
         }
         foreach (var r in from.TableReferences) Walk(r);
         return all.FirstOrDefault(n => n.Alias != null && n.Alias.Value.Equals(name, StringComparison.OrdinalIgnoreCase))
-            ?? all.FirstOrDefault(n => n.Alias == null && n.SchemaObject.BaseIdentifier.Value.Equals(name, StringComparison.OrdinalIgnoreCase));
+            ?? all.OfType<NamedTableReference>().FirstOrDefault(n => n.Alias == null && n.SchemaObject.BaseIdentifier.Value.Equals(name, StringComparison.OrdinalIgnoreCase));
     }
 
     string TargetName(TableReference target) => target switch
@@ -125,7 +126,7 @@ public sealed class Rewriter : TSqlFragmentVisitor
         var set = $"({string.Join(", ", cols)}) = (SELECT {string.Join(", ", vals)} {from}";
         if (match != null)
         {
-            var corr = Session.Q(match.Alias?.Value ?? match.SchemaObject.BaseIdentifier.Value);
+            var corr = Session.Q(match.Alias?.Value ?? ((NamedTableReference)match).SchemaObject.BaseIdentifier.Value);
             return $"UPDATE {real} AS __u SET {set} WHERE {(where == null ? "" : "(" + where + ") AND ")}{corr}.rowid = __u.rowid) WHERE __u.rowid IN (SELECT {corr}.rowid {from}{(where == null ? "" : " WHERE " + where)})";
         }
         return $"UPDATE {real} SET {set}{(where == null ? "" : " WHERE " + where)}) WHERE EXISTS (SELECT 1 {from}{(where == null ? "" : " WHERE " + where)})";
@@ -141,7 +142,7 @@ public sealed class Rewriter : TSqlFragmentVisitor
         var from = rw.Render(d.FromClause);
         if (match != null)
         {
-            var corr = Session.Q(match.Alias?.Value ?? match.SchemaObject.BaseIdentifier.Value);
+            var corr = Session.Q(match.Alias?.Value ?? ((NamedTableReference)match).SchemaObject.BaseIdentifier.Value);
             return $"DELETE FROM {real} WHERE rowid IN (SELECT {corr}.rowid {from}{(where == null ? "" : " WHERE " + where)})";
         }
         return $"DELETE FROM {real} WHERE EXISTS (SELECT 1 {from}{(where == null ? "" : " WHERE " + where)})";
