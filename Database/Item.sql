@@ -1500,3 +1500,12 @@ WHERE MachineCode = @MachineCode AND Type <> 2
 UNION ALL SELECT Code, 0, SUM(Total) FROM (SELECT CASE WHEN DetailCode IN (SELECT ManualCode FROM dbo.PriceManual) THEN 'RGF' ELSE 'CLF' END AS Code,
     ISNULL(NewAmount, 0) * Price AS Total FROM dbo.PriceMachineDetail WHERE MachineCode = @MachineCode AND Type = 2) S GROUP BY Code
 GO
+
+-- Issue 11: bill of quantities reports (工程量清单, A03/A04)
+-- The bill's rows for the bill of quantities: every row of ProjTable but those under a lump-sum (Contract) item, whose
+-- breakdown the 总价承包项目分解表 lists; callers filter on SortID.
+CREATE PROCEDURE dbo.PR_ProjTable_SelectAllContract AS
+SELECT A.* FROM dbo.ProjTable A WHERE NOT EXISTS (SELECT * FROM dbo.ProjTable C WHERE C.SortID = A.SortID AND C.Contract = 1
+    AND LEN(A.TreeCode) > LEN(C.TreeCode) AND LEFT(A.TreeCode, LEN(C.TreeCode)) = C.TreeCode)
+ORDER BY A.SortID, A.TreeCode
+GO
