@@ -20,14 +20,6 @@ Public Class BillReportTests
 
     Private Shared Sub Check(ByVal name As String, ByVal expected() As String)
         Dim f As FormItem = OpenBill()
-        If name.StartsWith("A03") OrElse name.StartsWith("A05") Then
-            ' Their option (ReportClassBJ) stored beforehand: under Mono the main window closed after their dialog frmClassList.
-            Dim buffer As New IO.MemoryStream
-            Dim o As Object = Activator.CreateInstance(Type.GetType("WaterCost.ReportOption.ReportClassBJ, WaterCost.ReportOption"))
-            Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(buffer, o)
-            SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.StoredProcedure, "dbo.PR_ItemReports_SetOption",
-                New SqlClient.SqlParameter("@Name", name), New SqlClient.SqlParameter("@OptionObject", buffer.ToArray()))
-        End If
         Dim text As String
         Try
             text = ReportTests.Text(ReportTests.Generate(f, name))

@@ -1,4 +1,4 @@
-Partial Class frmClassList
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmClassList
     Inherits WaterCost.Win.InheritsForms
 
     'Form 重写 Dispose，以清理组件列表。 
