@@ -10,7 +10,7 @@ Public Class BillTests
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
     ''' <summary>A member of a page or dialog (a field, or the property of a WithEvents field).</summary>
-    Private Shared Function M(ByVal o As Object, ByVal name As String) As Object
+    Friend Shared Function M(ByVal o As Object, ByVal name As String) As Object
         Dim p As PropertyInfo = o.GetType().GetProperty(name, Flags)
         If p IsNot Nothing Then Return p.GetValue(o)
         Return o.GetType().GetField(name, Flags).GetValue(o)

@@ -40,12 +40,6 @@ Public Class ReportTests
         Return CType(ItemTests.Show(f, "PageAllTotal"), PReport)
     End Function
 
-    Friend Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Dim p As PropertyInfo = o.GetType().GetProperty(name, Flags)
-        If p IsNot Nothing Then Return p.GetValue(o)
-        Return o.GetType().GetField(name, Flags).GetValue(o)
-    End Function
-
     ''' <summary>
     ''' Makes the named report as a double click on its row of the list does. Each options dialog it opens is given to
     ''' fill when one is passed, else accepted with its 确定 button; message boxes get answer. Gives the sheet control;
@@ -54,13 +48,13 @@ Public Class ReportTests
     Friend Shared Function Generate(ByVal f As FormItem, ByVal name As String, Optional ByVal fill As Action(Of Form) = Nothing,
                                     Optional ByVal answer As DialogResult = DialogResult.Yes, Optional ByVal captions As List(Of String) = Nothing) As AxCELL50Lib.AxCell
         Dim p As PReport = Page(f)
-        Dim list As C1FlexGrid = CType(Field(p, "m_Flex"), C1FlexGrid)
+        Dim list As C1FlexGrid = CType(BillTests.M(p, "m_Flex"), C1FlexGrid)
         Dim row As Integer = list.FindRow(name, list.Rows.Fixed, 1, True, True, False)
         Assert.True(row > 0, name & " is not listed")
         list.Row = row
         Dim shown As List(Of String) = WithDialogs(Sub() p.GetType().GetMethod("m_Flex_DoubleClick", Flags).Invoke(p, New Object() {list, EventArgs.Empty}), fill, answer)
         If captions IsNot Nothing Then captions.AddRange(shown)
-        Return CType(Field(p, "m_Grid"), AxCELL50Lib.AxCell)
+        Return CType(BillTests.M(p, "m_Grid"), AxCELL50Lib.AxCell)
     End Function
 
     ''' <summary>
