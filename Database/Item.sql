@@ -69,6 +69,9 @@ CREATE TABLE dbo.PriceManualAppend (id int NOT NULL PRIMARY KEY, item nvarchar(2
 GO
 CREATE TABLE dbo.PriceManualArea (ID int NOT NULL PRIMARY KEY, AreaName varchar(20) NULL, AreaQuotiety float NULL)
 GO
+-- The areas a labour's 地区类别 picks (PriceManual.ManualAreaDic; new labour gets 1), with a plain coefficient.
+INSERT dbo.PriceManualArea (ID, AreaName, AreaQuotiety) VALUES (1, '一类地区', 1), (2, '二类地区', 1), (3, '三类地区', 1), (4, '四类地区', 1), (5, '五类地区', 1)
+GO
 CREATE TABLE dbo.PriceManualAuxiliary (id int NOT NULL PRIMARY KEY, item varchar(20) NULL, Hinge float NULL, WaterAndRiver float NULL)
 GO
 CREATE TABLE dbo.PriceManualBase (ID int NOT NULL PRIMARY KEY, GljCode varchar(20) NULL, Name varchar(20) NULL, Unit varchar(20) NULL,

@@ -16,7 +16,6 @@ Public Class BasePriceReportTests
             "INSERT dbo.PriceMaterial (MaterialCode, Name, Unit, Price, MasterGive) VALUES ('M003', '砂', 'm3', 50, 1) " &
             "INSERT dbo.PriceMaterial (MaterialCode, Name, Unit, Price, MasterGive) VALUES ('M101', '折旧费', '元', 1, 0) " &
             "UPDATE dbo.PriceMaterial SET NameNew = Name, NameSort = '', Memo = '', IsMainMaterial = 1 " &
-            "UPDATE dbo.PriceManual SET AreaKind = 0 " &
             "INSERT dbo.PriceManualCal (TreeCode, GljCode, UserCode, Name, Unit, CalBase, Price) VALUES ('1', 'R001', '1', '基本工资', '元', '800×12÷250', 8) " &
             "INSERT dbo.PriceManualCal (TreeCode, GljCode, UserCode, Name, Unit, CalBase, Price) VALUES ('2', 'R001', '2', '辅助工资', '元', '基本工资×25%', 2) " &
             "INSERT dbo.PriceMachine (MachineCode, Name, GGName, GGNumberName, Unit, Memo) VALUES ('J001', '单斗挖掘机', '单斗挖掘机', '1m3', '台时', '') " &

@@ -119,17 +119,21 @@ Public Class ItemTests
         Using item As New ItemModule(dbName, CanDoEnum.AllEnum)
             Dim row As DataRow = FoundationTests.Add(New PriceManual(item.Connection), PriceManual.ColManualCode, "R001", PriceManual.ColName, "工长", PriceManual.ColPrice, 12.5D)
             Assert.False(row.HasErrors, row.RowError)
+            ' Another user of the project: the import offers to clear the project's users (清除项目用户).
+            SqlHelper.ExecuteNonQuery(item.Connection, CommandType.Text, "INSERT dbo.ItemUser (UserName, Ability) VALUES ('other', 1)")
         End Using
         Dim file As String = IO.Path.Combine(DBUtility.GetDataDir(), dbName & ".kyn")
         Assert.True(DBUtility.BackupDataBase(dbName, file))
         Dim imported As String = Nothing
-        MessageBoxes.CloseAll(Sub() imported = OpenItemDlg.ImportItem(file, DBUtility.GetDataDir()), DialogResult.No)
+        MessageBoxes.CloseAll(Sub() imported = OpenItemDlg.ImportItem(file, DBUtility.GetDataDir()), DialogResult.Yes)
         Assert.NotEqual("", imported)
         Assert.NotEqual(dbName, imported)
         For Each table As String In {"PriceManual", "ItemSetup", "ProjPrice", "ItemFetchFeeSort"}
             Assert.Equal(Count(dbName, table), Count(imported, table))
         Next
         Assert.Equal(1, Count(imported, "PriceManual"))
+        ' Cleared, the project has its owner alone, registered once.
+        Assert.Equal(1, Convert.ToInt32(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, "SELECT COUNT(*) FROM master.dbo.TalreliaDetail WHERE ItemDBName = @db", New SqlParameter("@db", imported))))
     End Sub
 
     <Fact>

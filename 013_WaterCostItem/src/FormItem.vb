@@ -738,7 +738,8 @@ Public Class FormItem
 
     ''' <summary>
     ''' Every Activated adds the three links to the parent toolbar, and every Deactivate removes
-    ''' them. The two must stay paired or the links are duplicated.
+    ''' them. The two must stay paired or the links are duplicated; Closed removes them too, as
+    ''' Mono raises no Deactivate when the last MDI child closes.
     ''' </summary>
     Private Sub FormItem_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         C1HolderItemChild.StateUpdateOnIdle = True
@@ -772,6 +773,7 @@ Public Class FormItem
         End If
         ConfigManager.Write("ItemSetting", Me._setting)
         m_Parent.SetRecentItem(m_Item.DBName, m_Item.TheProperty.ItemName)
+        RemoveToolbar()
     End Sub
 
     ''' <summary>
