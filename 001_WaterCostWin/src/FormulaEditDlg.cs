@@ -538,14 +538,18 @@ namespace WaterCost.Win
                 this.ListBoxConst.Items.Clear();
                 
                 string[] constNames = this.GetConstNames();
+                if ((this.m_Names == null))
+                {
+                    this.m_Names = new StringCollection();
+                }
                 int first = 0;
                 int index;
                 for (index = first; (index <= (constNames.Length - 1)); index = (index + 1))
                 {
                     // Constant names are added to the same collection the caller passed in, so the
                     // check on confirm accepts them. The caller's collection keeps these extra
-                    // entries after the dialog closes. This line needs a non-null list whenever
-                    // constants are requested.
+                    // entries after the dialog closes. A null list is replaced by a new collection
+                    // before this loop.
                     m_Names.Add(constNames[index]);
                 }
                 // The right-hand list shows the same names that were just added to the allowed
@@ -706,7 +710,7 @@ namespace WaterCost.Win
             {
                 // Each name must match an entry exactly, because StringCollection.Contains
                 // compares strings case-sensitively. One unknown name rejects the whole formula.
-                if (!list.Contains(names[index]))
+                if (((list == null) || !list.Contains(names[index])))
                 {
                     return false;
                 }
