@@ -127,8 +127,8 @@ namespace WaterCost.ReportXtra_0903
                                 }
                         }
                     // Clears the template text rows so that data can be written into empty cells.
-                    // The column range stops at ColCount - 1.
-                    if (Clear) CELL.ClearArea(1, RowBegin, ColCount - 1, RowBegin + RowTextCount - 1, curSheet, 1);
+                    // The column range stops at ColCount.
+                    if (Clear) CELL.ClearArea(1, RowBegin, ColCount, RowBegin + RowTextCount - 1, curSheet, 1);
                     CELL = null;
                 }
             catch (Exception exception)
