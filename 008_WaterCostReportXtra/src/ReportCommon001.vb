@@ -195,7 +195,7 @@ Public Class ReportCommon001
                 If Clear Then  '首先应该清除内容
                     ' The field row is cleared as well; data filling starts at RowBegin and
                     ' overwrites it.
-                    .ClearArea(1, RowBegin, ColCount - 1, RowBegin + RowTextCount - 1, curSheet, 1)
+                    .ClearArea(1, RowBegin, ColCount, RowBegin + RowTextCount - 1, curSheet, 1)
                 End If
             End With
         Catch ex As Exception
