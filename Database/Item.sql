@@ -1136,7 +1136,7 @@ UPDATE dbo.ProjSemiRationDetail SET CalState = 1 WHERE GljID IN (SELECT MIN(GljI
 UPDATE dbo.ProjSemiRationDetail SET SmallOrder = GljID WHERE RationID IN (SELECT RationID FROM #ReplaceRation) AND SmallOrder IS NULL
 GO
 
--- Issue 10: compute and fee engine (ProjFee and the compute chain) and FSD
+-- compute and fee engine (ProjFee and the compute chain) and FSD
 -- The number a unit starts with: '100m3' gives 100, 'm3' (no number) 1.
 CREATE FUNCTION dbo.FUN_GetUnitPreNum (@Unit varchar(50)) RETURNS decimal(18,4) AS
 BEGIN
@@ -1331,13 +1331,13 @@ UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.AssortC
 UPDATE X SET Amount = ISNULL((SELECT A.Amount FROM @A A WHERE A.Code = X.PriceCode), 0) FROM dbo.ProjSemiPrice X
 GO
 
--- Issue 10: bill of quantities page (PPriceCtr)
+-- bill of quantities page (PPriceCtr)
 -- ReplaceAssort: per library and ration code, each mix ratio the project's rations use and the one chosen to replace it.
 CREATE TABLE dbo.ItemAssortChange (RationSort int NOT NULL, RationCode varchar(50) NOT NULL, AssortCode varchar(20) NOT NULL,
     AssortCodeChange varchar(20) NULL, PRIMARY KEY (RationSort, RationCode, AssortCode))
 GO
 
--- Issue 11: ItemReports rows of 015 (WaterCost.ReportList)
+-- ItemReports rows of 015 (WaterCost.ReportList)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'5.2.1-01、工程量清单报价总表', 501, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'5.2.1-02、总说明', 502, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'5.2.1-03-1、工程项目总价表', 503, 1)
@@ -1371,7 +1371,7 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'5.2.1-18、措施�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'5.2.1-19、措施项目清单表(总价承包)', 531, 1)
 GO
 
--- Issue 11: ItemReports rows of 002 and 011 (a report is listed only when its Name has a row)
+-- ItemReports rows of 002 and 011 (a report is listed only when its Name has a row)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B04、价差明细', 40, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B04、价差明细（甲供材料明细）', 41, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B04-05、价差明细(表尾增加主材)', 45, 1)
@@ -1380,7 +1380,7 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B07、价差明细(�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B09、子单价分析表', 90, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES ('B10、单价分析表(定额单列，主材单列)', 100, 1)
 
--- Issue 11: ItemReports rows of 008 (WaterCost.ReportXtra)
+-- ItemReports rows of 008 (WaterCost.ReportXtra)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'A02、工程量清单汇总表(含设备价)', 801, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'A03、工程量清单表', 802, 1)
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'A04、工程量清单(含设备价)', 803, 1)
@@ -1417,7 +1417,7 @@ INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D08、计日工材�
 INSERT dbo.ItemReports (Name, SmallOrder, IsPrint) VALUES (N'D09、计日工机械单价计算表', 834, 1)
 GO
 
--- Issue 11: price analysis reports (008 B01-B05; also called by 011, 015, 002)
+-- price analysis reports (008 B01-B05; also called by 011, 015, 002)
 -- The bill lines that use a price, in bill order, for the price analysis reports: @Lx 0 all, 1 the group (ProjTableSort) @Id,
 -- 2 the fee category @Id, 3 the price @Id, 4 the category type (FetchFeeSortType) @Id. @Repeat (each use printed) is the caller's.
 CREATE PROCEDURE dbo.PR_Report_ProjPrice @Repeat int, @Lx int, @Id int AS
@@ -1439,7 +1439,7 @@ BEGIN
 END
 GO
 
--- Issue 11: 分组工程报价组成表 and 工程单价汇总表 (008 C01-C05, 015 5.2.1-08/-10)
+-- 分组工程报价组成表 and 工程单价汇总表 (008 C01-C05, 015 5.2.1-08/-10)
 -- A price's machine lines split into their classes (@Kind 1 一类费, 3 三类费, else 二类费), Σ amount × the machine's class total
 -- per unit of the price; and the name of the category's fee on {机械使用费}, which the class totals divide.
 CREATE PROCEDURE dbo.PR_Report_SumProjPriceOnePrice @PriceId int, @Kind int AS
@@ -1457,7 +1457,7 @@ FROM dbo.ProjSemiRation R, dbo.ProjSemiRationDetail D, dbo.PriceMachine M
 WHERE R.PriceCode = @PriceCode AND D.RationID = R.RationID AND M.MachineCode = D.GljCode
 GO
 
--- Issue 11: base price reports (mixes and machines)
+-- base price reports (mixes and machines)
 -- A mix's lines: DetailCode, Unit, Price, LimitPrice, NewAmount and Total (NewAmount × Price).
 CREATE PROCEDURE dbo.PR_Report_AssortDetail_SelectALL @AssortCode varchar(20) AS
 SELECT DetailCode, Unit, Price, LimitPrice, ISNULL(NewAmount, 0) AS NewAmount, ISNULL(NewAmount, 0) * Price AS Total
@@ -1504,7 +1504,7 @@ UNION ALL SELECT Code, 0, SUM(Total) FROM (SELECT CASE WHEN DetailCode IN (SELEC
     ISNULL(NewAmount, 0) * Price AS Total FROM dbo.PriceMachineDetail WHERE MachineCode = @MachineCode AND Type = 2) S GROUP BY Code
 GO
 
--- Issue 11: bill of quantities reports (工程量清单, A03/A04)
+-- bill of quantities reports (工程量清单, A03/A04)
 -- The bill's rows for the bill of quantities: every row of ProjTable but those under a lump-sum (Contract) item, whose
 -- breakdown the 总价承包项目分解表 lists; callers filter on SortID.
 CREATE PROCEDURE dbo.PR_ProjTable_SelectAllContract AS
