@@ -80,7 +80,7 @@ Public Class ComputeTests
         Dim f As FormItem = ItemTests.Open(ModuleTests.NewProject())
         Dim sortId As Integer = NewProject(f.TheItem)
         Dim priceId As Integer = NewPrice(f.TheItem, sortId)
-        ' As the one-price compute (PPriceCtr.9.vb:60) and the analysis command build it.
+        ' As the one-price compute (PPriceCtr.Commands.vb:60) and the analysis command build it.
         Dim dlg As New PriceFeeDlg(priceId, "土方开挖", sortId, f)
         Assert.Equal(110D, dlg.ResultPrice)
         Dim grid As C1FlexGrid = CType(dlg.Controls.Find("m_Grid", True)(0), C1FlexGrid)
