@@ -10,14 +10,14 @@ Public Class BillTests
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
     ''' <summary>A member of a page or dialog (a field, or the property of a WithEvents field).</summary>
-    Friend Shared Function M(ByVal o As Object, ByVal name As String) As Object
+    Friend Shared Function Member(ByVal o As Object, ByVal name As String) As Object
         Dim p As PropertyInfo = o.GetType().GetProperty(name, Flags)
         If p IsNot Nothing Then Return p.GetValue(o)
         Return o.GetType().GetField(name, Flags).GetValue(o)
     End Function
 
     Private Shared Function Grid(ByVal page As PPriceCtr, ByVal name As String) As C1FlexGrid
-        Return CType(M(page, name), C1FlexGrid)
+        Return CType(Member(page, name), C1FlexGrid)
     End Function
 
     ''' <summary>
@@ -25,7 +25,7 @@ Public Class BillTests
     ''' closes it); message boxes get answer. Gives the message boxes' captions.
     ''' </summary>
     Private Shared Function Drive(Of T As Form)(ByVal owner As Object, ByVal command As String, ByVal fill As Action(Of T), Optional ByVal answer As DialogResult = DialogResult.No) As List(Of String)
-        Dim cmd As C1Command = CType(M(owner, command), C1Command)
+        Dim cmd As C1Command = CType(Member(owner, command), C1Command)
         Return Drive(Sub() GetType(C1Command).GetMethod("OnClick", Flags).Invoke(cmd, New Object() {Nothing}), fill, answer)
     End Function
 
@@ -53,7 +53,7 @@ Public Class BillTests
     End Function
 
     Private Shared Sub Press(ByVal dlg As Form, ByVal button As String)
-        CType(M(dlg, button), Button).PerformClick()
+        CType(Member(dlg, button), Button).PerformClick()
     End Sub
 
     ''' <summary>Types text into a cell as the grid's editor does: BeforeEdit, ValidateEdit, AfterEdit; False when refused.</summary>
@@ -82,9 +82,9 @@ Public Class BillTests
     ''' <summary>Job 14: a new list through NewListDlg, with its first row.</summary>
     Private Shared Sub AddList(ByVal page As PPriceCtr, ByVal name As String)
         Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
-                                                       CType(M(d, "TextBoxCode"), TextBox).Text = "1"
-                                                       CType(M(d, "TextBoxName"), TextBox).Text = name
-                                                       CType(M(d, "CheckBoxIsFixture"), CheckBox).Checked = True
+                                                       CType(Member(d, "TextBoxCode"), TextBox).Text = "1"
+                                                       CType(Member(d, "TextBoxName"), TextBox).Text = name
+                                                       CType(Member(d, "CheckBoxIsFixture"), CheckBox).Checked = True
                                                        Press(d, "ButtonOk")
                                                    End Sub)
     End Sub
@@ -102,14 +102,14 @@ Public Class BillTests
         AddList(page, "建筑工程")
         Assert.Equal(1, Count(f, "ProjTableSort", "SortName = '建筑工程' AND IsFixture = 1"))
         Assert.Equal(1, Count(f, "ProjTable"))
-        Dim combo As ComboBox = CType(M(page, "COMBO_LIST"), ComboBox)
+        Dim combo As ComboBox = CType(Member(page, "COMBO_LIST"), ComboBox)
         Assert.Equal("建筑工程", CType(combo.SelectedItem, PPriceCtr.CListSort).Row(4))
         Assert.Equal(2, Grid(page, "m_GridList").Rows.Count)
         ' Job 15: in the list management a second list moves up, and the first is deleted with its rows.
         AddList(page, "安装工程")
         Assert.Equal({"建筑工程", "安装工程"}, combo.Items.Cast(Of PPriceCtr.CListSort)().Select(Function(l) l.Name).ToArray())
         Drive(Of ListMangeDlg)(page, "COMM_LISTMANAGE", Sub(d)
-                                                            Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                                            Dim g As C1FlexGrid = CType(Member(d, "m_Grid"), C1FlexGrid)
                                                             g.Row = 2
                                                             Press(d, "ButtonUp")
                                                             g.Row = 2
@@ -201,10 +201,10 @@ Public Class BillTests
     ''' taking the supplementary ration B001.
     ''' </summary>
     Private Shared Sub AddRation(ByVal page As PPriceCtr, ByVal f As FormItem)
-        Dim dlg As New RationDlg(CType(M(page, "m_HelperRation"), GridDataHelper), CType(M(page, "m_HelperDetail"), GridDataHelper), f, False, False, "")
+        Dim dlg As New RationDlg(CType(Member(page, "m_HelperRation"), GridDataHelper), CType(Member(page, "m_HelperDetail"), GridDataHelper), f, False, False, "")
         Drive(Of RationDlg)(Sub() Assert.Equal(DialogResult.OK, dlg.ShowDialog()), _
                             Sub(d)
-                                Dim added As C1FlexGrid = CType(M(d, "m_GridAdded"), C1FlexGrid)
+                                Dim added As C1FlexGrid = CType(Member(d, "m_GridAdded"), C1FlexGrid)
                                 added.Row = added.FindRow("B001", added.Rows.Fixed, added.Cols.Fixed, False)
                                 d.GetType().GetMethod("InsertAppend", Flags).Invoke(d, Nothing)
                                 Press(d, "ButtonOk")
@@ -278,8 +278,8 @@ Public Class BillTests
         Assert.Equal("R001×2 M001×3", Lines(page))
         ' Job 13: a material line through DetailDlg.
         Drive(Of DetailDlg)(f, "COMM_DETAIL_ADD", Sub(d)
-                                                      CType(M(d, "ComboBoxKind"), ComboBox).SelectedIndex = 1
-                                                      CType(M(d, "m_Grid"), C1FlexGrid).Row = 1
+                                                      CType(Member(d, "ComboBoxKind"), ComboBox).SelectedIndex = 1
+                                                      CType(Member(d, "m_Grid"), C1FlexGrid).Row = 1
                                                       Press(d, "ButtonOk")
                                                   End Sub)
         Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = 'M001' AND Unit = 't' AND Price = 300 AND GljSort = 2 AND RationID = 1 AND GljID = 3"))
@@ -293,8 +293,8 @@ Public Class BillTests
         ' Replaced in this line only: the new cement line becomes labour.
         details.Row = 3
         Drive(Of DetailDlg)(f, "COMM_DETAIL_REPLACE", Sub(d)
-                                                          CType(M(d, "ComboBoxKind"), ComboBox).SelectedIndex = 0
-                                                          CType(M(d, "m_Grid"), C1FlexGrid).Row = 1
+                                                          CType(Member(d, "ComboBoxKind"), ComboBox).SelectedIndex = 0
+                                                          CType(Member(d, "m_Grid"), C1FlexGrid).Row = 1
                                                           Press(d, "ButtonOk")
                                                       End Sub)
         Assert.Equal("M001×3 R001×3 R001×0", Lines(page))
@@ -309,10 +309,10 @@ Public Class BillTests
         Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = 'M001' AND NewAmount = 3 AND Symbol = 0"))
         Assert.Equal(4, details.Rows.Count)
         Drive(Of DetailLogDlg)(page, "COMM_LOG", Sub(d)
-                                                     Dim tabs As TabControl = CType(M(d, "TabControlLog"), TabControl)
-                                                     Assert.Equal(1, CType(M(d, "m_GridEdit"), C1FlexGrid).Rows.Count - 2)
+                                                     Dim tabs As TabControl = CType(Member(d, "TabControlLog"), TabControl)
+                                                     Assert.Equal(1, CType(Member(d, "m_GridEdit"), C1FlexGrid).Rows.Count - 2)
                                                      tabs.SelectedIndex = 2
-                                                     CType(M(d, "m_GridDelete"), C1FlexGrid).Row = 1
+                                                     CType(Member(d, "m_GridDelete"), C1FlexGrid).Row = 1
                                                      Press(d, "ButtonRestore")
                                                      Press(d, "ButtonClose")
                                                  End Sub)
@@ -333,7 +333,7 @@ Public Class BillTests
         AddRation(page, f)
         Drive(Of ReplaceAssort)(page, "COMM_RATION_REPLACEASSORT", Sub(d)
                                                                        ' The ration's one mix-ratio line, none chosen for it yet.
-                                                                       Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                                                       Dim g As C1FlexGrid = CType(Member(d, "m_Grid"), C1FlexGrid)
                                                                        Assert.Equal(2, g.Rows.Count)
                                                                        Assert.Equal(c20, g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeNow))
                                                                        Assert.Equal("C20混凝土", g(1, g.Cols.Fixed + ReplaceAssort.ColAssortNameNow))
@@ -356,7 +356,7 @@ Public Class BillTests
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "DELETE dbo.ProjRationDetail WHERE GljCode = '" & c25 & "'")
         AddRation(page, f)
         Drive(Of ReplaceAssort)(page, "COMM_RATION_REPLACEASSORT", Sub(d)
-                                                                       Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                                                       Dim g As C1FlexGrid = CType(Member(d, "m_Grid"), C1FlexGrid)
                                                                        Assert.Equal(c25, g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeChange))
                                                                        Assert.Equal("C25混凝土", g(1, g.Cols.Fixed + ReplaceAssort.ColAssortNameChange))
                                                                        Press(d, "ButtonOk")
@@ -380,7 +380,7 @@ Public Class BillTests
         Grid(page, "m_GridPrice").Row = 1
         Assert.Empty(ItemTests.Click(page, "COMM_MATCHFEE"))
         Assert.Equal(1, Count(f, "ProjTable", "Name = '土方开挖' AND PriceID = 1 AND Price = 12.5 AND Total = 1250"))
-        Assert.Equal(1250D, Convert.ToDecimal(CType(CType(M(page, "COMBO_LIST"), ComboBox).SelectedItem, PPriceCtr.CListSort).Row(5)))
+        Assert.Equal(1250D, Convert.ToDecimal(CType(CType(Member(page, "COMBO_LIST"), ComboBox).SelectedItem, PPriceCtr.CListSort).Row(5)))
         ' Applying again asks first; No keeps it.
         Assert.Equal({"确认"}, ItemTests.Click(page, "COMM_MATCHFEE"))
         ' Cancelled with the row's button.
@@ -391,7 +391,7 @@ Public Class BillTests
         Drive(Of CommDialogDic)(Sub() Edit(list, 1, list.Cols.Fixed + 19, "..."), _
                                 Sub(d)
                                     Press(d, "ButtonAdd")
-                                    Dim g As C1FlexGrid = CType(M(d, "m_Grid"), C1FlexGrid)
+                                    Dim g As C1FlexGrid = CType(Member(d, "m_Grid"), C1FlexGrid)
                                     g.Editor.Text = "土石方"
                                     g.FinishEditing()
                                     Press(d, "ButtonOk")
@@ -428,7 +428,7 @@ Public Class BillTests
         list.Row = 2
         ItemTests.Click(page, "COMM_LIST_COPY")
         Drive(Of dlgTableCopyOption)(page, "COMM_LIST_PASTE", Sub(d)
-                                                                  CType(M(d, "RadioBrother"), RadioButton).Checked = True
+                                                                  CType(Member(d, "RadioBrother"), RadioButton).Checked = True
                                                                   Press(d, "ButtonOk")
                                                               End Sub)
         Assert.Equal("0001 00010001 00010002", Column(f, "TreeCode"))
@@ -444,14 +444,14 @@ Public Class BillTests
         Handler(page, "BtnChangePostion_Click", DialogResult.Yes)
         Assert.Equal("500101001", Column(f, "Code").Split(" "c)(1))
         ' The filter hides rows without the text; find selects the next row holding it.
-        CType(M(page, "TextBoxFilter"), TextBox).Text = "土方"
-        CType(M(page, "CkbboxFilter"), CheckBox).Checked = True
+        CType(Member(page, "TextBoxFilter"), TextBox).Text = "土方"
+        CType(Member(page, "CkbboxFilter"), CheckBox).Checked = True
         Assert.Equal({False, True, True}, Enumerable.Range(1, 3).Select(Function(r) list.Rows(r).Visible).ToArray())
-        CType(M(page, "CkbboxFilter"), CheckBox).Checked = False
+        CType(Member(page, "CkbboxFilter"), CheckBox).Checked = False
         list.Row = 1
         ItemTests.Click(page, "COMM_FINDLIST")
         Dim find As FindDlg = Application.OpenForms.OfType(Of FindDlg)().Single()
-        CType(M(find, "TextBoxFind"), TextBox).Text = "土方"
+        CType(Member(find, "TextBoxFind"), TextBox).Text = "土方"
         Press(find, "ButtonFind")
         Assert.Equal(2, list.Row)
         find.Close()
@@ -461,7 +461,7 @@ Public Class BillTests
         Assert.Equal(1, Count(f, "ProjTableSort", "SortID = 2 AND SortName = '土方开挖'"))
         Assert.Equal("1 2 2", Column(f, "SortID"))
         ' Job 15: choosing the new list shows its rows.
-        CType(M(page, "COMBO_LIST"), ComboBox).SelectedIndex = 1
+        CType(Member(page, "COMBO_LIST"), ComboBox).SelectedIndex = 1
         Assert.Equal(3, list.Rows.Count)
         ItemTests.Close(f)
     End Sub
@@ -470,7 +470,7 @@ Public Class BillTests
         Dim f As FormItem = Nothing
         Dim page As PPriceCtr = OpenPrice(f)
         ' With a fee category a price computes at each change (another part's procedures): off here.
-        CType(M(page, "COMM_JUST_COMPUTED"), C1Command).Checked = False
+        CType(Member(page, "COMM_JUST_COMPUTED"), C1Command).Checked = False
         ItemTests.Click(f, "COMM_ADD")
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ProjPrice SET PriceCode = 'P00' + CAST(PriceID AS varchar), Unit = 'm3', " & _
             "Price = 10 * PriceID INSERT dbo.ItemFetchFeeSort (FeeSort) VALUES ('建筑工程')")
@@ -482,14 +482,14 @@ Public Class BillTests
         Assert.Equal(2, Count(f, "ProjPrice", "UserName = 'admin'"))
         prices.Select(1, 1, 2, 1)
         Drive(Of PriceSetAll)(page, "COMM_ADJUST_SELECTALL", Sub(d)
-                                                                 CType(M(d, "RbtnFeeAll"), RadioButton).Checked = True
-                                                                 CType(M(d, "cboxAllFee"), ComboBox).SelectedIndex = 0
+                                                                 CType(Member(d, "RbtnFeeAll"), RadioButton).Checked = True
+                                                                 CType(Member(d, "cboxAllFee"), ComboBox).SelectedIndex = 0
                                                                  Press(d, "btnOK")
                                                              End Sub)
         Assert.Equal(2, Count(f, "ProjPrice", "FeeSortID = 1"))
         ' The construction plan of the current price is kept when the box is left.
         prices.Row = 1
-        CType(M(page, "TextBoxConsPlane"), TextBox).Text = "人工配合挖掘机开挖"
+        CType(Member(page, "TextBoxConsPlane"), TextBox).Text = "人工配合挖掘机开挖"
         page.GetType().GetMethod("TextBoxConsPlane_Leave", Flags).Invoke(page, New Object() {Nothing, EventArgs.Empty})
         Assert.Equal(1, Count(f, "ProjPrice", "PriceID = 1 AND ConstructPlan = '人工配合挖掘机开挖'"))
         ' P002 goes into a list row, which another row then precedes.
@@ -509,19 +509,19 @@ Public Class BillTests
         ItemTests.Click(page, "COMM_SHOWPRICE_NOTUSED")
         Assert.Equal({"P001"}, Enumerable.Range(1, prices.Rows.Count - 1).Select(Function(r) prices(r, prices.Cols.Fixed + 2).ToString).ToArray())
         ItemTests.Click(page, "COMM_SHOWPRICE_ALL")
-        CType(M(page, "CheckBoxSmallorder"), CheckBox).Checked = True
+        CType(Member(page, "CheckBoxSmallorder"), CheckBox).Checked = True
         Assert.Equal(3, prices.Rows.Count)
         prices.Row = 1
         ItemTests.Click(page, "COMM_FINDPRICE")
         Dim find As FindDlg = Application.OpenForms.OfType(Of FindDlg)().Single()
-        CType(M(find, "TextBoxFind"), TextBox).Text = "P002"
+        CType(Member(find, "TextBoxFind"), TextBox).Text = "P002"
         Press(find, "ButtonFind")
         Assert.Equal(2, prices.Row)
         find.Close()
         ' Merge P002 into P001: the list row takes P001 and P002 goes.
         prices.Row = 1
         Drive(Of MergePriceDlg)(page, "COMM_PRICE_MERGE", Sub(d)
-                                                              CType(M(d, "m_Table"), DataTable).Rows(0)(0) = True
+                                                              CType(Member(d, "m_Table"), DataTable).Rows(0)(0) = True
                                                               Press(d, "ButtonOk")
                                                           End Sub, DialogResult.OK)
         Assert.Equal(0, Count(f, "ProjPrice", "PriceID = 2"))
@@ -552,7 +552,7 @@ Public Class BillTests
         mouse("mouseCol", details.Cols.Fixed + 3)
         page.GetType().GetMethod("m_GridDetail_Click", Flags).Invoke(page, New Object() {details, EventArgs.Empty})
         Dim drop As DropGridDlg = Application.OpenForms.OfType(Of DropGridDlg)().Single()
-        Dim teamGrid As C1FlexGrid = CType(M(drop, "m_Grid"), C1FlexGrid)
+        Dim teamGrid As C1FlexGrid = CType(Member(drop, "m_Grid"), C1FlexGrid)
         Assert.Equal(3, teamGrid.Rows.Count)
         Assert.Equal(1, teamGrid.Row)
         teamGrid.Row = 2
@@ -563,11 +563,11 @@ Public Class BillTests
         details.Row = 2
         Drive(Of Form)(f, "COMM_DETAIL_REPLACE", Sub(d)
                                                      If TypeOf d Is DetailDlg Then
-                                                         CType(M(d, "ComboBoxKind"), ComboBox).SelectedIndex = 0
-                                                         CType(M(d, "m_Grid"), C1FlexGrid).Row = 2
+                                                         CType(Member(d, "ComboBoxKind"), ComboBox).SelectedIndex = 0
+                                                         CType(Member(d, "m_Grid"), C1FlexGrid).Row = 2
                                                          Press(d, "ButtonAll")
                                                      ElseIf TypeOf d Is dlgReplaceContent Then
-                                                         CType(M(d, "Rbtn02"), RadioButton).Checked = True
+                                                         CType(Member(d, "Rbtn02"), RadioButton).Checked = True
                                                          Press(d, "BtnOk")
                                                      End If
                                                  End Sub)
@@ -591,7 +591,7 @@ Public Class BillTests
         ' The title row is found (row 2); the rows under it make a new list named as the sheet's file.
         Assert.Equal({"提示"}, Drive(Of ExcelDlg)(page, "COMM_LISTEXCEL", Sub(d)
                                                                                d.GetType().GetMethod("OpenBook", Flags).Invoke(d, New Object() {Text.Encoding.UTF8.GetBytes(book), "开挖"})
-                                                                               Assert.Equal(3D, CType(M(d, "NumBegin"), NumericUpDown).Value)
+                                                                               Assert.Equal(3D, CType(Member(d, "NumBegin"), NumericUpDown).Value)
                                                                                Press(d, "ButtonImport")
                                                                            End Sub, DialogResult.OK))
         Assert.Equal(1, Count(f, "ProjTableSort", "SortName = '开挖' AND RowBegin = 3 AND RowEnd = 4"))
@@ -600,8 +600,8 @@ Public Class BillTests
         Assert.Equal(3, Grid(page, "m_GridList").Rows.Count)
         ' Opened again on that list, the dialog shows the kept sheet and rows.
         Drive(Of ExcelDlg)(page, "COMM_LISTEXCEL", Sub(d)
-                                                       Assert.Equal(5, CType(M(d, "m_Grid"), C1FlexGrid).Rows.Count)
-                                                       Assert.Equal(4D, CType(M(d, "NumEnd"), NumericUpDown).Value)
+                                                       Assert.Equal(5, CType(Member(d, "m_Grid"), C1FlexGrid).Rows.Count)
+                                                       Assert.Equal(4D, CType(Member(d, "NumEnd"), NumericUpDown).Value)
                                                        d.Close()
                                                    End Sub)
         ItemTests.Close(f)
@@ -615,8 +615,8 @@ Public Class BillTests
         ItemProperty.m_ItemType_ADll = 4
         Try
             Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
-                                                           CType(M(d, "TextBoxName"), TextBox).Text = "投标报价汇总"
-                                                           Dim types As ComboBox = CType(M(d, "CboxSortType"), ComboBox)
+                                                           CType(Member(d, "TextBoxName"), TextBox).Text = "投标报价汇总"
+                                                           Dim types As ComboBox = CType(Member(d, "CboxSortType"), ComboBox)
                                                            types.SelectedIndex = types.Items.Count - 1
                                                            Press(d, "ButtonOk")
                                                        End Sub)
@@ -624,7 +624,7 @@ Public Class BillTests
             ' The five formula rows stay; the empty first row is removed.
             Assert.Equal("{专项暂定小计} {合计减去专项暂定} {计日工合计} {不可预见费} {投标价}", Column(f, "Name"))
             Drive(Of NewListDlg)(page, "COMM_LISTADD", Sub(d)
-                                                           Assert.Equal(3, CType(M(d, "CboxSortType"), ComboBox).Items.Count)
+                                                           Assert.Equal(3, CType(Member(d, "CboxSortType"), ComboBox).Items.Count)
                                                            Press(d, "ButtonCancel")
                                                        End Sub)
         Finally

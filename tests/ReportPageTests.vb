@@ -7,12 +7,12 @@ Imports C1.Win.C1FlexGrid
 ''' </summary>
 Public Class ReportPageTests
     Private Shared Function Grid(ByVal p As PReport) As C1FlexGrid
-        Return CType(BillTests.M(p, "m_Flex"), C1FlexGrid)
+        Return CType(BillTests.Member(p, "m_Flex"), C1FlexGrid)
     End Function
 
     ''' <summary>Clicks a command of the page as its toolbar link does.</summary>
     Private Shared Sub Run(ByVal p As PReport, ByVal command As String)
-        Dim cmd As C1.Win.C1Command.C1Command = CType(BillTests.M(p, command), C1.Win.C1Command.C1Command)
+        Dim cmd As C1.Win.C1Command.C1Command = CType(BillTests.Member(p, command), C1.Win.C1Command.C1Command)
         GetType(C1.Win.C1Command.C1Command).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(cmd, New Object() {Nothing})
     End Sub
 
@@ -61,7 +61,7 @@ Public Class ReportPageTests
         ' settings, and the flat list only those printed, in their order.
         list.Row = 1
         ItemTests.Click(p, "COMM_UP")
-        Dim showAll As CheckBox = CType(BillTests.M(p, "CkbShowAll"), CheckBox)
+        Dim showAll As CheckBox = CType(BillTests.Member(p, "CkbShowAll"), CheckBox)
         showAll.Checked = True
         Dim row As Integer = list.FindRow(before(0), 1, 1, True, True, False)
         Assert.Equal({"单价分析表", before(0)}, {CStr(list(list.Rows(row).Node.GetNode(NodeTypeEnum.Parent).Row.Index, 1)), CStr(list(row, 1))})
@@ -81,8 +81,8 @@ Public Class ReportPageTests
         ' 选项 of the machine table: way 2 is stored for the report, and the rebuild it then offers is declined.
         Dim way As Integer = 0
         Dim choose As Action(Of Form) = Sub(d)
-                                            way = {"RadioButton1", "RadioButton2", "RadioButton3"}.ToList().FindIndex(Function(b) CType(BillTests.M(d, b), RadioButton).Checked) + 1
-                                            CType(BillTests.M(d, "RadioButton2"), RadioButton).Checked = True
+                                            way = {"RadioButton1", "RadioButton2", "RadioButton3"}.ToList().FindIndex(Function(b) CType(BillTests.Member(d, b), RadioButton).Checked) + 1
+                                            CType(BillTests.Member(d, "RadioButton2"), RadioButton).Checked = True
                                             ReportTests.Accept(d)
                                         End Sub
         Assert.Equal({"确认"}, ReportTests.WithDialogs(Sub() Run(p, "COMM_OPTION"), choose, DialogResult.No))
@@ -99,30 +99,30 @@ Public Class ReportPageTests
         Const name As String = "D01-1、人工单价表"
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ItemReports SET IsPrint = 0 WHERE Name <> N'" & name & "'")
         Dim p As PReport = ReportTests.Page(f)
-        Dim showAll As CheckBox = CType(BillTests.M(p, "CkbShowAll"), CheckBox)
+        Dim showAll As CheckBox = CType(BillTests.Member(p, "CkbShowAll"), CheckBox)
         showAll.Checked = True
         showAll.Checked = False
         Assert.Equal({name}, Names(Grid(p)))
         ' 批量生成 makes it into the project's copy and counts its pages.
-        ReportTests.WithDialogs(Sub() CType(BillTests.M(p, "BtnCreateBatch"), Button).PerformClick())
+        ReportTests.WithDialogs(Sub() CType(BillTests.Member(p, "BtnCreateBatch"), Button).PerformClick())
         Dim copy As String = CStr(SqlHelper.ExecuteScalar(f.TheItem.Connection, CommandType.Text, "SELECT TempDataFile FROM dbo.ItemReports WHERE PageSum = 1 AND Name = N'" & name & "'"))
         Assert.Contains("= R001", IO.File.ReadAllText(copy))
         Assert.Equal(1, CInt(Grid(p)(1, 3)))
         ' 批量打印 lists it as made and prints it; 批量导出 gathers its sheet and exports it to an .xls.
         Dim seen As New List(Of String)
         Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), f.TheItem.DBName & ".xls")
-        ReportTests.WithDialogs(Sub() CType(BillTests.M(p, "btnPrint"), Button).PerformClick(),
+        ReportTests.WithDialogs(Sub() CType(BillTests.Member(p, "btnPrint"), Button).PerformClick(),
                                 Sub(d)
-                                    Dim g As C1FlexGrid = CType(BillTests.M(d, "m_Grid"), C1FlexGrid)
+                                    Dim g As C1FlexGrid = CType(BillTests.Member(d, "m_Grid"), C1FlexGrid)
                                     seen.Add(g(1, 2).ToString & " " & g(1, 1).ToString)
-                                    CType(BillTests.M(d, "ButtonPrint"), Button).PerformClick()
+                                    CType(BillTests.Member(d, "ButtonPrint"), Button).PerformClick()
                                 End Sub)
-        ReportTests.WithDialogs(Sub() CType(BillTests.M(p, "btnExportbatch"), Button).PerformClick(),
+        ReportTests.WithDialogs(Sub() CType(BillTests.Member(p, "btnExportbatch"), Button).PerformClick(),
                                 Sub(d)
                                     If TypeOf d Is frmCellBatchExport Then
-                                        seen.Add(ReportTests.Text(CType(BillTests.M(d, "m_Grid"), AxCELL50Lib.AxCell)).Split(CChar(vbLf))(3))
+                                        seen.Add(ReportTests.Text(CType(BillTests.Member(d, "m_Grid"), AxCELL50Lib.AxCell)).Split(CChar(vbLf))(3))
                                         ' Clicked after this tick, so the save dialog it opens is answered too.
-                                        d.BeginInvoke(New Action(AddressOf CType(BillTests.M(d, "btnOK"), Button).PerformClick))
+                                        d.BeginInvoke(New Action(AddressOf CType(BillTests.Member(d, "btnOK"), Button).PerformClick))
                                     Else
                                         SaveAs(xls)(d)
                                     End If
@@ -147,7 +147,7 @@ Public Class ReportPageTests
         Dim p As PReport = ReportTests.Page(f)
         ' 引用同类项目报表列表: the chosen project's order, and its print mark where this one has none.
         ReportTests.WithDialogs(Sub() Run(p, "COMM_ListManage"), Sub(d)
-                                                                    Dim g As C1FlexGrid = CType(BillTests.M(d, "ItemListGrid"), C1FlexGrid)
+                                                                    Dim g As C1FlexGrid = CType(BillTests.Member(d, "ItemListGrid"), C1FlexGrid)
                                                                     g.Row = Enumerable.Range(1, g.Rows.Count - 1).First(Function(r) CStr(g.Rows(r).UserData) = other)
                                                                     d.GetType().GetMethod("ItemListGrid_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(d, New Object() {g, EventArgs.Empty})
                                                                 End Sub)

@@ -48,13 +48,13 @@ Public Class ReportTests
     Friend Shared Function Generate(ByVal f As FormItem, ByVal name As String, Optional ByVal fill As Action(Of Form) = Nothing,
                                     Optional ByVal answer As DialogResult = DialogResult.Yes, Optional ByVal captions As List(Of String) = Nothing) As AxCELL50Lib.AxCell
         Dim p As PReport = Page(f)
-        Dim list As C1FlexGrid = CType(BillTests.M(p, "m_Flex"), C1FlexGrid)
+        Dim list As C1FlexGrid = CType(BillTests.Member(p, "m_Flex"), C1FlexGrid)
         Dim row As Integer = list.FindRow(name, list.Rows.Fixed, 1, True, True, False)
         Assert.True(row > 0, name & " is not listed")
         list.Row = row
         Dim shown As List(Of String) = WithDialogs(Sub() p.GetType().GetMethod("m_Flex_DoubleClick", Flags).Invoke(p, New Object() {list, EventArgs.Empty}), fill, answer)
         If captions IsNot Nothing Then captions.AddRange(shown)
-        Return CType(BillTests.M(p, "m_Grid"), AxCELL50Lib.AxCell)
+        Return CType(BillTests.Member(p, "m_Grid"), AxCELL50Lib.AxCell)
     End Function
 
     ''' <summary>

@@ -207,7 +207,7 @@ Public Class InsertDetailDlg
             FindRow()
         Else
             ' Single pick returns the DataRow behind the cursor row, not the selection's top row.
-            m_SelRow = CType(CType(CType(m_FilterGrid.Rows(m_FilterGrid.Row).DataSource, DataRowView).Row, DataRow), DataRow)
+            m_SelRow = CType(m_FilterGrid.Rows(m_FilterGrid.Row).DataSource, DataRowView).Row
             Me.DialogResult = DialogResult.OK
             Me.Close()
         End If

@@ -151,7 +151,7 @@ Public MustInherit Class TreeGridDetail
                 ' the filtered view, and going bottom-up keeps the indices of the rows not yet
                 ' visited valid.
                 For i = info.RowLast To info.RowFirst Step -1
-                    baseRow = CType(CType(Me.m_Grid.Rows(i).DataSource, DataRowView).Row, DataRow)
+                    baseRow = CType(Me.m_Grid.Rows(i).DataSource, DataRowView).Row
                     row = m_Item.GetNextEmptyRow
 
                     Dim j As Integer
@@ -199,7 +199,7 @@ Public MustInherit Class TreeGridDetail
                 Dim i As Integer
                 For i = info.RowLast To info.RowFirst Step -1
 
-                    baseRow = CType(CType(Me.m_Grid.Rows(i).DataSource, DataRowView).Row, DataRow)
+                    baseRow = CType(Me.m_Grid.Rows(i).DataSource, DataRowView).Row
 
                     baseRow(m_Item.XColTreeId) = newItemTreeId
                     If baseRow.HasErrors Then
@@ -219,7 +219,7 @@ Public MustInherit Class TreeGridDetail
     Private Sub AfterSubDrag(ByVal info As DragBetweenGrids.DragInfo)
         Dim newGljCode As Object
         ' The target item's code is the one that copied or moved detail lines attach to.
-        newGljCode = CType(CType(Me.m_Grid.Rows(info.RowTarget).DataSource, DataRowView).Row, DataRow)(m_Item.XColGljCode)
+        newGljCode = CType(Me.m_Grid.Rows(info.RowTarget).DataSource, DataRowView).Row(m_Item.XColGljCode)
 
         Dim row As DataRow
         Dim baseRow As DataRow
@@ -227,7 +227,7 @@ Public MustInherit Class TreeGridDetail
             Case DragDropEffects.Copy
                 Dim i As Integer
                 For i = info.RowLast To info.RowFirst Step -1
-                    baseRow = CType(CType(Me.m_Detail.Rows(i).DataSource, DataRowView).Row, DataRow)
+                    baseRow = CType(Me.m_Detail.Rows(i).DataSource, DataRowView).Row
                     row = m_ItemDetail.GetNextEmptyRow
 
                     Dim j As Integer
@@ -250,7 +250,7 @@ Public MustInherit Class TreeGridDetail
             Case DragDropEffects.Move
                 Dim i As Integer
                 For i = info.RowLast To info.RowFirst Step -1
-                    baseRow = CType(CType(Me.m_Detail.Rows(i).DataSource, DataRowView).Row, DataRow)
+                    baseRow = CType(Me.m_Detail.Rows(i).DataSource, DataRowView).Row
 
                     baseRow(m_ItemDetail.XColGljCode) = newGljCode
                     If baseRow.HasErrors Then
@@ -288,7 +288,7 @@ Public MustInherit Class TreeGridDetail
         If e.Col = m_Item.XColGljCode + m_Grid.Cols.Fixed Then
             ' Commit the edit so the new code is in the table before the detail lines are reloaded
             ' for it.
-            CType(CType(Me.m_Grid.Rows(e.Row).DataSource, DataRowView).Row, DataRow).EndEdit()
+            CType(Me.m_Grid.Rows(e.Row).DataSource, DataRowView).Row.EndEdit()
             RefreshDetailList(True)
         End If
     End Sub
@@ -519,7 +519,7 @@ Public MustInherit Class TreeGridDetail
     Private Sub RefreshDetailList(ByVal must As Boolean)
         Dim GridselGljCode As Object = ""
         If Me.m_Grid.Row >= Me.m_Grid.Rows.Fixed AndAlso Me.m_Grid.Row < Me.m_Grid.Rows.Count Then
-            GridselGljCode = CType(CType(Me.m_Grid.Rows(Me.m_Grid.Row).DataSource, DataRowView).Row, DataRow)(Me.m_Item.XColGljCode)
+            GridselGljCode = CType(Me.m_Grid.Rows(Me.m_Grid.Row).DataSource, DataRowView).Row(Me.m_Item.XColGljCode)
         End If
 
         ' A reload is skipped only when not forced and the selected item's code is unchanged. ""

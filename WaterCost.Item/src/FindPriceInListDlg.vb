@@ -43,7 +43,7 @@ Public Class FindPriceInListDlg
         ' Rows below Rows.Fixed are headers, so a double-click there is ignored; SelRow stays
         ' Nothing if the dialog closes without a data row being picked.
         If m_Grid.Row >= m_Grid.Rows.Fixed AndAlso m_Grid.Row < m_Grid.Rows.Count Then
-            _selRow = CType(CType(m_Grid.Rows.Item(m_Grid.Row).DataSource, DataRowView).Row, DataRow)
+            _selRow = CType(m_Grid.Rows.Item(m_Grid.Row).DataSource, DataRowView).Row
             Me.Close()
         End If
     End Sub

@@ -13,7 +13,7 @@ Partial Public Class PPriceCtr
         If e.Col < Me.m_GridDetail.Cols.Fixed Then Return
 
         If m_GridDetail.DataSource Is Nothing Then Return
-        Dim dr As DataRow = CType(CType(m_GridDetail.Rows(e.Row).DataSource, DataRowView).Row, DataRow)
+        Dim dr As DataRow = CType(m_GridDetail.Rows(e.Row).DataSource, DataRowView).Row
         Dim bind, team As Boolean
 
         team = dr(Column.GljTypeName).ToString().Length > 0
@@ -88,7 +88,7 @@ Partial Public Class PPriceCtr
         If Me.m_GridDetail.Rows(r).DataSource Is Nothing Then Return
         If c <> Me.m_GridDetail.Cols.Fixed + Column.ProduceTeamName2 Then Return
 
-        Dim dr As DataRow = CType(CType(Me.m_GridDetail.Rows(r).DataSource, DataRowView).Row, DataRow)
+        Dim dr As DataRow = CType(Me.m_GridDetail.Rows(r).DataSource, DataRowView).Row
         Dim kind As String = dr(Column.GljTypeName).ToString()
 
         If kind.Length = 0 Then Return
@@ -130,7 +130,7 @@ Partial Public Class PPriceCtr
         If r Is Nothing Then Return
         ' The selection is applied to the grid's current row, so the click must have left that row
         ' current.
-        Dim dr As DataRow = CType(CType(Me.m_GridDetail.Rows(Me.m_GridDetail.Row).DataSource, DataRowView).Row, DataRow)
+        Dim dr As DataRow = CType(Me.m_GridDetail.Rows(Me.m_GridDetail.Row).DataSource, DataRowView).Row
         ' This ends any edit the grid left open, so the changes below form one edit of their own.
         dr.EndEdit()
 
@@ -162,7 +162,7 @@ Partial Public Class PPriceCtr
         Me.m_Parent.Focus()
 
         If r Is Nothing Then Return
-        Dim dr As DataRow = CType(CType(Me.m_GridDetail.Rows(Me.m_GridDetail.Row).DataSource, DataRowView).Row, DataRow)
+        Dim dr As DataRow = CType(Me.m_GridDetail.Rows(Me.m_GridDetail.Row).DataSource, DataRowView).Row
         dr.EndEdit()
 
         dr.BeginEdit()
