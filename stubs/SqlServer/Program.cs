@@ -37,6 +37,8 @@ public static class Program
     static void Serve(Server server, TcpClient client)
     {
         using var _ = client;
+        // A reply goes out as a packet header and its data in two writes; without NoDelay the second waits for the client's delayed ACK.
+        client.NoDelay = true;
         var stream = client.GetStream();
         Session session = null;
         int packetSize = 4096;
