@@ -207,6 +207,8 @@ Public Class BillTests
                                 Dim added As C1FlexGrid = CType(Member(d, "m_GridAdded"), C1FlexGrid)
                                 added.Row = added.FindRow("B001", added.Rows.Fixed, added.Cols.Fixed, False)
                                 d.GetType().GetMethod("InsertAppend", Flags).Invoke(d, Nothing)
+                                ' OK is enabled on an idle pass once a ration is chosen.
+                                Application.RaiseIdle(EventArgs.Empty)
                                 Press(d, "ButtonOk")
                             End Sub)
         For Each load As String In {"LoadRation", "LoadDetail"}
