@@ -52,7 +52,8 @@ Namespace WaterCost.Win
         Public ReadOnly Property Item(ByVal key As String, ByVal ParamArray par() As Object) As String
             Get
                 Dim str As String
-                str = String.Format(System.Globalization.CultureInfo.CurrentCulture, m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture), par)
+                str = m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture)
+                If str IsNot Nothing Then str = String.Format(System.Globalization.CultureInfo.CurrentCulture, str, par)
                 If str Is Nothing Then
                     Return ""
                 Else
@@ -69,6 +70,7 @@ Namespace WaterCost.Win
                 Dim str As String
                 Dim str1 As String()
                 str = m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture)
+                If str Is Nothing Then str = ""
                 str1 = str.Split(separator)
                 If str1 Is Nothing Then
                     Dim strr(0) As String
