@@ -267,7 +267,7 @@ Public Class ReportProjChildPrice
                             ' below get codes: "3." gives "3.1", "3.2" and so on, while "*"
                             ' gives "1", "2" and so on.
                             If fnumberss.EndsWith(".") Then
-                                cell.SetCellString(1, RowFeiInto - 1, RecdRow, fnumberss.Replace(".", ""))
+                                cell.SetCellString(1, RowFeiInto - 1, RecdRow, fnumberss.Substring(0, fnumberss.Length - 1))
                             End If
                             If fnumberss.EndsWith("*") Then
                                 cell.SetCellString(1, RowFeiInto - 1, RecdRow, fnumberss.Replace("*", ""))
@@ -554,9 +554,11 @@ Public Class ReportProjChildPrice
         ' The option is saved when st is Nothing or not 0.
         If frm.st Is Nothing OrElse Not frm.st.Equals(0) Then
             MyBase.SaveOption(frm.st)
+            frm.Dispose()
             Return True '只有在设置过参数的情况下才需要返回True
         End If
 
+        frm.Dispose()
         frm = Nothing
         ' Nothing in a Boolean function returns False, so False means no option was saved.
         Return Nothing
@@ -596,7 +598,7 @@ Public Class ReportProjChildPrice
                         strOldText = .GetCellString(j, i, curSheet) & ""
                         strText = strOldText
                         If InStr(strOldText, "{") > 0 And InStr(strOldText, "}") > 0 And _
-                            InStr(strOldText, "{") * -1 < InStr(strOldText, "}") Then
+                            InStr(strOldText, "{") < InStr(strOldText, "}") Then
                             ' InStr is 1-based, hence the -1. This takes only the first {...}
                             ' token of the cell, braces included, e.g. "{PRICE}" from
                             ' "单价{PRICE}元".
