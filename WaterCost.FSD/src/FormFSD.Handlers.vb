@@ -89,13 +89,14 @@ Partial Public Class FormFSD
                 ' The amount is unit price times quantity, for example 12.5 × 4 = 50.
                 ndr(6) = Convert.ToDecimal(ndr(4)) * Convert.ToDecimal(ndr(5))
 
-                ' An exception while adding one row is discarded, and the loop moves on to the
-                ' next selected row. A row that is added but carries errors is passed to
+                ' An exception while adding one row is shown to the user, and the loop moves on to
+                ' the next selected row. A row that is added but carries errors is passed to
                 ' ErrorUtility.ParseError.
                 Try
                     m_DDetail.MouduleTable.Rows.Add(ndr)
                     If ndr.HasErrors Then ErrorUtility.ParseError(ndr, m_DDetail, DataRowAction.Add, False)
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message)
 
                 End Try
             Next
@@ -303,6 +304,7 @@ Partial Public Class FormFSD
                     m_FKYDetail.MouduleTable.Rows.Add(ndr)
                     If ndr.HasErrors Then ErrorUtility.ParseError(ndr, m_FKYDetail, DataRowAction.Add, False)
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message)
 
                 End Try
             Next
@@ -333,6 +335,7 @@ Partial Public Class FormFSD
                         CType(m_FHTable("F_DWXH"), ComputeItem).SetData(0D)
                     End If
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message)
 
                 End Try
             Next
@@ -461,6 +464,7 @@ Partial Public Class FormFSD
                     m_SDetail.MouduleTable.Rows.Add(ndr)
                     If ndr.HasErrors Then ErrorUtility.ParseError(ndr, m_SDetail, DataRowAction.Add, False)
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message)
 
                 End Try
             Next
