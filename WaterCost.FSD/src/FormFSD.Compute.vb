@@ -63,13 +63,15 @@ Partial Public Class FormFSD
 
     Private Sub ComputeF()
         Dim total, oilman As Decimal
-        ' In manual mode, text that fails to parse leaves 0, and that 0 is saved and written as
+        ' In manual mode, text that fails to parse is reported and nothing is saved or written as
         ' the price. The early return leaves every computed item unchanged.
         If CheckBoxFManual.Checked Then
             oilman = 0
             Try
                 oilman = Decimal.Parse(TextBoxFFee.Text)
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
+                Return
             End Try
             FSDPara.SaveToDB(m_conn, "FManualCompute", oilman)
             SqlHelper.ExecuteNonQuery(m_conn, CommandType.Text, _
@@ -145,6 +147,8 @@ Partial Public Class FormFSD
             Try
                 soongman = Decimal.Parse(TextBoxSFee.Text)
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
+                Return
             End Try
             FSDPara.SaveToDB(m_conn, "SManualCompute", soongman)
             SqlHelper.ExecuteNonQuery(m_conn, CommandType.Text, _
@@ -201,6 +205,8 @@ Partial Public Class FormFSD
             Try
                 layoutman = Decimal.Parse(TextBoxDPrice.Text)
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
+                Return
             End Try
             FSDPara.SaveToDB(m_conn, "ManualCompute", layoutman)
             SqlHelper.ExecuteNonQuery(m_conn, CommandType.Text, _
