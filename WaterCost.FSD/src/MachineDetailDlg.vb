@@ -166,9 +166,10 @@ Partial Public Class MachineDetailDlg
             dv.RowFilter = FilterString
             Exit Sub
         End If
-        ' Percent signs and quotes are stripped so the keyword cannot break the quoted Like
-        ' pattern. Without fuzzy matching, Like must match the whole spell, name or code.
-        tmp = TextBoxFind.Text.Replace("%", "").Replace("'", "")
+        ' Percent signs and quotes are stripped, and opening brackets and asterisks are bracketed,
+        ' so the keyword cannot break the quoted Like pattern. Without fuzzy matching, Like must
+        ' match the whole spell, name or code.
+        tmp = TextBoxFind.Text.Replace("%", "").Replace("'", "").Replace("[", "[[]").Replace("*", "[*]")
         If CheckBoxBlur.Checked Then tmp = "%" & tmp & "%"
         FilterString = String.Format("代号 NOT IN ({0}) AND (Spell Like '{1}' OR 名称 Like '{1}' OR 代号 Like '{1}')", _HaveAdded, tmp)
         dv.RowFilter = FilterString
