@@ -42,7 +42,7 @@ Public Class ReportUtility
                                 End If
 
                             Catch ex As Exception
-
+                                System.Diagnostics.Trace.TraceError(ex.ToString())
                             End Try
                         End If
                     Next
@@ -55,7 +55,7 @@ Public Class ReportUtility
         If dirs IsNot Nothing Then
             Dim i As Integer
             For i = 0 To dirs.Length - 1
-                Dim subs As ReportCollection = GetReportList(dirs(i), item, True)
+                Dim subs As ReportCollection = GetReportList(dirs(i), item, isSHowAll)
                 For Each r As ReportBase In subs
                     list.Add(r)
                 Next
