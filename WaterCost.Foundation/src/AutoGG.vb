@@ -74,9 +74,19 @@ Public Class AutoGG
             End If
         End Try
         If blnOk Then
+            Dim decGG As Decimal
+            Dim decStep As Decimal
+            If Not Decimal.TryParse(VEditBoxGG.Text, decGG) Then
+                VEditBoxGG.Focus()
+                Exit Sub
+            End If
+            If Not Decimal.TryParse(VEditBoxStep.Text, decStep) Then
+                VEditBoxStep.Focus()
+                Exit Sub
+            End If
             m_GGName = strGGName
-            Me.m_GGNumber = Decimal.Parse(VEditBoxGG.Text)
-            Me.m_Step = Decimal.Parse(VEditBoxStep.Text)
+            Me.m_GGNumber = decGG
+            Me.m_Step = decStep
             '设置成功返回值
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
