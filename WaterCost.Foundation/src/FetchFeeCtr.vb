@@ -92,7 +92,7 @@ Public Class FetchFeeCtr
         Dim name As String
         Dim row As Integer
         For row = m_Tree.Rows.Fixed To m_Tree.Rows.Count - 1
-            name = m_Tree.Item(row, col)
+            name = Convert.ToString(m_Tree.Item(row, col))
             If name.Length > 0 And Not nameList.Contains(name) Then
                 nameList.Add(name)
             End If
