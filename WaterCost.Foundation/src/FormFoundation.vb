@@ -472,7 +472,7 @@ Public Class FormFoundation
         COMM_MACHTREEID.Enabled = b
     End Sub
     Public Sub SetGridToolBarVisible(ByVal b As Boolean)
-        COMM_INSERT_SUB.Visible = b
+        COMM_INSERT.Visible = b
 
         COMM_DELETE.Visible = b
         COMM_ONLYNOTSORT.Visible = b
