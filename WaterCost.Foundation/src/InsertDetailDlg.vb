@@ -449,7 +449,7 @@ Public Class InsertDetailDlg
         If CheckBoxFilter.Checked Then
             ' m_FilterCol is a grid index, so Fixed is subtracted to reach the table column; the
             ' text is matched as a prefix with Like 'text%', quotes doubled.
-            Dim tempFilter As String = view.Table.Columns(m_FilterCol - m_FilterGrid.Cols.Fixed).ColumnName & " Like '" & TextBoxFind.Text.Replace("'", "''") & "%' "
+            Dim tempFilter As String = view.Table.Columns(m_FilterCol - m_FilterGrid.Cols.Fixed).ColumnName & " Like '" & System.Text.RegularExpressions.Regex.Replace(TextBoxFind.Text, "[\[\]*%]", "[$0]").Replace("'", "''") & "%' "
             If filter.Length > 0 Then
                 SetFilter(view, tempFilter & " And GljCode not in (" & filter & ")")
             Else
