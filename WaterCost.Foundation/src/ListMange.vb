@@ -133,8 +133,8 @@ Public Class ListMange
             Me.BtnUP.Enabled = False
             Me.BtnDown.Enabled = False
         End If
-        Me.BtnDown.Enabled = m_Grid.Row <> m_Grid.Rows.Count
-        Me.BtnUP.Enabled = m_Grid.Row <> m_Grid.Rows.Fixed + 1
+        Me.BtnDown.Enabled = isActionValid AndAlso m_Grid.Row < m_Grid.Rows.Count - 1
+        Me.BtnUP.Enabled = isActionValid AndAlso m_Grid.Row > m_Grid.Rows.Fixed
     End Sub
 
     Private Sub BtnUP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnUP.Click
