@@ -71,6 +71,7 @@ Public Class MachineCtr
             ' name.
             OpenOneNum(dlg.SelRow(0), dlg.SelRow(1).ToString)
         End If
+        dlg.Dispose()
     End Sub
     Private Sub OpenOneNum(ByVal OneNumSortId As Object, ByVal name As String)
         Me.Cursor = Cursors.WaitCursor
@@ -81,6 +82,7 @@ Public Class MachineCtr
         ' Reset before the modal dialog opens, so the dialog does not show the wait cursor.
         Me.Cursor = Cursors.Default
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 #End Region
 #Region "Initial Cols' Data"
