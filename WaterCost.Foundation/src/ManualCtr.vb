@@ -47,8 +47,9 @@ Public Class ManualCtr
         End Get
     End Property
     Public Sub Insert() Implements IPageGridEditor.Insert
-        Dim dlg As New GljManualDlg(m_GljManual)
-        dlg.ShowDialog()
+        Using dlg As New GljManualDlg(m_GljManual)
+            dlg.ShowDialog()
+        End Using
     End Sub
     Public Sub SaveGrid() Implements IPageGridEditor.SaveGrid
         ' Without this, a value still in the cell editor would be left out of SaveAll.
