@@ -87,9 +87,13 @@ Public Class MaterialCtr
     Friend WithEvents COMM_CALTEMPLATE As C1.Win.C1Command.C1Command
     Private Sub COMM_CALTEMPLATE_Click(ByVal sender As System.Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_CALTEMPLATE.Click
         Me.Cursor = Cursors.WaitCursor
-        Dim MyCalTemplDlg As New CalTemplDlg
-        MyCalTemplDlg.ShowDialog()
-        Me.Cursor = Cursors.Default
+        Try
+            Using MyCalTemplDlg As New CalTemplDlg
+                MyCalTemplDlg.ShowDialog()
+            End Using
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
     End Sub
     Private Sub ChangeSelRow(ByVal sender As System.Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs)
         RefreshGridList(False)
@@ -140,9 +144,9 @@ Public Class MaterialCtr
     End Sub
     Private Sub m_Grid_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles m_Grid.AfterEdit
         If e.Col = 6 + m_Grid.Cols.Fixed Then
-            Dim sUnit As String = DirectCast(m_Grid(e.Row, e.Col), String)
+            Dim sUnit As String = TryCast(m_Grid(e.Row, e.Col), String)
             ' An empty unit is not added to the list.
-            If sUnit.Length = 0 Then Return
+            If String.IsNullOrEmpty(sUnit) Then Return
             ' A new unit goes into both the shared list and the combo, so later edits can offer
             ' it.
             If Not GljMaterial.Units.Contains(sUnit) Then
@@ -200,8 +204,9 @@ Public Class MaterialCtr
         End Set
     End Property
     Public Sub Insert() Implements IPageGridEditor.Insert
-        Dim MyGljMaterialDlg As New GljMaterialDlg(m_GljMaterial, VComboBoxUnit)
-        MyGljMaterialDlg.ShowDialog()
+        Using MyGljMaterialDlg As New GljMaterialDlg(m_GljMaterial, VComboBoxUnit)
+            MyGljMaterialDlg.ShowDialog()
+        End Using
     End Sub
     Public Sub SaveGrid() Implements IPageGridEditor.SaveGrid
         m_GljMaterial.SaveAll()
@@ -214,8 +219,8 @@ Public Class MaterialCtr
     End Property
 
     Public Sub AfterTreeAction(ByVal action As GridTreeAction, ByVal affectedKeys() As Object) Implements IPageTreeEditor.AfterTreeAction
-        ' While only unsorted materials are shown, tree changes do not affect the grid.
-        If m_OnlyNotSort Then Return
+        ' While only unsorted materials are shown, tree changes other than deletion do not affect the grid.
+        If m_OnlyNotSort AndAlso action <> GridTreeAction.DeleteNode Then Return
         Select Case action
             Case GridTreeAction.MoveLeft, GridTreeAction.MoveRight
                 RefreshGridList(True)
@@ -282,9 +287,11 @@ Public Class MaterialCtr
             If m_OnlyNotSort Then
                 m_GljMaterial.MouduleTable.DefaultView.RowFilter = "TreeID = -1"
                 m_GljMaterial.TreeId = -1
+                temp_filt = m_GljMaterial.MouduleTable.DefaultView.RowFilter
             ElseIf m_MatchTreeId Then
                 m_GljMaterial.MouduleTable.DefaultView.RowFilter = "TreeID = " + iOldId.ToString()
                 m_GljMaterial.TreeId = iOldId
+                temp_filt = m_GljMaterial.MouduleTable.DefaultView.RowFilter
             Else
                 ' Tree rows list each node's descendants straight after it, so following LastChild
                 ' down to a leaf gives the last row of the subtree. For example, a node on row 3
@@ -305,7 +312,7 @@ Public Class MaterialCtr
                 m_GljMaterial.MouduleTable.DefaultView.RowFilter = "TreeID in (" + m_FilterStr.ToString + ")"
                 m_Grid.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Cell
                 m_Grid.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.RowRange
-                ' The search box builds on this filter, and it is only set in this branch.
+                ' The search box builds on this filter.
                 temp_filt = m_GljMaterial.MouduleTable.DefaultView.RowFilter
             End If
         End If
