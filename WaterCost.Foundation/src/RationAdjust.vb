@@ -213,6 +213,7 @@ Public Class RationAdjust
             m_AdjustRange.MouduleTable.Rows.Add(row)
             If row.HasErrors Then ErrorUtility.ParseError(row, m_AdjustRange, DataRowAction.Add, False)
         End If
+        dlg.Dispose()
         Me.Refresh()
     End Sub
 
