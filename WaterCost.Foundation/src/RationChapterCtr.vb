@@ -163,7 +163,7 @@ Public Class RationChapterCtr
     Private Sub m_Grid_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles m_Grid.AfterEdit
         If e.Col = m_Grid.Cols.Fixed + 4 Then
             '更新一次编号
-            Dim Itemsort As String = DirectCast(m_Grid(e.Row, e.Col), String)
+            Dim Itemsort As String = Convert.ToString(m_Grid(e.Row, e.Col))
             ' Blank numbers are not added to the shared list.
             If Itemsort.Length = 0 Then Return
 
@@ -180,7 +180,7 @@ Public Class RationChapterCtr
     Private Sub m_Dtail_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles m_Detail.AfterEdit
         If e.Col = m_Detail.Cols.Fixed + 6 Then
             '更新一次编号
-            Dim Itemsort As String = DirectCast(m_Detail(e.Row, e.Col), String)
+            Dim Itemsort As String = Convert.ToString(m_Detail(e.Row, e.Col))
             If Itemsort.Length = 0 Then Return
             ' Same pattern as the number column: a new team joins the shared list and its
             ' dropdown.
@@ -243,9 +243,9 @@ Public Class RationChapterCtr
     End Sub
     Private Sub Update_Comm_Team(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles m_Detail.AfterRowColChange
         ' Both grids' selection changes set this same command, so the last grid touched decides.
-        COMM_REPLACE.Enabled = m_Detail.Selection.IsValid
         ' This event can fire before SpecialDetailToolBar has created the command.
         If COMM_EDITTEAM Is Nothing Then Return
+        COMM_REPLACE.Enabled = m_Detail.Selection.IsValid
 
         COMM_EDITTEAM.Enabled = m_Detail.Selection.IsValid
     End Sub
@@ -276,6 +276,7 @@ Public Class RationChapterCtr
 
 #Region " 替换 "
     Private Sub COMM_REPLACEClick(ByVal sender As Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_REPLACE.Click
+        If m_Detail.Row < m_Detail.Rows.Fixed Then Return
         Dim Rations As String = ""
         With m_Grid.Selection
             For R As Integer = .TopRow To .BottomRow
