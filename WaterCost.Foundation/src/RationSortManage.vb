@@ -62,7 +62,7 @@ Public Class RationSortManage
             Me.m_Grid.AllowEditing = False
             Me.m_Grid.FocusRect = C1.Win.C1FlexGrid.FocusRectEnum.None
             Me.AcceptButton = Me.ButtonOpen
-            Me.ButtonOpen.DialogResult = DialogResult.OK
+            Me.ButtonOpen.DialogResult = DialogResult.None
         Else
             Me.Text = Resource.Items("CAPTION_RATIONMANGE")
             Me.ButtonExit.Text = Resource.Items("BUTTON_CLOSE")
