@@ -53,7 +53,7 @@ End Property
 ''' </summary>
 Default Public ReadOnly Property Item(ByVal key As String, ByVal ParamArray par() As Object) As String
     Get
-        Dim result As String = String.Format(CultureInfo.CurrentCulture, m_resourcemanger.GetString(key, CultureInfo.CurrentCulture), par)
+        Dim result As String = String.Format(CultureInfo.CurrentCulture, Me.Item(key), par)
         If result Is Nothing Then
             Return ""
         Else
@@ -67,7 +67,7 @@ Default Public ReadOnly Property Item(ByVal key As String, ByVal separator As Ch
     Get
         ' The resource text is split at the separator. For example, "a,b" with ',' gives {"a",
         ' "b"}.
-        Dim strList As String() = m_resourcemanger.GetString(key, CultureInfo.CurrentCulture).Split(separator)
+        Dim strList As String() = Me.Item(key).Split(separator)
         If strList Is Nothing Then
             Dim strBuffer(0) As String
             strBuffer(0) = ""
