@@ -56,9 +56,9 @@ Public Class SemiCtr
     End Sub
     Private Sub m_Grid_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles m_Grid.AfterEdit
         If e.Col = 3 + m_Grid.Cols.Fixed Then '单位
-            Dim sUnit As String = DirectCast(m_Grid.Item(e.Row, e.Col), String)
+            Dim sUnit As String = TryCast(m_Grid.Item(e.Row, e.Col), String)
             ' An empty unit is not added to the shared list.
-            If sUnit.Length = 0 Then Exit Sub
+            If String.IsNullOrEmpty(sUnit) Then Exit Sub
             ' Units is shared, so a new unit reaches every GljSemi; the combo box is kept in step
             ' with it.
             If Not GljSemi.Units.Contains(sUnit) Then
@@ -75,8 +75,9 @@ Public Class SemiCtr
     End Property
     Public Sub Insert() Implements IPageGridEditor.Insert
         m_Grid.FinishEditing()
-        Dim dlg As New GljSemiDlg(m_GljSemi, VComboBoxUnit)
-        dlg.ShowDialog()
+        Using dlg As New GljSemiDlg(m_GljSemi, VComboBoxUnit)
+            dlg.ShowDialog()
+        End Using
     End Sub
 
     Public Sub SaveGrid() Implements IPageGridEditor.SaveGrid
