@@ -298,7 +298,9 @@ Public MustInherit Class TreeGridDetail
     End Sub
 
     Public Sub Insert() Implements IPageGridEditor.Insert
-        CType(Me.CreateInsertDlg, Form).ShowDialog()
+        Using dlg As Form = CType(Me.CreateInsertDlg, Form)
+            dlg.ShowDialog()
+        End Using
         Me.RefreshDetailList(False)
     End Sub
 
@@ -455,7 +457,7 @@ Public MustInherit Class TreeGridDetail
             End If
         Else
             If Me.m_OnlyNotSort Then
-                refresh = m_Item.TreeId.Equals(selTreeId)
+                refresh = m_Item.TreeId.Equals(selTreeId) = False
             Else
                 If Me.m_Tree.Row < Me.m_Tree.Rows.Fixed Then
                     Me.m_OnlyNotSort = True
@@ -511,6 +513,7 @@ Public MustInherit Class TreeGridDetail
                 temp_filt = m_Item.MouduleTable.DefaultView.RowFilter
             End With
         End If
+        temp_filt = m_Item.MouduleTable.DefaultView.RowFilter
     End Sub
 
     ''' <summary>
@@ -551,6 +554,7 @@ Public MustInherit Class TreeGridDetail
         ' Removing % and ' keeps the text inside the quoted LIKE literal and stops it adding
         ' wildcards. For example, "ab'c" becomes "%abc%".
         tem_text = tem_text.Replace("%", "").Replace("'", "")
+        tem_text = tem_text.Replace("[", "[[]").Replace("*", "[*]")
         tem_text = "%" & tem_text & "%"
         ' Empty text leaves only the saved tree filter, which clears any earlier search.
         If Me.TxtBoxFind.Text.Length > 0 Then
