@@ -137,7 +137,7 @@ Public Class ReportAssort
                         Dim strdetailCode As String, strunit As String
                         strdetailCode = CStr(dtAssortDetail.Rows(i)("detailcode"))
                         strunit = CStr(dtAssortDetail.Rows(i)("unit"))
-                        dtTarget1.DefaultView.RowFilter = "detailCode = '" & strdetailCode & "' and unit='" & strunit & "'"
+                        dtTarget1.DefaultView.RowFilter = "detailCode = '" & Replace(strdetailCode, "'", "''") & "' and unit='" & Replace(strunit, "'", "''") & "'"
 
                         ' Only an exact single match on code and unit is written. No match, or
                         ' several, leaves the pair blank.
