@@ -311,7 +311,7 @@ HereExit:
             ' Errors are shown in a message box, and the progress form is closed on both paths
             ' through Exit1.
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "提示信息")
-            WriteWorkSheet = True
+            WriteWorkSheet = False
             GoTo Exit1
         Finally
         End Try
@@ -527,7 +527,7 @@ HereExit:
             GoTo Exit1
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "提示信息")
-            WriteWorkSheet = True
+            WriteWorkSheet = False
             GoTo Exit1
         Finally
         End Try
