@@ -87,6 +87,9 @@ Public Class ReportPriceMaterialNew
         Dim FstrSetup() As String = strSetup.Split(New Char() {"#"c})
 
         Dim FstrRepeatColid() As String = FstrSetup(0).Split(New Char() {","c})
+        ' A setup without "#" is empty or an older "0" or "1" that holds only the flag, so it lists
+        ' no fields.
+        If FstrSetup(0) = "" OrElse FstrSetup.Length = 1 Then FstrRepeatColid = New String() {}
 
         bRepeat = False
         Dim strIsByRepeatColid As String = "0"
@@ -147,9 +150,9 @@ Public Class ReportPriceMaterialNew
                 ReportCommon.ReportGetTableProperty(cell, CurrentSheetIndex, RepeatBeginRow, RepeatEndRow, TableColCount, TableMidBegingRow, tmpStrProp, arrFormat, False)
 
                 Dim col As Integer = rowIndex + 1
-                ' Runs only for two or more entries. An empty list splits into one empty entry and
+                ' Runs for one or more entries. An empty list is cleared above and
                 ' is skipped here.
-                If FstrRepeatColid.Length > 1 Then
+                If FstrRepeatColid.Length > 0 Then
                     If bRepeat Then
                         Dim strTmp As String = ""
                         ' With bRepeat the extra columns start one column earlier, at 5. The
@@ -177,9 +180,9 @@ Public Class ReportPriceMaterialNew
                         .SetCellString(FstrRepeatColid.Length + rowIndex + 1, TableMidBegingRow, CurrentSheetIndex, "[" + "限价" + "]")
                         .SetColWidth(1, .GetColBestWidth(FstrRepeatColid.Length + rowIndex + 1), FstrRepeatColid.Length + rowIndex + 1, CurrentSheetIndex)
                     Else
-                        .SetCellString(rowIndex + 1, TableMidBegingRow - 1, CurrentSheetIndex, "限价")
-                        .SetCellString(rowIndex + 1, TableMidBegingRow, CurrentSheetIndex, "[" + "限价" + "]")
-                        .SetColWidth(1, .GetColBestWidth(rowIndex + 1), rowIndex + 1, CurrentSheetIndex)
+                        .SetCellString(FstrRepeatColid.Length + rowIndex + 1, TableMidBegingRow - 1, CurrentSheetIndex, "限价")
+                        .SetCellString(FstrRepeatColid.Length + rowIndex + 1, TableMidBegingRow, CurrentSheetIndex, "[" + "限价" + "]")
+                        .SetColWidth(1, .GetColBestWidth(FstrRepeatColid.Length + rowIndex + 1), FstrRepeatColid.Length + rowIndex + 1, CurrentSheetIndex)
                     End If
                     col = FstrRepeatColid.Length + rowIndex + 2
                 End If
@@ -281,7 +284,7 @@ Public Class ReportPriceMaterialNew
 
         Catch ex As Exception
             MessageBox.Show("材料单价表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            WriteWorkSheet = True
+            WriteWorkSheet = False
         Finally
 
         End Try
