@@ -520,7 +520,7 @@ Public Class ReportProjPrice02
                             ReportPriceRow = 0 '序号初始化
 
                             For intGljRowCount = 0 To dtRe.Rows.Count - 1
-                                Dim strMemo As String = dtRe.Rows(intGljRowCount).Item("Memo")
+                                Dim strMemo As String = dtRe.Rows(intGljRowCount).Item("Memo") & ""
                                 ' Strips the tags "[01]" to "[15]" from the memo. In the full list
                                 ' the rows were sorted by Memo, so the tags set the order but are
                                 ' not printed. Example: "[03]cable" prints as "cable".
@@ -567,7 +567,11 @@ Public Class ReportProjPrice02
             End With
         Catch ex As Exception
             ' Any failure stops the remaining items. The page setup below still runs.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & drPriceList("code") & "  " & drPriceList("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            If drPriceList Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & drPriceList("code") & "  " & drPriceList("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         End Try
         ''''''''''''''''''''''''''''''''''''''''''''
         ' set page 
@@ -935,7 +939,7 @@ Public Class ReportProjPrice02
                                     strCodeList = Right(strCodeList, strCodeList.Length - 1)
                                 End If
                                 strData = Replace(strData, strFilter, strCodeList)
-                            ElseIf strFilter = "{DECODEANDNUM}" Then
+                            ElseIf strFilter.ToUpper = "{DECODEANDNUM}" Then
                                 dtRation = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & dtRow("priceId")).Tables(0)
                                 strCodeList = ""
                                 For Each drRation In dtRation.Rows '拼定额号
