@@ -543,10 +543,15 @@ Public Class ReportProjPrice04_1
             Next
             cel = Nothing
         Catch ex As Exception
-            ' Any error ends the loop at the current item, which dr still refers to. The page
-            ' setup below still runs.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！", _
-                                            "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' Any error ends the loop at the current item, which dr still refers to once the loop
+            ' has started. The page setup below still runs.
+            If dr IsNot Nothing Then
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！", _
+                                                "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误！", _
+                                                "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         Finally
 
         End Try
@@ -827,7 +832,7 @@ SetPageProp:
                     cellValueTemp = cellValue
                     If InStr(cellValue, "{") > 0 And _
                         InStr(cellValue, "}") > 0 And _
-                        InStr(cellValue, "{") > 0 < InStr(cellValue, "}") Then
+                        InStr(cellValue, "{") < InStr(cellValue, "}") Then
                         fildTemp = cellValue.Substring(InStr(cellValue, "{") - 1, ((InStr(cellValue, "}") - InStr(cellValue, "{")) + 1))
                         ' {deunit} and {DECODE} match in any case, but {DECODEANDNUM} must be
                         ' upper case.
@@ -839,6 +844,7 @@ SetPageProp:
                             " where   a.rationid=B.rationid and " & _
                             " B.priceid=" & dtRow("priceId")
                             dtTemp = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, sqlstr).Tables(0)
+                            RationCodeTemp = ""
                             For Each dr As DataRow In dtTemp.Rows
                                 Dim rationCode As String = Trim(dr(0))
                                 ' Codes longer than two characters lose up to two leading
