@@ -435,6 +435,7 @@ Public Class ReportProjPrice04_2
 
                         '增加材料单位工程耗量
                         If ckbShowOtherrow Then
+                            InsertCopy(cell, k, curPageCount, rowMergecurRow, pageRowCount, PageRowTextCount, PageRowBegin, ColCount, False)
                             cell.MergeCells(1, rowMergecurRow, ColCount, rowMergecurRow)
                             cell.SetCellString(1, rowMergecurRow, 0, mainMaterialMemo)
                             rowMergecurRow = rowMergecurRow + 1
@@ -672,7 +673,7 @@ ErrorA:
 
         ' True is returned only when the option is saved. Otherwise the result stays at its
         ' default of False.
-        If f.st Is Nothing OrElse Not f.st.Equals(reportPriceZcKhEndNumber) Then
+        If Not f.st Is Nothing AndAlso Not f.st.Equals(aa) Then
             Me.SaveOption(f.st)
             SetReportFormat = True
         End If
@@ -743,7 +744,7 @@ ErrorA:
                     For j As Integer = 1 To .GetCols(curSheet) - 1
                         Dim str As String = .GetCellString(j, i, curSheet) & ""
                         Dim old As String = str
-                        If InStr(str, "{") > 0 And InStr(str, "}") > 0 And InStr(str, "{") > 0 < InStr(str, "}") Then
+                        If InStr(str, "{") > 0 And InStr(str, "}") > 0 And InStr(str, "{") < InStr(str, "}") Then
                             Dim temp As String = str.Substring(InStr(str, "{") - 1, InStr(str, "}") - InStr(str, "{") + 1)
                             ' Only the first braced token in a cell is replaced. {deunit} and
                             ' {DECODE} match in any case, but {DECODEANDNUM} matches only in
@@ -841,7 +842,7 @@ ErrorA:
                                              " where a.rationid=b.rationid  and a.memo<>'' and ltrim(rtrim(a.memo))<>'' and a.gljcode=c.gljcode"
                                     dtMemo = SqlHelper.ExecuteDataset(Me._item.Connection, CommandType.Text, strSqlVal).Tables(0)
                                 End If
-                                dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & DtRow("name") & "'"
+                                dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
 
                                 If dtMemo.DefaultView.Count >= 1 Then .SetCellString(i, curRow, curSheet, dtMemo.DefaultView.Item(0).Row("memo"))
 
