@@ -529,7 +529,11 @@ Ebreak:
 
             End With
         Catch ex As Exception
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & row("code") & "  " & row("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            If row Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & row("code") & "  " & row("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         Finally
         End Try
 
