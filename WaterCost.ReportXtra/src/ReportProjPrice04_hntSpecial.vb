@@ -586,9 +586,9 @@ Public Class ReportProjPrice04_hntSpecial
                 Next
             End With
         Catch ex As Exception
-            ' Any error stops the loop here, and da is the bill item that failed. Page setup and
-            ' template removal still run afterwards.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & da.Item("code") & "  " & da.Item("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            ' Any error stops the loop here, and da, when set, is the bill item that failed. Page
+            ' setup and template removal still run afterwards.
+            MessageBox.Show("单价生成错误" & If(da Is Nothing, "", "，错误位置在清单项【" & da.Item("code") & "  " & da.Item("name") & "】") & "！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
 
         End Try
@@ -873,6 +873,7 @@ Public Class ReportProjPrice04_hntSpecial
                                 strFormat = Replace(strFormat, strDecodeCode, dtRow.Item(strDecodeCode.Substring(1, strDecodeCode.Length - 2)))
 
                             ElseIf strDecodeCode.ToUpper = "{DECODE}" Then
+                                strTemp = ""
 
                                 strSql = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & CInt(dtRow.Item("priceId"))
                                 dtDecode = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, strSql).Tables(0)
