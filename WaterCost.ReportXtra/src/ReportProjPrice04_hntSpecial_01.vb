@@ -101,6 +101,7 @@ Public Class ReportProjPrice04_hntSpecial_01
                 tableID = .iD
             End With
             tmpfrm.Close()
+            tmpfrm.Dispose()
         End If
         '生成报表
         Dim SqlText As String
@@ -156,6 +157,7 @@ Public Class ReportProjPrice04_hntSpecial_01
                         isOutBiaoZhu = .CheckMemo.Checked
                     End With
                     frmprice.Close()
+                    frmprice.Dispose()
                     SetPar = mainMaterialMemo    '主材议价显示在表头的文字
                     If isOutPutMaterialPrice Then
                         SetPar = SetPar & strSplit & "1"
@@ -268,10 +270,10 @@ Public Class ReportProjPrice04_hntSpecial_01
                         curRow = (PageCount * RowPageCount + RowHead)
                         .ClearArea(1, curRow, ColCount, curRow + RowTextCount - 1, curSheet, 1)
                         Dim itmp As Integer
-                        Dim indexCostItem As Integer = 0
+                        Dim indexCostItem As Integer = -1
                         Dim icurrow As Object
                         ' Finds the fee row whose calculation base is the price-difference marker.
-                        ' The last match wins, and with no match the index stays 0. A fee row
+                        ' The last match wins, and with no match the index stays -1. A fee row
                         ' whose tree id is missing from ItemFetchFee makes DefaultView(0) throw,
                         ' which ends the report through the outer handler.
                         For itmp = 0 To dsFee.Rows.Count - 1
@@ -286,7 +288,7 @@ Public Class ReportProjPrice04_hntSpecial_01
                         SqlText = "select A.amount,A.limitPrice,-1 *A.amount*A.limitPrice as total from  dbo.ProjPriceDetail A,dbo.PriceMaterial  B where B.memo like'%{混凝土}%' and PriceID={0} and A.gljcode=B.materialcode "
                         SqlText = SqlText.Replace("{0}", priceID)
                         Dim dtCost As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, SqlText).Tables(0)
-                        If dtCost.Rows.Count >= 1 Then
+                        If dtCost.Rows.Count >= 1 AndAlso indexCostItem >= 0 Then
                             Try
                                 dsFee.Rows(indexCostItem).Item("amount") = dtCost.Rows(0)("amount")
                                 dsFee.Rows(indexCostItem).Item("price") = dtCost.Rows(0)("limitPrice")
@@ -501,10 +503,9 @@ Public Class ReportProjPrice04_hntSpecial_01
                         End If
                         iRowCount = 0
                         For I = 0 To (dtPriceDetail.Rows.Count - 1)
-                            Dim Memo As String = dtPriceDetail.Rows(I).Item("Memo")
+                            Dim Memo As String = dtPriceDetail.Rows(I).Item("Memo") & ""
                             ' Strips the tags [01] to [15] from the memo before printing. A null
-                            ' Memo cannot be cast to String above and ends the report through the
-                            ' outer handler.
+                            ' Memo is treated as empty.
                             Memo = Memo.Replace("[01]", "").Replace("[02]", "").Replace("[03]", "").Replace("[04]", "").Replace("[05]", "").Replace("[06]", "").Replace("[07]", "").Replace("[08]", "").Replace("[09]", "").Replace("[10]", "").Replace("[11]", "").Replace("[12]", "").Replace("[13]", "").Replace("[14]", "").Replace("[15]", "")
                             dtPriceDetail.Rows(I).Item("Memo") = Memo
                             ' FillCellData skips zero values, so these columns print blank.
@@ -548,7 +549,11 @@ Public Class ReportProjPrice04_hntSpecial_01
 ReportExit:
             End With
         Catch ex As Exception
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            If dr Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         End Try
         '用于设置打印页码
         Dim setPageint As New SetPage
@@ -814,7 +819,7 @@ ReportExit:
                         strText = .GetCellString(K, I, curSheet) & ""
                         strTextTemp = strText
                         ' Only the first brace token in a cell is replaced.
-                        If InStr(strText, "{") > 0 And InStr(strText, "}") > 0 And (InStr(strText, "{") > 0) < InStr(strText, "}") Then
+                        If InStr(strText, "{") > 0 And InStr(strText, "}") > 0 And InStr(strText, "{") < InStr(strText, "}") Then
                             strFiledTemp = strText.Substring(InStr(strText, "{") - 1, InStr(strText, "}") - InStr(strText, "{") + 1)
                             ' {deunit} is compared ignoring case and read from the bill-row column
                             ' of the same name. {DECODE} also ignores case, while {DECODEANDNUM}
