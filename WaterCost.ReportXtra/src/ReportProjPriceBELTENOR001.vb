@@ -234,7 +234,7 @@ Public Class ReportProjPriceBELTENOR001
 
             ' The function returns True only when the option is saved; otherwise it ends
             ' without a Return and yields False.
-            If .st Is Nothing OrElse Not .st.Equals(savedState) Then
+            If .st IsNot Nothing AndAlso Not .st.Equals(IsEp) Then
                 Me.SaveOption(.st)
                 Return True
             End If
