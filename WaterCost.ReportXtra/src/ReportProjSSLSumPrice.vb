@@ -73,15 +73,15 @@ Public Class ReportProjSSLSumPrice
 
         Dim fpb As New frmReportPB
         fpb.Show()
+        Dim drSSL As DataRow
+
+        Try
 
         Dim cmdText As String = "select  *, DBO.FUN_GetUnitPreNum(unit) unitnum ,Name,  unit as UnitM, Memo as MemoM " & _
                    "from dbo.ProjSemiPrice  order by pricecode"
         Dim dtSSLs As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, cmdText).Tables(0)
         Dim drSetup As DataRow
         drSetup = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, " select * from ItemSetup ").Tables(0).Rows(0)
-        Dim drSSL As DataRow
-
-        Try
             With cell
 
                 '获取每页中表的起始和结束行。
@@ -175,7 +175,7 @@ Public Class ReportProjSSLSumPrice
                     ' Mode 3 returns the mix-ratio sum in column 0. A DBNull leaves each sum at 0.
                     Dim dtProjPriceTotal As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, "exec PR_Report_SumProjPriceOnePrice_semiRation '" & Replace(strPriceCode, "'", "''") & "',3").Tables(0)
 
-                    Dim strMatUnit As String
+                    Dim strMatUnit As String = Nothing
                     '配合比合计
                     Dim dblProjPeiHeBiSum As Double = 0
                     If dtProjPriceTotal.Rows(0)(0) IsNot DBNull.Value Then dblProjPeiHeBiSum = dtProjPriceTotal.Rows(0)(0)
@@ -184,8 +184,8 @@ Public Class ReportProjSSLSumPrice
                     End If
                     index += 1
                     .SetCellDouble(1, lngDataRow, 0, index)
-                    .SetCellString(3, lngDataRow, 0, CType(drSSL("Name"), String))
-                    .SetCellString(5, lngDataRow, 0, CType(drSSL("UnitM"), String))
+                    .SetCellString(3, lngDataRow, 0, CType(drSSL("Name") & "", String))
+                    .SetCellString(5, lngDataRow, 0, CType(drSSL("UnitM") & "", String))
                     If strPriceCode <> "" Then
 
                         Dim projFee As ProjFee = ProjFee.GetProjFee(_item.Connection, intAssort)
@@ -232,7 +232,7 @@ Public Class ReportProjSSLSumPrice
                         Next
 
                     End If
-                    cell.SetCellString(cell.GetCols(0) - 1, lngDataRow, 0, CType(drSSL("MemoM"), String))
+                    cell.SetCellString(cell.GetCols(0) - 1, lngDataRow, 0, CType(drSSL("MemoM") & "", String))
 
                     lngDataRow += 1
                 Next
@@ -249,7 +249,11 @@ Public Class ReportProjSSLSumPrice
         Catch ex As Exception
             ' Errors are reported but True is still returned, so the caller treats the sheet as
             ' written.
-            Windows.Forms.MessageBox.Show("单价生成错误，错误位置在清单项【" & drSSL("code") & "  " & drSSL("name") & "】！", "报表信息", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
+            If drSSL Is Nothing Then
+                Windows.Forms.MessageBox.Show("单价生成错误！", "报表信息", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
+            Else
+                Windows.Forms.MessageBox.Show("单价生成错误，错误位置在清单项【" & drSSL("code") & "  " & drSSL("name") & "】！", "报表信息", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
+            End If
             WriteWorkSheet = True
         Finally
 
