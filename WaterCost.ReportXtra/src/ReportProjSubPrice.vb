@@ -86,9 +86,6 @@ Public Class ReportProjSubPrice
 
         sumNum = strs.Length + 4 - 1
 
-        Dim pb As frmReportPB = New frmReportPB
-        pb.Show()
-
         '填充数据
         strSql = "  SELECT A.* , B.FeeSortID ,[DBO].FUN_GetUnitPreNum(B.unit) unitnum " & _
                  "  FROM ProjTable A left join ProjPrice B  on a.PriceID =B.priceID  , ProjTablesort C " & _
@@ -99,6 +96,9 @@ Public Class ReportProjSubPrice
 
         r = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, _
         " select * from ItemSetup ").Tables(0).Rows(0)
+
+        Dim pb As frmReportPB = New frmReportPB
+        pb.Show()
 
 
         Try
@@ -194,7 +194,7 @@ Public Class ReportProjSubPrice
                     dblUnitNum = Val(dr("unitNum") & "")
 
 
-                    Dim strMainMaterial As String
+                    Dim strMainMaterial As String = Nothing
                     ' Mode 1 returns the 一类费 amount in column 0 and the name of the main-material
                     ' row of dt3 in column 1. An empty result throws and is reported by the Catch
                     ' for this item.
@@ -322,10 +322,15 @@ Public Class ReportProjSubPrice
             End With
             WriteWorkSheet = True
         Catch ex As Exception
-            ' dr is the row being filled when the error occurred. The report is still reported as
-            ' written.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！",
-                            "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' dr is the row being filled when the error occurred, or Nothing before the first row.
+            ' The report is still reported as written.
+            If dr Is Nothing Then
+                MessageBox.Show("单价生成错误！",
+                                "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！",
+                                "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
             WriteWorkSheet = True
         Finally
         End Try
