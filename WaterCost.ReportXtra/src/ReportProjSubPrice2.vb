@@ -77,12 +77,12 @@ Public Class ReportProjSubPrice2
 
         intHeadRows = value1.Length + intCols2 - 1
         Dim frmPB As New frmReportPB, strSQL As String
-        frmPB.Show()
 
         strSQL = "select   a.priceid,a.pricecode as code,a.name,a.price,a.unit,a.FeeSortID,1 as  unitnum ,b.code,b.ItemCode  from ProjPrice  A,  ProjTable B  ,dbo.ProjTableSort C where a.priceid=b.priceid  and C.sortid =B.sortid order by c.smallorder,b.treecode"
         temptable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, strSQL).Tables(0)
         Dim drTitle As DataRow
         drTitle = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, " select * from ItemSetup ").Tables(0).Rows(0)
+        frmPB.Show()
 
         Try
             With cell
@@ -163,7 +163,7 @@ Public Class ReportProjSubPrice2
                     ' Mode 1 and mode 3 each return a sum in column 0. The fee sort name is taken
                     ' only from the mode 1 result.
                     Dim dtFee1 As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, "exec PR_Report_SumProjPriceOnePrice " & priceID & ",1").Tables(0)
-                    Dim dblSum1 As Double = 0, strFeeSortName As String
+                    Dim dblSum1 As Double = 0, strFeeSortName As String = Nothing
                     If Not dtFee1.Rows(0)(0) Is DBNull.Value Then
                         dblSum1 = dtFee1.Rows(0)(0)
                     End If
@@ -262,7 +262,11 @@ Public Class ReportProjSubPrice2
             End With
             bResult = True
         Catch ex As Exception
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & dataRow_System("code") & "  " & dataRow_System("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If dataRow_System Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & dataRow_System("code") & "  " & dataRow_System("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
             bResult = True
         End Try
 
@@ -291,6 +295,7 @@ Public Class ReportProjSubPrice2
             .ShowDialog()
             newValue = .strSetup
         End With
+        frm.Dispose()
         ' The option is saved, and True returned, only when no value existed before or the dialog
         ' changed it.
         If oldValue Is Nothing OrElse Not oldValue.Equals(newValue) Then
