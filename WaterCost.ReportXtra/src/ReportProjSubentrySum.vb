@@ -97,7 +97,6 @@ Public Class ReportProjSubentrySum
         ' three chosen columns give strSort.Length 4, so fillRowCount is 7.
         fillRowCount = strSort.Length + 4 - 1
         Dim pb As New frmReportPB
-        pb.Show()
         Dim sql As String
         sql = " SELECT A.*,B.FeeSortID , [DBO].FUN_GetUnitPreNum(B.unit) unitnum,c.smallorder   FROM ProjTable A left join ProjPrice B on a.PriceID =B.priceID   ,ProjTableSort C  where  c.sortid=a.sortid order by c.smallorder, A.sortId,A.Treecode "
         Dim table As System.Data.DataTable
@@ -111,6 +110,7 @@ Public Class ReportProjSubentrySum
         Dim Info As System.Data.DataRow
         Info = WaterCost.Module.SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, " select * from ItemSetup ").Tables(0).Rows(0)
         Dim strCode, strName As String
+        pb.Show()
         Try
             With cell
                 Dim ys As Integer
@@ -323,7 +323,7 @@ Public Class ReportProjSubentrySum
                             Next
                         End If
                     Catch ex As Exception
-
+                        Throw
                     End Try
 
                     rowIndex = rowIndex + 1
@@ -362,7 +362,7 @@ Public Class ReportProjSubentrySum
                 secondSQL = secondSQL + ") values ("
                 For intBengin = 0 To table.Rows.Count - 1
                     Try
-                        str = CStr(table.Rows(intBengin)("smallorder")) & "," & CStr(table.Rows(intBengin)("SortID")) & "," & CStr(table.Rows(intBengin)("treeid")) & ",'" & CStr(table.Rows(intBengin)("treecode")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("code")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("rationcode")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("name")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("unit")).Replace("'", "''") & "', " & CStr(table.Rows(intBengin)("amount")) & "," & CStr(table.Rows(intBengin)("total")) & ","
+                        str = CStr(table.Rows(intBengin)("smallorder")) & "," & CStr(table.Rows(intBengin)("SortID")) & "," & CStr(table.Rows(intBengin)("treeid")) & ",'" & CStr(table.Rows(intBengin)("treecode")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("code")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("rationcode")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("name")).Replace("'", "''") & "','" & CStr(table.Rows(intBengin)("unit")).Replace("'", "''") & "', " & If(table.Rows(intBengin)("amount") Is DBNull.Value, "0", CStr(table.Rows(intBengin)("amount"))) & "," & If(table.Rows(intBengin)("total") Is DBNull.Value, "0", CStr(table.Rows(intBengin)("total"))) & ","
                         ' Starts at columns + 1, which skips strSort(0)'s column to match the
                         ' insert list built from index 1.
                         For intEnd = columns + 1 To table.Columns.Count - 1
@@ -379,12 +379,11 @@ Public Class ReportProjSubentrySum
                     End Try
 
                     str = secondSQL + str + ")"
-                    ' A row whose insert fails is left out of #T and so never appears on the
-                    ' sheet.
+                    ' A row whose insert fails stops the report with an error message.
                     Try
                         SqlHelper.ExecuteNonQuery(_item.Connection, CommandType.Text, str)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 Next
                 Dim strNodes1, strNodes2 As String
