@@ -213,8 +213,8 @@ Public Class ReportProjSubentrySum01
                     Dim matertotal As Decimal
                     Dim cellrow As Integer
                     Dim MacTotal As Decimal
-                    ' Any failure inside leaves this line partly filled and moves on to the next
-                    ' line without a message.
+                    ' Any failure inside is reported, leaves this line partly filled and moves on
+                    ' to the next line.
                     Try
                         If id > 0 Then
 
@@ -304,12 +304,9 @@ Public Class ReportProjSubentrySum01
                             rgsr = 0
                             cjFee = 0
                             Dim jxStr As String = "机械使用费"
-                            ' Throws when tbMachineCode is empty, which the surrounding catch
-                            ' turns into a skipped breakdown.
-                            jxStr = tbMachineCode.Rows(0)(1)
-
+                            ' An empty tbMachineCode keeps the default name.
                             Try
-
+                                jxStr = tbMachineCode.Rows(0)(1)
 
                             Catch ex As Exception
 
@@ -408,7 +405,7 @@ Public Class ReportProjSubentrySum01
                             Next
                         End If
                     Catch ex As Exception
-
+                        MessageBox.Show("清单项【" & strCode & "  " & strName & "】 单价组成计算出错，详细信息如下：" & ex.Message, "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End Try
 
                     m_row = m_row + 1
