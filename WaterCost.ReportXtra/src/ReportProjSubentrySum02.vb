@@ -238,8 +238,8 @@ Public Class ReportProjSubentrySum02
                     frcdUnitNum = Val(dr.Item("unitNum") & "")
                     Dim amount1 As Decimal
                     amount1 = CDec(dr("amount"))
-                    ' Errors in one item's fee calculation are swallowed. That item's fee columns
-                    ' stay null and are written as 0 further down.
+                    ' Errors in one item's fee calculation end the report with a message naming
+                    ' that item.
                     Try
 
                         If priceid > 0 Then
@@ -311,6 +311,7 @@ Public Class ReportProjSubentrySum02
                         End If
 
                     Catch ex As Exception
+                        Throw
                     End Try
                     iLoop = iLoop + 1
                 Next
@@ -371,6 +372,8 @@ Public Class ReportProjSubentrySum02
 
                 For mm As Integer = 0 To dt.Rows.Count - 1
                     Dim strValues As String
+                    tmpCode = dt.Rows(mm)("code") & ""
+                    tmpName = dt.Rows(mm)("name") & ""
 
                     ' Nulls become 0 so the values can be concatenated into the INSERT text.
                     If dt.Rows(mm)("工料机人工费") Is DBNull.Value Then
@@ -388,8 +391,8 @@ Public Class ReportProjSubentrySum02
                     If dt.Rows(mm)("工料机单价合计") Is DBNull.Value Then
                         dt.Rows(mm)("工料机单价合计") = 0
                     End If
-                    ' If building the values text fails, the insert still runs and its error is
-                    ' swallowed, so that item is left out of #T.
+                    ' If building the values text or the insert fails, the report ends with a
+                    ' message naming that item.
                     Try
                         strValues = CStr(dt.Rows(mm)("smallorder")) & "," & CStr(dt.Rows(mm)("SortID")) & "," & CStr(dt.Rows(mm)("treeid")) & ",'" & CStr(dt.Rows(mm)("treecode")).Replace("'", "''") & _
                         "','" & CStr(dt.Rows(mm)("code")).Replace("'", "''") & "','" & CStr(dt.Rows(mm)("rationcode")).Replace("'", "''") _
@@ -411,13 +414,13 @@ Public Class ReportProjSubentrySum02
                         Next
                         strValues = strValues.Substring(0, strValues.Length - 1)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                     strValues = strAddInt & strValues & ")"
                     Try
                         SqlHelper.ExecuteNonQuery(_item.Connection, CommandType.Text, strValues)
                     Catch ex As Exception
-
+                        Throw
                     End Try
 
 
@@ -548,7 +551,7 @@ Public Class ReportProjSubentrySum02
                         .SetCellDouble(8, iLoop, 0, dt_detail.DefaultView.Item(i).Item("工料机材料费"))
                         .SetCellDouble(9, iLoop, 0, dt_detail.DefaultView.Item(i).Item("工料机机械使用费"))
 
-                        .SetCellDouble(10, iLoop, 0, dt_detail.DefaultView.Item(i).Item("工料机单价合计"))
+                        If probWithZJ OrElse Not CBool(dt_detail.DefaultView.Item(i).Item("Node")) Then .SetCellDouble(10, iLoop, 0, dt_detail.DefaultView.Item(i).Item("工料机单价合计"))
 
                         Dim bln_IsNodeItem As Boolean
 
