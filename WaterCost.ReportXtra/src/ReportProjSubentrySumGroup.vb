@@ -66,8 +66,6 @@ Public Class ReportProjSubentrySumGroup
         ' The two leading columns hold sort code and name, and entries 1..Length-1 go to columns
         ' 3..Length+1. Example: {"A","人工费","合计"} gives endcoll 4.
         Dim endcoll As Integer = column.Length + 2 - 1
-        Dim pbform As frmReportPB = New frmReportPB()
-        pbform.Show()
         ' The order by smallorder, sortId and Treecode keeps each sort's rows together. The row
         ' only advances when sortid changes, so an interleaved sort would get a second row.
         Dim sSql As String = " SELECT c.sortcode,c.sortname,a.code,a.name, c.sorttotalproce ,A.*,B.FeeSortID , [DBO].FUN_GetUnitPreNum(B.unit) unitnum  FROM ProjTable A , ProjPrice B , ProjTableSort C where a.PriceID=B.priceID and a.sortid=c.sortid  order by  c.smallorder, A.sortId,A.Treecode "
@@ -75,6 +73,8 @@ Public Class ReportProjSubentrySumGroup
         Dim tabsort As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, "select * from ProjTableSort order by smallorder").Tables(0)
         ' ItemSetup must hold at least one row; this runs before the Try.
         Dim drItem As DataRow = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, " select * from ItemSetup ").Tables(0).Rows(0)
+        Dim pbform As frmReportPB = New frmReportPB()
+        pbform.Show()
         Try
             With cell
                 Dim firstRow, lastRow As Integer
@@ -123,7 +123,7 @@ Public Class ReportProjSubentrySumGroup
                 .MergeCells(1, 2, (.GetCols(0) - 1), 2)
                 '清空填写区域
                 .ClearArea(1, HeadRows, 1, HeadRows + FillRows, 0, 1)
-                If dt.Rows.Count > FillRows Then
+                If tabsort.Rows.Count > FillRows Then
                     ' One sheet row per sort, so the rows added come from the sort count, not the
                     ' item count.
                     .InsertRow(HeadRows + 1, tabsort.Rows.Count - FillRows, 0)
