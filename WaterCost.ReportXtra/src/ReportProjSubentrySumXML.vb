@@ -37,7 +37,6 @@ Public Class ReportProjSubentrySumXML
         Dim sltStr As String
         Dim r As Boolean = True
         Dim PB As New frmReportPB
-        PB.Show()
         ' The *= join keeps bill items that have no ProjPrice row, so their FeeSortID and unitnum
         ' come back null. The ORDER BY fixes the row order that #T and the rollup follow.
         Dim sql As String = " SELECT A.*,B.FeeSortID , [DBO].FUN_GetUnitPreNum(B.unit) unitnum,c.smallorder " & _
@@ -55,7 +54,7 @@ Public Class ReportProjSubentrySumXML
         For index As Integer = 0 To dtfeename.Rows.Count - 1
             sltStr = sltStr + dtfeename.Rows(index)(0) + ","
         Next
-        sltStr = sltStr.Substring(0, sltStr.Length - 2)
+        sltStr = sltStr.Substring(0, sltStr.Length - 1)
         Dim columns() As String = sltStr.Split(",")
         Dim nColumns As Integer = columns.Length + 4 - 1
         dt.Columns.Add(New DataColumn("RationCode", GetType(String)))
@@ -78,6 +77,7 @@ Public Class ReportProjSubentrySumXML
         Dim bSucced As Boolean
         Dim code, Name As String
         Try
+            PB.Show()
             PB.setPB(dt.Rows.Count, 0, Me.ReportName)
             For Each dr As DataRow In dt.Rows
                 ' When PBAdd returns True the item loop ends early. The remaining items keep empty
@@ -191,7 +191,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set LaborRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set LaborRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                             nFeeMatch = dtFeeMatch.Select("Fixcol ='MaterialRate'")
@@ -199,7 +199,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set MaterialRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set MaterialRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                             nFeeMatch = dtFeeMatch.Select("Fixcol ='MachineRate'")
@@ -207,7 +207,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set MachineRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set MachineRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                             nFeeMatch = dtFeeMatch.Select("Fixcol ='OtherRate'")
@@ -215,7 +215,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set OtherRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set OtherRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                             nFeeMatch = dtFeeMatch.Select("Fixcol ='SiteRate'")
@@ -223,7 +223,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set SiteRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set SiteRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
 
@@ -232,7 +232,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set IndirectRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set IndirectRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
 
@@ -241,7 +241,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set ProfitRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set ProfitRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                             nFeeMatch = dtFeeMatch.Select("Fixcol ='TaxRate'")
@@ -249,7 +249,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set TaxRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set TaxRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                             nFeeMatch = dtFeeMatch.Select("Fixcol ='FixtrueRate'")
@@ -257,7 +257,7 @@ Public Class ReportProjSubentrySumXML
                                 Dim nFeeName As Object = nFeeMatch(0)("trueName")
                                 Dim nFeeValueRow() As DataRow = dtRationFee.Select(String.Format("Name ='{0}'", nFeeName))
                                 If nFeeValueRow.Length > 0 Then
-                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set FixtrueRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"))
+                                    sqlXMLFee = String.Format("UPDATE XMLNormsItem set FixtrueRate={0} where UnitProjectID={1} and Priceid={2} and RationID={3} and treeid ={4}", nFeeValueRow(0)("Price"), dr("sortid"), priceID, rationid, dr("treeid"))
                                 End If
                             End If
                         Next
@@ -397,7 +397,7 @@ Public Class ReportProjSubentrySumXML
 
                     ' Text values have single quotes doubled. The field order must match the
                     ' column list in strInsert.
-                    sqlrowDatas = dt.Rows(i)("smallorder") & "," & dt.Rows(i)("SortID") & "," & dt.Rows(i)("treeid") & ",'" & Replace(dt.Rows(i)("treecode") & "", "'", "''") & "','" & Replace(dt.Rows(i)("code") & "", "'", "''") & "','" & Replace(dt.Rows(i)("rationcode") & "", "'", "''") & "','" & Replace(dt.Rows(i)("name") & "", "'", "''") & "','" & Replace(dt.Rows(i)("unit") & "", "'", "''") & "', " & dt.Rows(i)("amount") & "," & dt.Rows(i)("total") & ","
+                    sqlrowDatas = dt.Rows(i)("smallorder") & "," & dt.Rows(i)("SortID") & "," & dt.Rows(i)("treeid") & ",'" & Replace(dt.Rows(i)("treecode") & "", "'", "''") & "','" & Replace(dt.Rows(i)("code") & "", "'", "''") & "','" & Replace(dt.Rows(i)("rationcode") & "", "'", "''") & "','" & Replace(dt.Rows(i)("name") & "", "'", "''") & "','" & Replace(dt.Rows(i)("unit") & "", "'", "''") & "', " & dt.Rows(i)("amount") & "," & IIf(dt.Rows(i)("total") Is DBNull.Value, 0, dt.Rows(i)("total")) & ","
                     ' Values go into #T by position. dt's fee columns from dataBeginIndex + 1
                     ' onward must follow the same order as the #T column list, which starts at
                     ' columns(1). The dt column for columns(0) is never copied.
