@@ -58,6 +58,7 @@ Public Class ReportProjTable
         ' repeats sortTotalProce rounded to two decimals, and total adds sortfixturetotal to it.
         sqlstr = "  SELECT sortID, sortcode,sortname ,   cast( sortTotalProce as numeric(20,2)) as sortTotalProce ,  cast(sortTotalProce as  numeric(20,2)  ) sortTotal,  sortfixturetotal,sortfixturetotal+sortTotalProce total,   sortdrivetotal, sortothertotal   FROM ProjTableSort where sortID in(select distinct sortID from projtable)     order by SmallOrder "
 
+        Try
         Dim dt As DataTable
         dt = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlstr).Tables(0)
         Dim dtContract As DataTable
@@ -65,7 +66,6 @@ Public Class ReportProjTable
         Dim dr As DataRow
         ' ItemSetup must hold at least one row; Rows(0) is passed to every header and footer fill.
         dr = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, " select * from ItemSetup ").Tables(0).Rows(0)
-        Try
             SheetIndex = beginSheetIndex
             Dim CurRow As Integer
             Dim BlockRows As Integer
@@ -134,12 +134,12 @@ Public Class ReportProjTable
             For i As Integer = 0 To DeleteCopys.Count - 1
                 ' This is the row just after the data area of a marked block, for example row 85
                 ' for block 2 with the numbers above. Its content and grid lines are cleared
-                ' across all columns of sheet 0, but the row itself stays.
+                ' across all columns of the written sheet, but the row itself stays.
                 Dim row As Integer = CInt(DeleteCopys(i)) * BlockRows + FixedRows + PageRows
-                cell.ClearArea(1, row, cell.GetCols(0), row, 0, 1)
-                cell.ClearGridLine(1, row, cell.GetCols(0), row, 2)
-                cell.ClearGridLine(1, row, cell.GetCols(0), row, 3)
-                cell.ClearGridLine(1, row, cell.GetCols(0), row, 5)
+                cell.ClearArea(1, row, cell.GetCols(SheetIndex), row, SheetIndex, 1)
+                cell.ClearGridLine(1, row, cell.GetCols(SheetIndex), row, 2)
+                cell.ClearGridLine(1, row, cell.GetCols(SheetIndex), row, 3)
+                cell.ClearGridLine(1, row, cell.GetCols(SheetIndex), row, 5)
             Next
 
             Dim mySetpage As New SetPage
@@ -147,7 +147,7 @@ Public Class ReportProjTable
             If rowNum > 0 Then
                 ' The first BlockRows rows are deleted only when rowNum is above zero; with no
                 ' categories the sheet keeps them.
-                cell.DeleteRow(1, BlockRows, 0)
+                cell.DeleteRow(1, BlockRows, SheetIndex)
 
             End If
 
@@ -160,7 +160,7 @@ Public Class ReportProjTable
             ' "{pageId}/{pageCount}" in the second block becomes "2/3". Only cells whose text
             ' changed are written back.
             For iPage = 0 To rowNum - 1
-                For iCellRow = iPage * BlockRows To iPage * BlockRows + FixedRows
+                For iCellRow = iPage * BlockRows + 1 To iPage * BlockRows + FixedRows
                     For iCol = 1 To cell.GetCols(SheetIndex) - 1
                         ' Appending "" turns a Nothing result into an empty string before InStr
                         ' and Replace.
