@@ -51,6 +51,7 @@ Public Class ReportProjTableContract
 
         Dim bResult As Boolean
         Dim sqlstr As String
+        Try
         ' total is aliased to sortTotalProce, and SortName and SortCode columns are added, so the
         ' header and footer fill can read the same field names as the bill of quantities.
         sqlstr = "select a.*,a.total as sortTotalProce from ProjTable a,dbo.ProjTableSort B  where a.Contract=1 and a.SortID=b.sortid order by SmallOrder,Treecode"
@@ -62,7 +63,6 @@ Public Class ReportProjTableContract
         sqlstr = "select * from ItemSetup "
         Dim dr As DataRow
         dr = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlstr).Tables(0).Rows(0)
-        Try
 
             SheetIndex = beginSheetIndex
             Dim CurRow As Integer
@@ -174,9 +174,9 @@ Public Class ReportProjTableContract
             bResult = True
         Catch ex As Exception
 
-            ' Errors are reported in a message box, and the method still returns True.
+            ' Errors are reported in a message box, and the method returns False.
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.OKOnly + MsgBoxStyle.Information, "提示信息")
-            bResult = True
+            bResult = False
         Finally
             '正常或出错都要执行这里的程序，即使用return也会执行finally语句中的代码
 
