@@ -57,7 +57,6 @@ Public Class ReportProjTableFixture
 		Dim m As Integer
 
 		Dim pb As New frmReportPB
-		pb.Show()
 
 		' The option holds the answer saved by SetReportFormat. The user is asked only when
 		' none is stored, and it is read again because the first read was empty.
@@ -87,6 +86,7 @@ Public Class ReportProjTableFixture
 		' table throws to the caller.
 		dr = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, SqlTotal).Tables(0).Rows(0)
 		Try
+			pb.Show()
 			Dim j, k, m1, m2 As Integer
 			Dim strText, strTmp As String
 			Dim sortID As Integer
