@@ -79,11 +79,11 @@ Public Class ReportProjTableSumFixTure
 					strText = .GetCellString(j, i, curSheet) & ""
 					strTmp = strText
 
-					' Because of ElseIf, a cell holding both placeholders only gets
-					' {ContractCode} replaced.
+					' A cell may hold both placeholders; each one is replaced.
 					If InStr(strText, "{ContractCode}") > 0 Then
 						strText = Replace(strText, "{ContractCode}", _item.TheProperty.ContractCode)
-					ElseIf InStr(strText, "{ItemName}") > 0 Then
+					End If
+					If InStr(strText, "{ItemName}") > 0 Then
 						strText = Replace(strText, "{ItemName}", _item.TheProperty.ItemName)
 					End If
 
