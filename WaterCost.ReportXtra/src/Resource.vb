@@ -38,8 +38,8 @@ Friend NotInheritable Class Resource
             ' The format uses the current culture. For example, "{0:N2}" with 1234.5 gives
             ' "1,234.50" under en-US.
             Dim str As String = _
-                String.Format(System.Globalization.CultureInfo.CurrentCulture, _
-                m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture), par)
+                m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture)
+            If str IsNot Nothing Then str = String.Format(System.Globalization.CultureInfo.CurrentCulture, str, par)
             If str Is Nothing Then Return ""
             Return str
         End Get
@@ -56,7 +56,7 @@ Friend NotInheritable Class Resource
 
             Dim c As Char() = New Char(0) {}
             c(0) = separator
-            Dim arr As String() = str.Split(c)
+            Dim arr As String() = If(str Is Nothing, Nothing, str.Split(c))
             If arr Is Nothing Then
                 Dim defaultVal As String() = New String(0) {}
                 defaultVal(0) = ""
