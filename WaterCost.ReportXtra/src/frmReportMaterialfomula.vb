@@ -88,7 +88,7 @@ Public Class frmReportMaterialfomula
             End If
             strSetup = strSetup + "#" + bp
             ' Drops the leading comma: ",A,B#1" becomes "A,B#1".
-            strSetup = strSetup.Remove(0, 1)
+            If strSetup.StartsWith(",") Then strSetup = strSetup.Remove(0, 1)
         End With
         Me.Close()
     End Sub
@@ -128,8 +128,14 @@ Public Class frmReportMaterialfomula
             If .SelectedIndex > 0 Then
                 temp = .Items(.SelectedIndex)
                 item2 = .Items(.SelectedIndex - 1)
+                Dim chkUp As Boolean = .GetItemChecked(.SelectedIndex)
+                Dim chkOther As Boolean = .GetItemChecked(.SelectedIndex - 1)
                 .Items(.SelectedIndex) = item2
                 .Items(.SelectedIndex - 1) = temp
+                ' The marks are set after the swap, so each item keeps its own mark whether the list
+                ' holds marks by position (.NET) or by item (Mono).
+                .SetItemChecked(.SelectedIndex, chkOther)
+                .SetItemChecked(.SelectedIndex - 1, chkUp)
                 ' Moving the selection with the item lets repeated clicks keep moving it and
                 ' refreshes the button states.
                 .SelectedIndex = .SelectedIndex - 1
@@ -145,11 +151,15 @@ Public Class frmReportMaterialfomula
 
         With Me.chkLst
 
-            If .SelectedIndex < .Items.Count - 1 Then
+            If .SelectedIndex >= 0 AndAlso .SelectedIndex < .Items.Count - 1 Then
                 temp = .Items(.SelectedIndex)
                 item2 = .Items(.SelectedIndex + 1)
+                Dim chkDown As Boolean = .GetItemChecked(.SelectedIndex)
+                Dim chkOther As Boolean = .GetItemChecked(.SelectedIndex + 1)
                 .Items(.SelectedIndex) = item2
                 .Items(.SelectedIndex + 1) = temp
+                .SetItemChecked(.SelectedIndex, chkOther)
+                .SetItemChecked(.SelectedIndex + 1, chkDown)
                 .SelectedIndex = .SelectedIndex + 1
             End If
         End With
