@@ -44,7 +44,7 @@ Public Class frmReportProjPrice
             n = 40
         ElseIf btn5.Checked Then
             n = 50
-            stSplit = Trim(TextBoxSplit.Text)
+            stSplit = Trim(TextBoxSplit.Text.Replace("@", ""))
             stSplit = stSplit.Replace("   ", " ")
             stSplit = stSplit.Replace("  ", " ")
         End If
