@@ -617,7 +617,7 @@ Public Class ReportProjPrice_JC
         Catch ex As Exception
             ' dr is the bill item being processed when the error occurred. All remaining bill
             ' items are skipped, but page cleanup below still runs.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & dr.Item("code") & "  " & dr.Item("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show("单价生成错误，错误位置在清单项【" & If(dr Is Nothing, "", dr.Item("code") & "  " & dr.Item("name")) & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
 
         Finally
@@ -703,14 +703,14 @@ Public Class ReportProjPrice_JC
                 If str(7) = "1" Then  '使用连续帐页
                     ff.CheckBoxContinues.Checked = True
                 End If
-                If str.Length >= 9 Then
-                    If str(7) = "1" Then   '是否在总计下面添加百分比：Total
+                If str.Length >= 10 Then
+                    If str(8) = "1" Then   '是否在总计下面添加百分比：Total
                         ff.CkbTotalEnd.Checked = True
                     Else
                         ff.CkbTotalEnd.Checked = False
                     End If
 
-                    If str(8) = "1" Then   '是否在价差下面添加百分比：priceEnd
+                    If str(9) = "1" Then   '是否在价差下面添加百分比：priceEnd
                         ff.CkbPriceEnd.Checked = True
                     Else
                         ff.CkbPriceEnd.Checked = False
@@ -813,7 +813,7 @@ Public Class ReportProjPrice_JC
 
                         strValue_old = strValue
 
-                        If InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And (InStr(strValue, "{") > 0) < InStr(strValue, "}") Then
+                        If InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") < InStr(strValue, "}") Then
                             '报表取值
                             strField = strValue.Substring(InStr(strValue, "{") - 1, InStr(strValue, "}") - InStr(strValue, "{") + 1)
                             ' The deunit match ignores case; DECODEANDNUM below is matched
