@@ -93,6 +93,7 @@ Public Class ReportProjPrice_JCMX20160604
                 RowIndex = .iD
             End With
             FP.Close()
+            FP.Dispose()
         End If
         '初始化报表数据
         sqlstring = " exec PR_Report_ProjPrice  " & check & ", " & intPriceId & "," & RowIndex & " "
@@ -358,7 +359,7 @@ Public Class ReportProjPrice_JCMX20160604
                                                     mystr = [iN].ToString & ")"
                                                     cell.SetCellString(1, clTempRow, icurrentsheet, mystr)
                                                 Case 50
-                                                    If UBound(txtXH) >= [iN] + 1 Then mystr = txtXH([iN] - 1)
+                                                    If UBound(txtXH) >= [iN] - 1 Then mystr = txtXH([iN] - 1)
                                                     cell.SetCellString(1, clTempRow, icurrentsheet, mystr)
                                             End Select
                                         End If
@@ -670,11 +671,11 @@ Public Class ReportProjPrice_JCMX20160604
                     If re(5) = "1" Then .CheckNotShowFeeBase.Checked = True '2006.8.31
                     If re(6) = "1" Then .CheckBoxChange.Checked = True
                     If re(7) = "1" Then .CheckBoxContinues.Checked = True
-                    ' The end checkboxes are set only when there are at least 9 fields; otherwise
+                    ' The end checkboxes are set only when there are at least 10 fields; otherwise
                     ' they keep the dialog defaults.
-                    If re.Length >= 9 Then
-                        If re(7) = "1" Then .CkbTotalEnd.Checked = True Else .CkbTotalEnd.Checked = False
-                        If re(8) = "1" Then .CkbPriceEnd.Checked = True Else .CkbPriceEnd.Checked = False
+                    If re.Length >= 10 Then
+                        If re(8) = "1" Then .CkbTotalEnd.Checked = True Else .CkbTotalEnd.Checked = False
+                        If re(9) = "1" Then .CkbPriceEnd.Checked = True Else .CkbPriceEnd.Checked = False
                     End If
 
                 Catch ex As Exception
@@ -743,7 +744,7 @@ Public Class ReportProjPrice_JCMX20160604
                         Dim strstring As String = sString
                         ' Only the first {...} in each cell is replaced, and the cell is written
                         ' back only when its text changed.
-                        If InStr(sString, "{") > 0 And InStr(sString, "}") > 0 And InStr(sString, "{") > 0 < InStr(sString, "}") Then
+                        If InStr(sString, "{") > 0 And InStr(sString, "}") > 0 And InStr(sString, "{") < InStr(sString, "}") Then
 
                             Dim s As String = sString.Substring(InStr(sString, "{") - 1, InStr(sString, "}") - InStr(sString, "{") + 1)
 
@@ -853,7 +854,7 @@ Public Class ReportProjPrice_JCMX20160604
                                      " where a.rationid=b.rationid  and a.memo<>'' and ltrim(rtrim(a.memo))<>'' and a.gljcode=c.gljcode"
                                     dtMemo = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, strSqlMemo).Tables(0)
                                 End If
-                                dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & DtRow!name & "'"
+                                dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & CStr(DtRow!name & "").Replace("'", "''") & "'"
                                 If dtMemo.DefaultView.Count >= 1 Then
                                     .SetCellString(i, curRow, curSheet, dtMemo.DefaultView(0).Row!memo)
                                 End If
