@@ -319,9 +319,8 @@ Public Class ReportProjPrice_JC_01
                         If dtMainZC.Rows.Count > 0 Then
 
                             ' Each array gets one slot more than UnitList has entries, and the
-                            ' extra slot stays empty. The arrays are reallocated only when
-                            ' dtMainZC has rows. Otherwise they keep the values from the last item
-                            ' that had rows.
+                            ' extra slot stays empty. When dtMainZC has no rows the arrays are
+                            ' reset to empty ones.
                             ReDim strZC01(UBound(UnitList) + 1)
                             ReDim strZC01Amount(UBound(UnitList) + 1)
                             ReDim strZc01Unit(UBound(UnitList) + 1)
@@ -353,6 +352,11 @@ Public Class ReportProjPrice_JC_01
                                 strZc01Unit(i) = GetCodeBase(0)
                                 strZc01UnitAmount(i) = WinUtility.RoundEx(dblTotalPrice / intdecimalUnit, 2)
                             Next i
+                        Else
+                            ReDim strZC01(-1)
+                            ReDim strZC01Amount(-1)
+                            ReDim strZc01Unit(-1)
+                            ReDim strZc01UnitAmount(-1)
                         End If
 
                         shensuonum = 0
@@ -675,7 +679,11 @@ ExitCreate:
             End With
         Catch ex As Exception
             ' Any error ends the whole item loop. The pages already built are kept and numbered.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & r("code") & "  " & r("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If r Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & r("code") & "  " & r("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         Finally
 
         End Try
@@ -896,7 +904,7 @@ ExitCreate:
 
                     strContent1 = cell.GetCellString(colNum, i, curSheet) & ""
                     strContent = strContent1
-                    If InStr(strContent1, "{") > 0 And InStr(strContent1, "}") > 0 And InStr(strContent1, "{") > 0 < InStr(strContent1, "}") Then
+                    If InStr(strContent1, "{") > 0 And InStr(strContent1, "}") > 0 And InStr(strContent1, "{") < InStr(strContent1, "}") Then
                         ' Only the first "{...}" in a cell is handled.
                         strField = strContent1.Substring(InStr(strContent1, "{") - 1, 1 + InStr(strContent1, "}") - InStr(strContent1, "{"))
                         If strField.ToUpper = "{deunit}".ToUpper Then
@@ -905,7 +913,7 @@ ExitCreate:
                             strSql = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & dtRow.Item("priceId")
                             dt = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, strSql).Tables(0)
 
-                            Dim str As String
+                            Dim str As String = ""
                             For Each dr In dt.Rows
 
                                 strcode = Trim(dr.Item(0))
@@ -936,7 +944,7 @@ ExitCreate:
                             strSql = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & dtRow.Item("priceId")
                             dt = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, strSql).Tables(0)
 
-                            Dim str As String
+                            Dim str As String = ""
                             For Each dr In dt.Rows
 
                                 strcode = Trim(dr.Item(0))
