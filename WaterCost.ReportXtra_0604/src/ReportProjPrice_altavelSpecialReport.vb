@@ -346,7 +346,7 @@ Public Class ReportProjPrice_altavelSpecialReport
                     intLie += 1
                     ' ttPrice is the item price taken from the sort lookup made at the start
                     ' of this row.
-                    cell.SetCellDouble(9, intLie, 0, CType(dtn.Rows(0).Item("ttprice"), Double))
+                    If dtn.Rows.Count > 0 Then cell.SetCellDouble(9, intLie, 0, CType(dtn.Rows(0).Item("ttprice"), Double))
 
                     intLie = CurrentRow * RowPageCount + 21
 
@@ -381,9 +381,13 @@ Public Class ReportProjPrice_altavelSpecialReport
 ExitMe:
 
         Catch ex As Exception
-            ' The message names the row being processed when the error was raised. The error
+            ' When a row was being processed, the message names it. The error
             ' ends all remaining items, but the page setup below still runs.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & row("code") & "  " & row("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If row Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & row("code") & "  " & row("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         Finally
         End Try
 
@@ -566,7 +570,7 @@ ExitMe:
                             ElseIf strTemp.ToUpper = "{DECODE}" Then
                                 Dim strSQL As String = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & dtRow("priceId")
                                 Dim dttt As DataTable = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, strSQL).Tables(0)
-                                Dim strcode As String
+                                Dim strcode As String = ""
                                 For Each dtr As DataRow In dttt.Rows
                                     Dim ss As String = Trim(dtr.Item(0))
                                     ' Codes longer than two characters lose up to two leading
@@ -590,7 +594,7 @@ ExitMe:
                             ElseIf strTemp = "{DECODEANDNUM}" Then
                                 Dim strSQL As String = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & dtRow("priceId")
                                 Dim dttt As DataTable = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, strSQL).Tables(0)
-                                Dim strcode As String
+                                Dim strcode As String = ""
                                 For Each dtr As DataRow In dttt.Rows
                                     Dim ss As String = Trim(dtr.Item(0))
                                     If ss.Length > 2 Then
