@@ -10,6 +10,7 @@ Public Class C1FlexXGrid
     Private _cells As Cells
     Private _sheet As Worksheet
     Private _ownerStyle As CellStyle
+    Private _ownerFont As Font
 
     Private Const COL_FIX As Int32 = 1
     Private Const ROW_FIX As Int32 = 1
@@ -69,6 +70,7 @@ Public Class C1FlexXGrid
 
 
         Catch ex As Exception
+            Throw
 
 
         Finally
@@ -102,17 +104,20 @@ Public Class C1FlexXGrid
         Dim _xStyle As Aspose.Excel.Style = _cells(e.Row - 1, CType(e.Col - 1, Byte)).Style
         ' Cells with the workbook default style keep the grid's own style.
         If _xStyle.Equals(_excel.DefaultStyle) Then Exit Sub
-        e.Style.ForeColor = _xStyle.Font.Color
+        _ownerStyle.ForeColor = _xStyle.Font.Color
         Dim _fontStyle As FontStyle
         If _xStyle.Font.IsBold Then _fontStyle = _fontStyle Or FontStyle.Bold
         If _xStyle.Font.IsItalic Then _fontStyle = _fontStyle Or FontStyle.Italic
         If _xStyle.Font.IsStrikeout Then _fontStyle = _fontStyle Or FontStyle.Strikeout
         If _xStyle.Font.Underline <> Aspose.Excel.FontUnderlineType.None Then _fontStyle = _fontStyle Or FontStyle.Underline
         ' _ownerStyle is one style shared by every cell and is overwritten on each draw, so a cell
-        ' whose alignment pair is not listed below keeps the TextAlign of the previously drawn
-        ' cell.
-        _ownerStyle.Font = New Font(_xStyle.Font.Name, _xStyle.Font.Size, _fontStyle)
+        ' whose alignment pair is not listed below is given the TextAlign of the Normal style.
+        Dim _newFont As New Font(_xStyle.Font.Name, _xStyle.Font.Size, _fontStyle)
+        _ownerStyle.Font = _newFont
+        If Not _ownerFont Is Nothing Then _ownerFont.Dispose()
+        _ownerFont = _newFont
 
+        _ownerStyle.TextAlign = Me.Styles(CellStyleEnum.Normal).TextAlign
         Select Case _xStyle.HorizontalAlignment
             Case Aspose.Excel.TextAlignmentType.Center, Aspose.Excel.TextAlignmentType.CenterAcross
                 Select Case _xStyle.VerticalAlignment
