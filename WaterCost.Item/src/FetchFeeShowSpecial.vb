@@ -70,7 +70,8 @@ Public Class FetchFeeShowSpecial
                 Try
                     SqlHelper.ExecuteNonQuery(_conn, CommandType.Text, SQLStr, pars)
                 Catch ex As Exception
-
+                    MessageBox.Show(ex.Message)
+                    Exit Sub
                 End Try
 
             Next
