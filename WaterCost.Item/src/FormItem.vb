@@ -123,17 +123,19 @@ Public Class FormItem
         PageTimeManul.Controls.Add(New PTimeManul(Me) With {.Dock = DockStyle.Fill})
 
 
-        ' After a first failure, regOCX.bat is started and PReport is constructed once more
-        ' straight away.
+        ' After a first failure, regOCX.bat is run to its end and PReport is constructed once
+        ' more.
         Dim rpt As Control = Nothing
         Try
             rpt = New PReport(Me)
         Catch ex As Exception
-            Process.Start("regOCX.bat")
+            Process.Start("regOCX.bat").WaitForExit()
             rpt = New PReport(Me)
         Finally
-            rpt.Dock = DockStyle.Fill
-            Me.PageAllTotal.Controls.Add(rpt)
+            If rpt IsNot Nothing Then
+                rpt.Dock = DockStyle.Fill
+                Me.PageAllTotal.Controls.Add(rpt)
+            End If
         End Try
 
         Dim gljsum As New PGljSum(Me) With {
@@ -1572,7 +1574,7 @@ Public Class FormItem
 
         ' Edits on the property page are saved before computing, so the calculations that
         ' follow through the connection see them.
-        If m_ActivePage.XPageType = CanDoEnum.PropertyEnum Then
+        If m_ActivePage IsNot Nothing AndAlso m_ActivePage.XPageType = CanDoEnum.PropertyEnum Then
             CType(m_ActivePage, PPropertyCtr).Save()
         End If
 
