@@ -64,9 +64,10 @@ Partial Public Class OpenItemDlg
             If ItemListGrid.Row >= ItemListGrid.Rows.Count Then Exit Sub
             Dim _TempString As String = ItemListGrid(ItemListGrid.Row, 1).ToString()
             ' Column 1 holds "N.name", so only the text after the first '.' is kept, e.g.
-            ' "3.Reservoir.A" gives "Reservoir.A". Imported rows have no prefix; IndexOf then
-            ' returns -1 and the whole text is used.
-            Me._openItem = _TempString.Substring(_TempString.IndexOf("."c) + 1)
+            ' "3.Reservoir.A" gives "Reservoir.A". Imported rows have no prefix and no type in
+            ' column 3, so the whole text is used.
+            Dim _dotPos As Integer = If(CInt(ItemListGrid(ItemListGrid.Row, 3)) = 1, _TempString.IndexOf("."c), -1)
+            Me._openItem = _TempString.Substring(_dotPos + 1)
             ' The name is looked up in _itemList, which the import handler reloads so that new
             ' projects are found here.
             Me._openDBName = _itemList.DbName(_openItem)
@@ -241,21 +242,21 @@ Partial Public Class OpenItemDlg
                 For i As Integer = _curSelection.r1 To _curSelection.r2
                     Dim filename As String
                     ' A single row is written under the chosen file name. Several rows go into
-                    ' the chosen folder, each named with the current time, with ':' replaced
-                    ' by '-' since colons are not allowed in Windows file names.
+                    ' the chosen folder, each named with the current time, written with '-'
+                    ' separators since ':' and '/' are not allowed in Windows file names.
                     If _curSelection.r1 = _curSelection.r2 Then
                         filename = _dlgSave.FileName
                     Else
-                        _projectName = Me.ItemListGrid(_curSelection.r1, 1).ToString()
+                        _projectName = Me.ItemListGrid(i, 1).ToString()
                         _projectName = _projectName.Substring(_projectName.IndexOf("."c) + 1)
-                        filename = _dirName + _projectName & "(" & DateTime.Now.ToString.Replace(":", "-") & ")"
+                        filename = _dirName + _projectName & "(" & DateTime.Now.ToString("yyyy-MM-dd HH-mm-ss") & ")"
                     End If
                     Me.Refresh()
                     ' ".kyn" is appended in both cases.
                     If DBUtility.BackupDataBase(Me.ItemListGrid.Rows(i).UserData.ToString(), filename & ".kyn") Then
                         AllCoolWriteNumb += 1
-                        Win.WinUtility.SetLogXML(Me.ItemListGrid.Rows(Me.ItemListGrid.Row).UserData.ToString(), Me.ItemListGrid(i, 1).ToString(), _dlgSave.FileName & ".kyn", "备份")
-                        Win.WinUtility.SetLogSQL(FoundationConnstr.ConnStr, FoundationConnstr.UserName, Me.ItemListGrid(i, 1).ToString(), Me.ItemListGrid.Rows(Me.ItemListGrid.Row).UserData.ToString(), "备份", -1, "", "", _dlgSave.FileName & ".kyn")
+                        Win.WinUtility.SetLogXML(Me.ItemListGrid.Rows(i).UserData.ToString(), Me.ItemListGrid(i, 1).ToString(), filename & ".kyn", "备份")
+                        Win.WinUtility.SetLogSQL(FoundationConnstr.ConnStr, FoundationConnstr.UserName, Me.ItemListGrid(i, 1).ToString(), Me.ItemListGrid.Rows(i).UserData.ToString(), "备份", -1, "", "", filename & ".kyn")
                     End If
                 Next
                 Me.Cursor = Cursors.Default
