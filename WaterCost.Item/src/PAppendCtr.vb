@@ -236,8 +236,9 @@ Public Class PAppendCtr
 
     Public Sub XAdd() Implements IPageControls.XAdd
         XFinishEditing()
-        Dim d As New AppendRationDlg(_DataRation)
-        d.ShowDialog()
+        Using d As New AppendRationDlg(_DataRation)
+            d.ShowDialog()
+        End Using
     End Sub
 
     Public Sub XCopy(ByVal isMaster As Boolean) Implements IPageControls.XCopy
@@ -371,13 +372,17 @@ Public Class PAppendCtr
 
     Private Sub COMM_ADDFROMSEMI_Click(ByVal sender As System.Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_ADDFROMSEMI.Click
         Me.Cursor = Cursors.WaitCursor
-        Dim dly As New DetailDlg(_Parent.TheItem, _HelperDetail, False, Nothing, Nothing, True, Nothing)
+        Try
+            Using dly As New DetailDlg(_Parent.TheItem, _HelperDetail, False, Nothing, Nothing, True, Nothing)
 
-        If dly.ShowDialog() = DialogResult.OK Then
-            ' A full refresh reloads both the rations and the detail after items are added.
-            XRefresh()
-        End If
-        Me.Cursor = Cursors.Default
+                If dly.ShowDialog() = DialogResult.OK Then
+                    ' A full refresh reloads both the rations and the detail after items are added.
+                    XRefresh()
+                End If
+            End Using
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
     End Sub
 
     Public Sub XBeforeAction(ByVal type As XActionTypeEnum) Implements IPageControls.XBeforeAction
