@@ -110,6 +110,7 @@ Public Class PAssortCtr
                 Resource.ShowMessage("ERR_IMPORT_FAILED")
             End If
         End If
+        fm.Dispose()
         Me.Cursor = Cursors.Default
     End Sub
 
@@ -285,6 +286,7 @@ Public Class PAssortCtr
     Public Sub XAdd() Implements IPageControls.XAdd
         Dim fn As PriceAssortDlg = New PriceAssortDlg(m_Assort)
         fn.ShowDialog()
+        fn.Dispose()
     End Sub
 
     Public Property XAllowEdit() As Boolean Implements IPageControls.XAllowEdit
