@@ -524,6 +524,7 @@ Public Class PFeeCtr
                 SqlHelper.ExecuteNonQuery(m_Parent.TheItem.Connection, CommandType.Text, String.Format(sqlInsert, dlg.RationSortID))
                 SqlHelper.ExecuteNonQuery(m_Parent.TheItem.Connection, CommandType.Text, String.Format(sqlInsertDetail, dlg.RationSortID))
             Catch ex As Exception
+                MessageBox.Show(ex.Message, "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             End Try
             ' Runs after the Try, so it is sent whether or not the inserts succeed.
@@ -575,6 +576,7 @@ Public Class PFeeCtr
                 SqlHelper.ExecuteNonQuery(m_Parent.TheItem.Connection, CommandType.Text, String.Format(sqlInsert, m_Parent.TheItem.TheProperty.RationSort, dlg.EtypeID, dlg.SameID))
                 SqlHelper.ExecuteNonQuery(m_Parent.TheItem.Connection, CommandType.Text, String.Format(sqlInsertDetail, m_Parent.TheItem.TheProperty.RationSort, dlg.EtypeID, dlg.SameID))
             Catch ex As Exception
+                MessageBox.Show(ex.Message, "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             End Try
             SqlHelper.ExecuteNonQuery(m_Parent.TheItem.Connection, CommandType.Text, insertID_Off)
@@ -990,6 +992,7 @@ Public Class PFeeCtr
                 Me.XRefresh()
 
             Catch ex As Exception
+                MessageBox.Show(ex.Message, "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             End Try
         End If
@@ -1011,6 +1014,7 @@ Public Class PFeeCtr
             Dim frmShowFee As New FetchFeeShowSpecial(m_DataTree.Get_Match_FeeTable(), m_Parent.TheItem.Connection)
             frmShowFee.ShowDialog()
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try
     End Sub
