@@ -341,7 +341,7 @@ Partial Public Class PGljSum
         With Me.m_Grid
             If .Row < .Rows.Fixed Or .Row > .Rows.Count Then Exit Sub
             Cursor = Cursors.WaitCursor
-            Dim f As New DetailDlg(m_Parent.TheItem, Nothing, True, Nothing, "", False, m_Grid)
+            Using f As New DetailDlg(m_Parent.TheItem, Nothing, True, Nothing, "", False, m_Grid)
             Select Case f.ShowDialog()
                 Case DialogResult.OK, DialogResult.Yes
                     ' Only OK continues. Cancel leaves every table untouched even though the
@@ -369,6 +369,7 @@ Partial Public Class PGljSum
                         Cursor = Cursors.Default
                     End If
             End Select
+            End Using
             Cursor = Cursors.Default
         End With
     End Sub
