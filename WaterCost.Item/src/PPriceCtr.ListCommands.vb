@@ -195,7 +195,7 @@ Partial Public Class PPriceCtr
                 nFrom = Me.m_GridList.Row + 1
             End If
         Else
-            nFrom = Me.m_GridList.Rows.Fixed - 1
+            nFrom = Me.m_GridList.Rows.Fixed
         End If
 
         Dim i As Integer
