@@ -75,10 +75,10 @@ Partial Public Class PPriceCtr
       For i As Integer = m_GridList.Rows.Fixed To m_GridList.Rows.Count - 1
         m_GridList.Rows(i).Visible = True
         If b Then
-          Dim strDrimens As String = CStr(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 4))
-          Dim strMove As String = CStr(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 3))
-          Dim strNorm As String = CStr(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 2))  '规格型号
-          Dim strDrive As String = CStr(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 6))    '驱动方式
+          Dim strDrimens As String = Convert.ToString(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 4))
+          Dim strMove As String = Convert.ToString(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 3))
+          Dim strNorm As String = Convert.ToString(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 2))  '规格型号
+          Dim strDrive As String = Convert.ToString(m_GridList.Rows(i).Item(m_GridList.Cols.Fixed + 6))    '驱动方式
 
           ' Empty filter text matches every row, because IndexOf of an empty string returns 0. The
           ' match is case-sensitive.
@@ -158,7 +158,7 @@ Partial Public Class PPriceCtr
       Else
         bBrotherCode = False
         ' Depth never drops below row 2's depth.
-        If saItemCode.Length < ctlCode(2) Then
+        If ctlCode.Length > 2 AndAlso saItemCode.Length < ctlCode(2) Then
           ctlCode(j) = ctlCode(2)
         Else
           ctlCode(j) = saItemCode.Length
@@ -168,10 +168,10 @@ Partial Public Class PPriceCtr
 
     Dim iCodeCount As Integer
     If codeBase > 0 Then
-      iCodeCount = codeBase
+      iCodeCount = codeBase + 1
       m_GridListCopy.Rows(1).UserData = codeBase.ToString("0###")
     Else
-      iCodeCount = 1
+      iCodeCount = 2
       m_GridListCopy.Rows(1).UserData = "0001"
 
     End If
