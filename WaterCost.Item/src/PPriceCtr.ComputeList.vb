@@ -245,7 +245,7 @@ Partial Public Class PPriceCtr
             ' with no bound DataRow, leaves the row not marked as changed, so it is not written.
             Try
                 For m As Integer = 0 To currdr.Table.Columns.Count - 1
-                    If CStr(currdr.Item(m)) <> CStr(Me.m_GridList.Item(k, Me.m_GridList.Cols.Fixed + m)) Then
+                    If Convert.ToString(currdr.Item(m)) <> Convert.ToString(Me.m_GridList.Item(k, Me.m_GridList.Cols.Fixed + m)) Then
                         bHasChanged = True
                         Exit For
                     End If
@@ -290,9 +290,9 @@ Partial Public Class PPriceCtr
         If Not Me.COMBO_LIST.SelectedItem Is Nothing Then
             Dim cr As DataRow = CType(Me.COMBO_LIST.SelectedItem, CListSort).Row
             cr.Item(5) = mainSum
-            cr.Item(7) = fixtureSum
-            cr.Item(9) = driveSum
-            cr.Item(11) = otherSum
+            If Me._nowIsFixture Then cr.Item(7) = fixtureSum
+            If Me._nowIsDrive Then cr.Item(9) = driveSum
+            If Me._nowIsOther Then cr.Item(11) = otherSum
 
             ' Only admin sees the full caption with the read-only mark. Other users see the empty
             ' text when IsS is false and keep the old text when it is true.
