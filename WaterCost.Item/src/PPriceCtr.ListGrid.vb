@@ -54,7 +54,7 @@ Partial Public Class PPriceCtr
             If Not dConfig Is Nothing Then
                 If dConfig.CurrTheme = UIConfig.CurrThemeEnum.BlackBlue Then '要求钱币需要加颜色
                     Dim stl As C1.Win.C1FlexGrid.CellStyle = .Styles.Add("curr")
-                    stl.DataType = Type.GetType("System.decimal")
+                    stl.DataType = Type.GetType("System.Decimal")
                     stl.Format = "c"
 
                     .Cols(.Cols.Fixed + 15).Style = .Styles("curr") '设置后台数据表字段的列样式
