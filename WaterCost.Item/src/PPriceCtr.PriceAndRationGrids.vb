@@ -337,7 +337,7 @@ Partial Public Class PPriceCtr
             ' in the ration grid.
             m_GridRation.Item(m_GridRation.Row, m_GridRation.Cols.Fixed + 12) = ProjFee.ComputeOneRationFee(m_Parent.TheItem.Connection, CInt(m_GridPrice.Item(m_GridPrice.Row, m_GridPrice.Cols.Fixed + 6)), CInt(m_GridRation.Item(m_GridRation.Row, m_GridRation.Cols.Fixed + 1)), CInt(m_GridPrice.Item(m_GridPrice.Row, m_GridPrice.Cols.Fixed + 1)), Convert.ToDecimal(m_GridRation.Item(m_GridRation.Row, m_GridRation.Cols.Fixed + 8)))
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message, Me.Text, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
         End Try
     End Sub
 #End Region
