@@ -42,7 +42,7 @@ Partial Public Class PPriceCtr
                     e.Text = ""
                 Case Me.m_GridDetail.Cols.Fixed + Column.GljType
                     ' A type shown as a digit code is replaced with its mapped name.
-                    If Char.IsDigit(e.Text.Chars(0)) Then e.Text = ModuleUtility.GljMap(Convert.ToInt32(e.Text)).ToString()
+                    If Not String.IsNullOrEmpty(e.Text) AndAlso Char.IsDigit(e.Text.Chars(0)) Then e.Text = ModuleUtility.GljMap(Convert.ToInt32(e.Text)).ToString()
                 Case Else : Exit Select
             End Select
         End If
