@@ -391,6 +391,7 @@ Partial Public Class PPriceCtr
                 m_DataDetail.Replace(row("GljCode"), code, unit, m_Parent.TheItem.GetPrice(code, unit), _
                    m_Parent.TheItem.GetLimitPrice(code, unit), m_GridPrice(m_GridPrice.Row, m_GridPrice.Cols.Fixed + 1), type)
             End If
+            dlg.Dispose()
 
             Me.LoadDetail(True)
             Me.JustComputePrice()
@@ -465,8 +466,8 @@ Partial Public Class PPriceCtr
     Private Sub COMM_ADJUST_SELECTALL_Click(ByVal sender As System.Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_ADJUST_SELECTALL.Click
         Dim set_all As New PriceSetAll(Me.ComboBoxFeeType)
         set_all.ShowDialog()
-        If (set_all.cancelled) Then Return
-        If set_all.type = 3 And set_all.FeeSort = -1 Then Return
+        If (set_all.cancelled) Then set_all.Dispose() : Return
+        If set_all.type = 3 And set_all.FeeSort = -1 Then set_all.Dispose() : Return
 
         Me.Cursor = Cursors.WaitCursor
         Dim allow_edit As Boolean = True
@@ -500,5 +501,6 @@ Partial Public Class PPriceCtr
         m_DataPrice.NowRefresh = False
         LoadRation(True)
         Me.Cursor = Cursors.Default
+        set_all.Dispose()
     End Sub
 End Class
