@@ -259,6 +259,8 @@ Partial Public Class PPriceCtr
 
     Private Sub COMM_VIEWRATIONFEE_Click(ByVal sender As System.Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_VIEWRATIONFEE.Click
 
+        If ComboBoxFeeType.SelectedItem Is Nothing Then Exit Sub
+
         Dim dlg As RationFeeDlg
 
         dlg = New RationFeeDlg(m_DataRation.PriceID, m_DataDetail.RationId, m_GridRation(m_GridRation.Row, m_GridRation.Cols.Fixed + 4).ToString, _
@@ -454,7 +456,7 @@ Partial Public Class PPriceCtr
                     intMeasureId = -1
                 End Try
 
-                If intMeasureId < -1 Then
+                If intMeasureId <> -1 Then
                     MessageBox.Show("选中行已选择类别,不能插入子节点！", "提示！")
                     Exit Sub
                 End If
