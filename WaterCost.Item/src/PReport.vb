@@ -407,6 +407,7 @@ Public Class PReport
                 m_Grid.SetCurSheet(0)
                 m_Grid.SetTopRow(0)
             Catch eAll As Exception
+                ok = False
             Finally
                 Me.Enabled = True
                 Me.Cursor = Cursors.Default
@@ -683,7 +684,7 @@ Public Class PReport
     Private Sub COMM_SetReportPars_Click(ByVal sender As Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_SetReportPars.Click
         Dim index As Integer = m_Flex.Row
 
-        If index = m_Flex.Rows.Count - 1 Then Exit Sub
+        If index < m_Flex.Rows.Fixed Then Exit Sub
         If Not m_AllowEdit Then Exit Sub
         If Not m_Flex.Selection.IsValid Then Exit Sub
 
@@ -731,8 +732,8 @@ Public Class PReport
         Me.Cursor = Cursors.WaitCursor
         Try
             ' The save target follows ckbShowModule: the template file when it is checked,
-            ' otherwise the project's data file. Exceptions are swallowed, and the cursor is
-            ' always restored.
+            ' otherwise the project's data file. An exception is shown to the user, and the
+            ' cursor is always restored.
             If Me.ckbShowModule.Checked Then
                 m_Grid.SaveFile(m_NowReport.TempletFileFullName, 0)
             Else
@@ -741,6 +742,7 @@ Public Class PReport
             m_Grid.closefile()
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
         Me.Cursor = Cursors.Default
 
@@ -1493,7 +1495,7 @@ Public Class PReport
         Dim ColWidth As Integer
         With frm
 
-            .h = m_Grid.GetRowHeight(0, m_Grid.GetCurrentRow, m_Grid.GetCurSheet)
+            .h = m_Grid.GetColWidth(0, m_Grid.GetCurrentCol, m_Grid.GetCurSheet)
             .flag = "colwidth"
             .ShowDialog()
             ColWidth = .h
@@ -1667,7 +1669,8 @@ Public Class PReport
     End Sub
 
     Private Sub VReportAllPages_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VReportAllPages.Leave
-        Dim pageCounts As Integer = CInt(VReportAllPages.Text)
+        Dim pageCounts As Integer
+        If Not Integer.TryParse(VReportAllPages.Text, pageCounts) Then Exit Sub
         Dim sqlPageCounts As String = String.Format("update ItemSetup set PageCounts   ={0}", pageCounts)
         WaterCost.Module.SqlHelper.ExecuteNonQuery(m_Parent.TheItem.Connection, CommandType.Text, sqlPageCounts)
     End Sub

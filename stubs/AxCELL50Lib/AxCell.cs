@@ -163,6 +163,7 @@ namespace AxCELL50Lib
         public void SetRowHeight(int mode, int height, int row, int sheet) => SetSize(book.SheetAt(sheet)?.Rows, row, height);
         public int GetRowHeight(int mode, int row, int sheet) => LineAt(book.SheetAt(sheet)?.Rows, row)?.Size ?? 0;
         public void SetColWidth(int mode, int width, int column, int sheet) => SetSize(book.SheetAt(sheet)?.Columns, column, width);
+        public int GetColWidth(int mode, int column, int sheet) => LineAt(book.SheetAt(sheet)?.Columns, column)?.Size ?? 0;
 
         void SetSize(List<Line> lines, int index, int size)
         {
