@@ -164,8 +164,11 @@ Public Class PSemiPriceCtr
             Me.TextBoxConsPlane.Text = row(7).ToString
             m_NowRefresh = myNowRefresh
         Else
+            Dim myNowRefresh As Boolean = m_NowRefresh
+            m_NowRefresh = True
             Me.ComboBoxFeeType.SelectedIndex = -1
             Me.TextBoxConsPlane.Text = ""
+            m_NowRefresh = myNowRefresh
         End If
     End Sub
 
@@ -324,7 +327,7 @@ Public Class PSemiPriceCtr
             ' remark becomes part of the material code.
             If SemiCode.IndexOf("{") >= 0 AndAlso SemiCode.IndexOf("}") >= 0 AndAlso SemiCode.IndexOf("{") < SemiCode.IndexOf("}") Then
                 Dim price As Double = m_GridPrice.Rows(e.Row).Item(m_GridPrice.Cols.Fixed + 4)
-                SetSslPrice(SemiCode.Replace("{", "").Replace("}", ""), m_GridPrice.Rows(e.Row).Item(m_GridPrice.Cols.Fixed + 11) & "", price)
+                SetSslPrice(SemiCode.Replace("{", "").Replace("}", ""), m_GridPrice.Rows(e.Row).Item(m_GridPrice.Cols.Fixed + 3) & "", price)
             End If
         End If
 
@@ -469,6 +472,8 @@ Public Class PSemiPriceCtr
                             e.Text = "单价=0"
                         End If
                         Exit Sub
+                    ElseIf Not Me.m_GridDetail.GetCellStyle(e.Row, e.Col) Is Nothing Then
+                        Me.m_GridDetail.SetCellStyle(e.Row, e.Col, CType(Nothing, CellStyle))
                     End If
                 ElseIf e.Col = m_GridDetail.Cols.Fixed + 9 Then
                     If CStr(row(4)).Trim.Equals("%") And CDbl(row(9)) <= 0 Then
