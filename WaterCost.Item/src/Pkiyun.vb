@@ -203,14 +203,14 @@ Public Class Pkiyun
             ElseIf ComUnitSelect.Text = "m3、m2" Then
                 '更新 表ProjTable、ProjRationDetail、ProjTable、ProjRation、ProjPrice、ProjPrice、
                 Sqlstr = "           " & "update ProjTable set unit=replace(unit,'" & "" & "','m3')   " & "update ProjTable set unit=replace(unit,'" & "" & "','m2')"
-                Sqlstr = Sqlstr & "  update  ProjRationDetail  set unit=replace(unit,'" & "" & "','m3')   " & "update ProjTable set unit=replace(unit,'" & "" & "','m2')"
+                Sqlstr = Sqlstr & "  update  ProjRationDetail  set unit=replace(unit,'" & "" & "','m3')   " & "update ProjRationDetail set unit=replace(unit,'" & "" & "','m2')"
                 Sqlstr = Sqlstr & "  update  ProjRation  set unit=replace(unit,'" & "" & "','m3')   " & "update ProjRation set unit=replace(unit,'" & "" & "','m2')"
                 Sqlstr = Sqlstr & "  update  ProjPrice  set unit=replace(unit,'" & "" & "','m3')   " & "update ProjPrice set unit=replace(unit,'" & "" & "','m2')"
 
             Else
                 '更新表 ProjTable、ProjRationDetail、ProjTable、ProjRation、ProjPrice、ProjPrice、
                 Sqlstr = "            " & "update ProjTable set unit=replace(unit,'m3','" & "" & "')   " & "update ProjTable set unit=replace(unit,'m2','" & "" & "')"
-                Sqlstr = Sqlstr & "   update  ProjRationDetail  set unit=replace(unit,'m3','" & "" & "')   " & "update ProjTable set unit=replace(unit,'m2','" & "" & "')"
+                Sqlstr = Sqlstr & "   update  ProjRationDetail  set unit=replace(unit,'m3','" & "" & "')   " & "update ProjRationDetail set unit=replace(unit,'m2','" & "" & "')"
                 Sqlstr = Sqlstr & "   update   ProjRation  set unit=replace(unit,'m3','" & "" & "')   " & "update ProjRation set unit=replace(unit,'m2','" & "" & "')"
                 Sqlstr = Sqlstr & "   update  ProjPrice  set unit=replace(unit,'m3','" & "" & "')   " & "update ProjPrice set unit=replace(unit,'m2','" & "" & "')"
 
