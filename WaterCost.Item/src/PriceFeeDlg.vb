@@ -266,6 +266,8 @@ Public Class PriceFeeDlg
             command.Commit()
         Catch ex As Exception
             command.Rollback()
+            MessageBox.Show(ex.Message)
+            Return
         End Try
 
         _HaveEdit = False
@@ -296,10 +298,11 @@ Public Class PriceFeeDlg
     End Sub
 
     Private Sub ButtonSetPrice_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonSetPrice.Click
-        Dim dlg As New SetMaterialPriceDlg(Convert.ToInt32(_PriceId), _Parent.TheItem.Connection)
-        If dlg.ShowDialog() = DialogResult.OK Then
-            ButtonRefresh_Click(Nothing, Nothing)
-        End If
+        Using dlg As New SetMaterialPriceDlg(Convert.ToInt32(_PriceId), _Parent.TheItem.Connection)
+            If dlg.ShowDialog() = DialogResult.OK Then
+                ButtonRefresh_Click(Nothing, Nothing)
+            End If
+        End Using
     End Sub
 #End Region
 
