@@ -139,8 +139,8 @@ Public Class PriceUserDlg
             _tPrice.DefaultView.RowFilter = ""
         Else
             ' Removes "%" and "'" so the typed text stays inside the LIKE literal of the row
-            ' filter.
-            _tPrice.DefaultView.RowFilter = String.Format("名称 like '%{0}%'", TextBoxFilter.Text.Replace("%", "").Replace("'", ""))
+            ' filter. "*", "[" and "]" are wrapped in brackets so they match literally.
+            _tPrice.DefaultView.RowFilter = String.Format("名称 like '%{0}%'", System.Text.RegularExpressions.Regex.Replace(TextBoxFilter.Text.Replace("%", "").Replace("'", ""), "[\[\]*]", "[$0]"))
         End If
     End Sub
     Private Sub LoadListUser()
