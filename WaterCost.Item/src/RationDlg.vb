@@ -350,8 +350,12 @@ Public Class RationDlg
                         End If
                     Else
                         ' With no step row, the two largest rows are extrapolated through
-                        ' InsertMidRow.
-                        InsertMidRow(dv.Item(dv.Count - 1).Row, dv.Item(dv.Count - 2).Row, NumDec)
+                        ' InsertMidRow. A group of one row inserts that row with 1.
+                        If dv.Count >= 2 Then
+                            InsertMidRow(dv.Item(dv.Count - 1).Row, dv.Item(dv.Count - 2).Row, NumDec)
+                        Else
+                            InsertRow(dv.Item(0).Row, "1")
+                        End If
                         Return RationCodeTemp
                     End If
                 Else
@@ -646,9 +650,10 @@ Public Class RationDlg
             dv.Sort = ""
         Else
             Dim Filter As String
-            ' Quotes and percent signs are removed so the text cannot end the LIKE literal or add
-            ' wildcards. Without the fuzzy box, the whole field must equal the text.
-            Dim s As String = TextBoxFind.Text.Replace("'", "").Replace("%", "")
+            ' Quotes, percent signs, asterisks and brackets are removed so the text cannot end the
+            ' LIKE literal, add wildcards or form an invalid pattern. Without the fuzzy box, the
+            ' whole field must equal the text.
+            Dim s As String = TextBoxFind.Text.Replace("'", "").Replace("%", "").Replace("*", "").Replace("[", "").Replace("]", "")
             If CheckBoxBlur.Checked Then s = "%" & s & "%"
             Filter = "Spell LIKE '" & s & _
                 "' OR Name LIKE '" & s & "'"
@@ -870,10 +875,11 @@ Public Class RationDlg
 
 
     Private _chapterTreeid As New ArrayList()
+    Private _chapterMenu As C1.Win.C1Command.C1ContextMenu
 
     ''' <summary>
     ''' This builds a context menu of the top-level chapters, and each tooltip holds the chapter ID.
-    ''' The method runs on every row change, and it adds a new command and appends IDs each time.
+    ''' The method runs on every row change, and it replaces the previous command, menu and IDs each time.
     ''' COMM_Click uses the first matching ID.
     ''' </summary>
     Private Sub SetChapterContextMenu()
@@ -894,7 +900,12 @@ Public Class RationDlg
         End If
         If NodeOld Is Nothing Then Return
 
+        If COMM IsNot Nothing AndAlso C1HolderItemChild.Commands.Contains(COMM) Then C1HolderItemChild.Commands.Remove(COMM)
+        If _chapterMenu IsNot Nothing AndAlso C1HolderItemChild.Commands.Contains(_chapterMenu) Then C1HolderItemChild.Commands.Remove(_chapterMenu)
+        _chapterTreeid.Clear()
+
         cMenu = New C1.Win.C1Command.C1ContextMenu
+        _chapterMenu = cMenu
         COMM = New C1.Win.C1Command.C1Command()
         C1HolderItemChild.Commands.Add(COMM)
         While Not NodeOld Is Nothing
