@@ -122,23 +122,44 @@ Public Class ReplaceAssort
         Dim isSelect As Boolean
         Dim codenow, codechange, gljid As Object
         Dim strSql As String
-        For i = m_Grid.Rows.Fixed To m_Grid.Rows.Count - 1
-            isSelect = m_Grid(i, m_Grid.Cols.Fixed + ColIsSelect)
-            If isSelect = True Then
-                codechange = m_Grid(i, m_Grid.Cols.Fixed + ColAssortCodeChange)
-                codenow = m_Grid(i, m_Grid.Cols.Fixed + ColAssortCodeNow)
-                gljid = m_Grid(i, m_Grid.Cols.Fixed + ColID)
-                strSql = String.Format(Resource.Items("UPDATE_ASSORT_EXISTS_ROAD"), _RationSort, codenow, codechange, _RationId, _RationCode)
-                SqlHelper.ExecuteNonQuery(_Conn, CommandType.Text, strSql)
+        Dim opened As Boolean = (_Conn.State <> ConnectionState.Open)
+        If opened Then _Conn.Open()
+        Dim tran As SqlClient.SqlTransaction = _Conn.BeginTransaction()
+        Dim cmd As SqlClient.SqlCommand = _Conn.CreateCommand()
+        cmd.Transaction = tran
+        cmd.CommandType = CommandType.Text
+        Try
+            For i = m_Grid.Rows.Fixed To m_Grid.Rows.Count - 1
+                isSelect = m_Grid(i, m_Grid.Cols.Fixed + ColIsSelect)
+                If isSelect = True Then
+                    codechange = m_Grid(i, m_Grid.Cols.Fixed + ColAssortCodeChange)
+                    If codechange Is Nothing OrElse IsDBNull(codechange) OrElse CStr(codechange).Trim() = "" Then
+                        Throw New ApplicationException("请为选中的行选择替换配合比")
+                    End If
+                    codenow = m_Grid(i, m_Grid.Cols.Fixed + ColAssortCodeNow)
+                    gljid = m_Grid(i, m_Grid.Cols.Fixed + ColID)
+                    strSql = String.Format(Resource.Items("UPDATE_ASSORT_EXISTS_ROAD"), _RationSort, codenow, codechange, _RationId, _RationCode)
+                    cmd.CommandText = strSql
+                    cmd.ExecuteNonQuery()
 
-                strSql = String.Format(Resource.Items("INSERT_ASSORT_NOEXISTS_ROAD"), _RationId, _RationSort, codechange, _RationCode)
-                SqlHelper.ExecuteNonQuery(_Conn, CommandType.Text, strSql)
+                    strSql = String.Format(Resource.Items("INSERT_ASSORT_NOEXISTS_ROAD"), _RationId, _RationSort, codechange, _RationCode)
+                    cmd.CommandText = strSql
+                    cmd.ExecuteNonQuery()
 
-                strSql = String.Format(Resource.Items("UPDATE_ITEM_ASSORT_CHANGED"), codechange, gljid)
-                SqlHelper.ExecuteNonQuery(_Conn, CommandType.Text, strSql)
+                    strSql = String.Format(Resource.Items("UPDATE_ITEM_ASSORT_CHANGED"), codechange, gljid)
+                    cmd.CommandText = strSql
+                    cmd.ExecuteNonQuery()
 
-            End If
-        Next
+                End If
+            Next
+            tran.Commit()
+        Catch ex As Exception
+            tran.Rollback()
+            MessageBox.Show(ex.Message)
+            Return
+        Finally
+            If opened Then _Conn.Close()
+        End Try
 
         Me.Close()
     End Sub
