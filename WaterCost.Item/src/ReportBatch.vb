@@ -89,7 +89,7 @@ Public Class ReportBatch
         ' UserData; only category rows lack UserData, which skips any report row showing the same
         ' text.
         Do While _vec <= 0 OrElse m_Flex.Rows(_vec).UserData IsNot Nothing
-            _vec = m_Flex.FindRow(sort, _vec, 1, True, True, False)
+            _vec = m_Flex.FindRow(sort, _vec + 1, 1, True, True, False)
         Loop
         Return _vec
     End Function
