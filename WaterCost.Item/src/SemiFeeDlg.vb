@@ -188,8 +188,8 @@ Public Class SemiFeeDlg
 	Public Const ColAmount As Integer = 3
 	Public Const ColPrice As Integer = 4
 	Public Const ColTotal As Integer = 5
-	Public Const ColNameNew As Integer = 6
-	Public Const ColNameSort As Integer = 7
+	Public Const ColNameNew As Integer = 7
+	Public Const ColNameSort As Integer = 8
 	Public Const Captions As String = "|编号|名称及规格|单位|数量|单价|合价|GljSort|NameNew|NameSort"
 #End Region
 
