@@ -176,12 +176,12 @@ Public Class SysUserDlg
         Dim UserName As String
         UserName = m_Grid(m_Grid.Row, GColName).ToString
         ' The row is deleted only when UserLoginIn returns True and RemoveUser succeeds. If
-        ' RemoveUser fails, the method exits without calling UserLoginOut.
+        ' RemoveUser fails, UserLoginOut is called and the row is kept.
         If Not ItemModule.UserLoginIn(UserName) Then
             Resource.ShowMessage("USER_LOGIN_NOTDELETE", UserName)
         ElseIf Not ItemsList.RemoveUser(UserName) Then
             Resource.ShowMessage("USER_HAVEITEM_NOTDELETE", UserName)
-            Exit Sub
+            ItemModule.UserLoginOut(UserName)
         Else
             Dim dr As DataRow
             dr = CType(Me.m_Grid.Rows(Me.m_Grid.Row).UserData, DataRow)
