@@ -1,8 +1,8 @@
 Public Class ThirdFeeDlg
     Inherits System.Windows.Forms.Form
     ''' <summary>
-    ''' Percentage read on OK; it stays 0 otherwise. Double.Parse throws on empty or non-numeric
-    ''' text.
+    ''' Percentage read on OK; it stays 0 otherwise. Empty or non-numeric text is rejected and
+    ''' the dialog stays open.
     ''' </summary>
     Public p As Double = 0
 
@@ -16,7 +16,13 @@ Public Class ThirdFeeDlg
 
 #Region " 窗体事件 "
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        p = Double.Parse(VPercent.Text)
+        Dim v As Double
+        If Not Double.TryParse(VPercent.Text, v) Then
+            MessageBox.Show("请输入有效的数字。")
+            VPercent.Focus()
+            Return
+        End If
+        p = v
         Me.Close()
     End Sub
 
