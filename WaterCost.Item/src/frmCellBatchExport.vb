@@ -522,6 +522,7 @@ Public Class frmCellBatchExport
             ' The height from the dialog is applied to every selected row on the current sheet.
             ' The current row's height is only the default shown.
             rowhight = .h
+            .Dispose()
         End With
 
         With m_Grid
@@ -648,10 +649,11 @@ Public Class frmCellBatchExport
 
         Dim j As Integer
         With frmSet
-            .h = m_Grid.GetRowHeight(0, m_Grid.GetCurrentRow, m_Grid.GetCurSheet)
+            .h = m_Grid.GetColWidth(0, m_Grid.GetCurrentCol, m_Grid.GetCurSheet)
             .flag = "colwidth"
             .ShowDialog()
             Width = .h
+            .Dispose()
         End With
 
         With m_Grid
@@ -744,9 +746,9 @@ Public Class frmCellBatchExport
                         ' The hidden tempCell only serves to read the template's sheet count, and
                         ' nothing from it is shown.
                         tempCell.OpenFile(t, "")
-                        tempCell.closefile()
                         Dim totalSheet, j As Integer, m As Integer
                         totalSheet = tempCell.GetTotalSheets()
+                        tempCell.closefile()
                         For j = 0 To totalSheet - 1
                             ' m is read before the insert, so the new empty sheet lands at index
                             ' m, the end, and template sheet j is copied into it.
