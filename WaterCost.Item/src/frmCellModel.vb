@@ -290,7 +290,7 @@ Partial Public Class frmCellModel
     Private Function GetSortIndex(ByVal sort As String) As Integer
         Dim ret As Integer = 0
         While ret <= 0 OrElse m_Flex.Rows(ret).UserData IsNot Nothing
-            ret = m_Flex.FindRow(sort, ret, 1, True, True, False)
+            ret = m_Flex.FindRow(sort, ret + 1, 1, True, True, False)
         End While
         Return ret
     End Function
@@ -384,9 +384,10 @@ Partial Public Class frmCellModel
         If d.ShowDialog() = DialogResult.OK Then
             Try
                 ' Copies the file on disk, so edits not yet saved are not included. An existing
-                ' file of the same name is overwritten, and any failure is ignored.
+                ' file of the same name is overwritten, and any failure is shown as a message.
                 IO.File.Copy(m_NowReport.TempletFileFullName, d.SelectedPath & "\" & m_NowReport.TempletFile, True)
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
             End Try
         End If
     End Sub
@@ -397,20 +398,24 @@ Partial Public Class frmCellModel
         d.Multiselect = True
         If d.ShowDialog() = DialogResult.OK Then
             If d.FileNames Is Nothing Then Return
+            Dim reload As Boolean = False
             For i As Integer = 0 To d.FileNames.Length - 1
                 Try
                     Dim fi As New IO.FileInfo(d.FileNames(i))
                     ' Same-named templates in the Reports folder are overwritten. A file that
                     ' fails to copy is skipped and the rest continue.
-                    IO.File.Copy(d.FileNames(i), Application.StartupPath & "\Reports\" & fi.Name, True)
+                    Dim target As String = Application.StartupPath & "\Reports\" & fi.Name
+                    IO.File.Copy(d.FileNames(i), target, True)
+                    If m_NowReport IsNot Nothing AndAlso String.Compare(IO.Path.GetFullPath(target), IO.Path.GetFullPath(m_NowReport.TempletFileFullName), True) = 0 Then reload = True
                 Catch ex As Exception
+                    MessageBox.Show(d.FileNames(i) & ": " & ex.Message)
                 End Try
             Next
+            ' Reloads the selected report when the import overwrote its template, so it is shown
+            ' fresh. The tree is built only in SpecialInitial, so new
+            ' files are not listed until the form is reopened.
+            If reload Then m_Flex_AfterRowColChange(Nothing, Nothing)
         End If
-        ' Reloads the selected report so a template overwritten by the import is shown fresh. This
-        ' runs even when the dialog is cancelled. The tree is built only in SpecialInitial, so new
-        ' files are not listed until the form is reopened.
-        m_Flex_AfterRowColChange(Nothing, Nothing)
     End Sub
 #End Region
 #Region "菜单事件-Cell的一些内部事件"
@@ -1129,7 +1134,7 @@ Partial Public Class frmCellModel
         Dim f As New frmCellHeightWidth
         Dim h As Integer
         With f
-            .h = m_Grid.GetRowHeight(0, m_Grid.GetCurrentRow, m_Grid.GetCurSheet)
+            .h = m_Grid.GetColWidth(0, m_Grid.GetCurrentCol, m_Grid.GetCurSheet)
             .flag = "colwidth"
             .ShowDialog()
             h = .h
@@ -1233,6 +1238,7 @@ Partial Public Class frmCellModel
 
         ' Needs a current report, since getdt reads m_NowReport. The window is kept in dlg so that
         ' changing reports can refresh its list.
+        If m_NowReport Is Nothing Then Return
         dlg = New CellPars(getdt)
         Try
             RemoveHandler dlg.FindNext, AddressOf FindInPrice
