@@ -1,6 +1,15 @@
 Public Class frmReportPB
     Inherits WaterCost.Win.InheritsForms
     Dim _Pause As Boolean = False
+    Private WithEvents btnCancel As Button
+
+    Private Sub frmReportPB_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        btnCancel = New Button
+        btnCancel.Text = "取消"
+        btnCancel.Dock = DockStyle.Bottom
+        Me.Height = Me.Height + btnCancel.Height
+        Me.Controls.Add(btnCancel)
+    End Sub
     Public Function setPB(ByVal max As Integer, ByVal min As Integer, ByVal ReportName As String) As Boolean
         With ReportPB
             .Maximum = max
@@ -24,7 +33,7 @@ Public Class frmReportPB
         Return _Pause
     End Function
 
-    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         If MessageBox.Show("是否中止报表？", "信息", MessageBoxButtons.YesNo, _
         MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
             _Pause = True
