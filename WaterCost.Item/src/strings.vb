@@ -39,7 +39,7 @@ Friend NotInheritable Class Resource
         Get
             ' Formatting uses the current culture. For example, "{0} items" with 3 gives "3
             ' items". A placeholder index beyond par's length throws FormatException.
-            Dim val As String = String.Format(System.Globalization.CultureInfo.CurrentCulture, m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture), par)
+            Dim val As String = String.Format(System.Globalization.CultureInfo.CurrentCulture, Me.Item(key), par)
             If val Is Nothing Then
                 Return ""
             End If
@@ -50,7 +50,7 @@ Friend NotInheritable Class Resource
         Get
             ' Splits on one character and keeps empty parts. For example, "A;;B" with ";" gives 3
             ' entries.
-            Dim str As String() = m_resourcemanger.GetString(key, System.Globalization.CultureInfo.CurrentCulture).Split(separator)
+            Dim str As String() = Me.Item(key).Split(separator)
             If str Is Nothing Then
                 Dim res(0) As String
                 res(0) = ""
@@ -95,7 +95,7 @@ Friend NotInheritable Class Resource
 
     Public Shared Function ShowYesNoCancel(ByVal messageKey As String, Optional ByVal dFirstButton As Boolean = True) As DialogResult
         ' Returns the DialogResult so callers can tell Cancel from No.
-        Return MessageBox.Show(m_resource.m_resourcemanger.GetString(messageKey), Resource.Items("KEY_CAPTION_YESNO"), MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+        Return MessageBox.Show(m_resource.m_resourcemanger.GetString(messageKey), Resource.Items("KEY_CAPTION_YESNO"), MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, If(dFirstButton, MessageBoxDefaultButton.Button1, MessageBoxDefaultButton.Button2))
 
     End Function
 
