@@ -300,6 +300,7 @@ Public Class DBUtility
             SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, String.Format(str_TalreliaDetail, ability), _
                 New SqlParameter("@ItemDBName", If(dbName, "")), New SqlParameter("@UserName", If(UserName, "")))
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
