@@ -65,7 +65,7 @@ Public Class FoundationRation
                 m_NumberSorts.Add(sdr.GetString(0))
             End While
         Finally
-            sdr.Close()
+            If Not sdr Is Nothing Then sdr.Close()
         End Try
     End Sub
 
@@ -110,7 +110,7 @@ Public Class FoundationRation
             End While
 
         Finally
-            sdr.Close()
+            If Not sdr Is Nothing Then sdr.Close()
         End Try
         Return lst
     End Function
