@@ -126,7 +126,7 @@ Public Class FoundationRationChapter
         Else
             Dim i As Int32 = CType(Me.m_nextId, Int32)
 
-            row(0) = i + 1
+            row(0) = i
             Me.m_nextId = i + 1
         End If
 
