@@ -49,6 +49,8 @@ Public Class GljMachineOneNum
       New SqlParameter("@RationSort", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, m_ration), _
       New SqlParameter("@OneNumSortID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, m_OneNumID)})
         SetTable(m_set.Tables(0))
+        m_dataTable.Columns(0).ReadOnly = True
+        m_dataTable.Columns(1).ReadOnly = True
 
     End Sub
 
@@ -94,7 +96,7 @@ Public Class GljMachineOneNum
 
     Protected Overrides Overloads Function DeleteRow(ByVal row As System.Data.DataRow) As Boolean
         Dim paras() As SqlParameter = {New SqlParameter("@OneNumSortID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, m_OneNumID), _
- New SqlParameter("@MachineCode", SqlDbType.VarChar, 20, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, row(0))}
+ New SqlParameter("@MachineCode", SqlDbType.VarChar, 20, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Proposed, row(0, DataRowVersion.Original))}
         Dim ret As Integer = SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_GljMachineOneNum_Delete]", paras)
         Return ret >= 1
     End Function
