@@ -22,7 +22,7 @@ Public Class GljMachineOneNumSort
 #Region "Constructor"
     ''' <summary>
     ''' Unlike the tree class, no id seed is fetched here, so m_nextId stays Nothing until the first
-    ''' AutoSave row.
+    ''' new row.
     ''' </summary>
     Public Sub New(ByVal ration As Object)
         m_ration = ration
@@ -56,9 +56,15 @@ Public Class GljMachineOneNumSort
             End If
             r(0) = m_nextId
         Else
-            ' CInt of Nothing gives 0, so before any fetch the first local id is 1, then 2, 3.
+            ' Before any fetch the database next id seeds the local count (1 on an empty table).
             ' After an AutoSave fetch, counting continues from the fetched value.
-            Dim tmpID As Integer = CInt(m_nextId)
+            Dim tmpID As Integer
+            If (m_nextId Is Nothing) Then
+                Dim seed As Object = SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_GljMachineOneNumSort_NextId]")
+                tmpID = If(seed Is Nothing OrElse seed Is DBNull.Value, 0, CInt(seed) - 1)
+            Else
+                tmpID = CInt(m_nextId)
+            End If
             r(0) = tmpID + 1
             m_nextId = tmpID + 1
         End If
