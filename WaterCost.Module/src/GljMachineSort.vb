@@ -28,7 +28,7 @@ Public Class GljMachineSort
     Public Sub New(ByVal ration As Object)
         ' Tells the base class which columns hold the tree id and the name used as the user code.
         m_ColTreeId = ColTreeId
-        m_ColTreeCode = ColTreeId
+        m_ColTreeCode = ColTreeCode
         m_ColUserCode = ColName
 
         m_ration = ration
