@@ -43,7 +43,7 @@ Public Class GljMaterial
 				m_Units.Add(reader.GetString(0))
 			End While
 		Finally
-			reader.Close()
+			If Not reader Is Nothing Then reader.Close()
 		End Try
 
 	End Sub
