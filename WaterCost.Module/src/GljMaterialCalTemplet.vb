@@ -26,8 +26,8 @@ Public Class GljMaterialCalTemplet
 
 
 	Public Overrides Sub ReLoad()
-		' Any failure while loading is swallowed. The previously loaded set stays, and after a
-		' failed first load m_set is Nothing.
+		' A failure on a later load is swallowed and the previously loaded set stays. A failure
+		' on the first load, when no set or table is loaded yet, is thrown on to the caller.
 		Try
 			m_set = SqlHelper.ExecuteDataset(FoundationConnstr.ConnStr, _
 								CommandType.StoredProcedure, _
@@ -37,6 +37,9 @@ Public Class GljMaterialCalTemplet
 												False, 10, 0, "", DataRowVersion.Proposed, m_CalSortId))
 			SetTable(m_set.Tables(0))
 		Catch ex As Exception
+			If m_set Is Nothing OrElse m_dataTable Is Nothing Then
+				Throw
+			End If
 		End Try
 
 	End Sub
