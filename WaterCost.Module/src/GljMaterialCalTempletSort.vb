@@ -44,17 +44,18 @@ Public Class GljMaterialCalTempletSort
 	Public Overrides Function GetNextEmptyRow() As DataRow
 		Dim row As DataRow = m_dataTable.NewRow()
 		' With AutoSave, each new row asks the server again, so its id is the database's current
-		' next value. Without it, ids are counted locally from the last held value, adding one per
-		' call: a held 5 gives 6, then 7.
+		' next value. Without it, ids are counted locally from the held next value, adding one per
+		' call: a held 5 gives 5, then 6.
 		If AutoSave = True Then
 			m_nextId = SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_GljMaterialCalTempletSort_NextId]")
 			If m_nextId Is Nothing OrElse m_nextId Is DBNull.Value Then
 				m_nextId = 1
 			End If
 			row.Item(0) = m_nextId
+			m_nextId = CInt(m_nextId) + 1
 		Else
 			Dim n As Integer = CInt(m_nextId)
-			row.Item(0) = n + 1
+			row.Item(0) = n
 			m_nextId = n + 1
 		End If
 		' Name and formula start as empty strings rather than DBNull, so the string parameters
