@@ -107,6 +107,7 @@ Public Class ItemModule
 
         End Try
 
+        Try
         m_Version = VerInfo.UpdateVerInfo(m_Connection)
         New_Version = 201606
         Now_Version = VerInfo.VersionoldEst
@@ -129,6 +130,10 @@ Public Class ItemModule
         End If
 
         m_ItemProty = New ItemProperty(m_Connection)
+        Catch
+            m_Connection.Close()
+            Throw
+        End Try
     End Sub
 
     Sub New(ByVal dbName As String, ByVal userCando As Integer)
@@ -294,6 +299,7 @@ Public Class ItemModule
         SQL = String.Format("SELECT OneTotol, TwoTotol, ThreeTotol FROM DBO.PRICEMACHINE WHERE MACHINECODE='{0}' ", _
             Convert.ToString(code).Replace("'", "''"))
         Dr = SqlHelper.ExecuteReader(m_Connection, CommandType.Text, SQL)
+        Try
         If Dr.Read Then
             OnePrice = Dr.GetDecimal(0)
             TwoPrice = Dr.GetDecimal(1)
@@ -303,7 +309,9 @@ Public Class ItemModule
             TwoPrice = 0
             ThreePrice = 0
         End If
+        Finally
         Dr.Close()
+        End Try
     End Sub
 
     Public Sub GetMachineLimitPrice(ByVal code As Object, ByRef OnePrice As Decimal, ByRef TwoPrice As Decimal, ByRef ThreePrice As Decimal)
@@ -313,6 +321,7 @@ Public Class ItemModule
         SQL = String.Format("SELECT OneTotolLimit, TwoTotolLimit, ThreeTotolLimit FROM DBO.PRICEMACHINE WHERE MACHINECODE='{0}' ", _
             Convert.ToString(code).Replace("'", "''"))
         Dr = SqlHelper.ExecuteReader(m_Connection, CommandType.Text, SQL)
+        Try
         If Dr.Read Then
             OnePrice = Dr.GetDecimal(0)
             TwoPrice = Dr.GetDecimal(1)
@@ -322,7 +331,9 @@ Public Class ItemModule
             TwoPrice = 0
             ThreePrice = 0
         End If
+        Finally
         Dr.Close()
+        End Try
     End Sub
 
     Public Function GetLimitPrice(ByVal code, ByVal unit)
