@@ -14,15 +14,15 @@ Public Class PriceTime
         ReLoad()
     End Sub
     ''' <summary>
-    ''' The select runs before the insert and update scripts, so rows they add or change show up
-    ''' only after the next ReLoad.
+    ''' The select runs after the insert and update scripts, so rows they add or change show up
+    ''' in this ReLoad.
     ''' </summary>
     Public Overrides Sub ReLoad()
         SqlHelper.ExecuteNonQuery(_conn, CommandType.Text, resource.items("PriceTime_AddCol"))
-        _set = SqlHelper.ExecuteDataset(_conn, CommandType.Text, resource.items("PriceTime_selectAll"))
         SqlHelper.ExecuteNonQuery(_conn, CommandType.Text, resource.items("PriceTime_insert"))
 
         SqlHelper.ExecuteNonQuery(_conn, CommandType.Text, resource.items("PriceTime_update"))
+        _set = SqlHelper.ExecuteDataset(_conn, CommandType.Text, resource.items("PriceTime_selectAll"))
 
         SetTable(_set.Tables(0))
         ' Grid order follows SmallOrderId, which a new row takes from its own id after insert.
@@ -62,14 +62,14 @@ Public Class PriceTime
         End If
     End Function
     ''' <summary>
-    ''' Any exception from the script is dropped here, so callers get no sign that prices were not
-    ''' recomputed.
+    ''' Any exception from the script is passed on to the caller, so a failed recompute is not
+    ''' taken for a successful one.
     ''' </summary>
     Public Shared Sub ComputeAllPrice(ByVal conn As SqlConnection)
         Try
             SqlHelper.ExecuteNonQuery(conn, CommandType.Text, resource.items("update_All"))
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
