@@ -257,7 +257,7 @@ Public Class PriceMaterial
             SqlHelper.ExecuteNonQuery(item.Connect, CommandType.Text, "UPDATE DBO.PRICEMATERIAL SET PRICE = " _
                     & Csq & " WHERE " & "(" & Csq & ")<>0")
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
