@@ -69,7 +69,7 @@ Public Class ProjPrice
         If _Smallorder Then
             ' Both branches restrict the load to the current user name. Only the small-order mode
             ' uses the text query from the resource.
-            _set = SqlHelper.ExecuteDataset(_conn, CommandType.Text, String.Format(Resource.Items("PRICESELECTALL_SMALLORDER"), FoundationConnstr.UserName))
+            _set = SqlHelper.ExecuteDataset(_conn, CommandType.Text, String.Format(Resource.Items("PRICESELECTALL_SMALLORDER"), FoundationConnstr.UserName.Replace("'", "''")))
         Else
             _set = SqlHelper.ExecuteDataset(_conn, CommandType.StoredProcedure, "[dbo].[PR_ProjPrice_SelectAll]", New SqlClient.SqlParameter("@UserName", SqlDbType.VarChar, 50, ParameterDirection.Input, False, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, FoundationConnstr.UserName))
         End If
