@@ -316,8 +316,8 @@ Public Class ProjRation
     Public Shared Sub Match(ByVal _conn As SqlClient.SqlConnection)
         Try
             ' Under SQL NOT IN rules, one NULL MaterialCode in PRICEMATERIAL makes the
-            ' condition match nothing, and no row is inserted. Any exception is caught and
-            ' dropped, so the caller gets no sign of failure.
+            ' condition match nothing, and no row is inserted. Any exception is passed on
+            ' to the caller.
             SqlHelper.ExecuteNonQuery(_conn, CommandType.Text, _
                                "INSERT INTO DBO.PRICEMATERIAL (AllowDelete, TreeId, MaterialCode, Name, Spell, Unit,NameNew,NameSort)" & _
                                " SELECT 0, TreeId, GljCode, Name, Spell, Unit,case NameNew when '' then Name else NameNew end as NameNew ,NameSort" & _
@@ -326,6 +326,7 @@ Public Class ProjRation
                                " AND " & _
                                " GljCode in (  select distinct  DetailCode  from PriceMachinedetail union select distinct	 DetailCode from PriceAssortDetail  union select distinct	GLjcode from ProjSemiRationdetail   union select distinct DetailCode from  AppendRationDetail   union select distinct	GLjcode from ProjRationDetail   union select distinct GLjcodelog  from ProjRationDetail   union select distinct GLjcode from ProjPriceDetail  )  ")
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
