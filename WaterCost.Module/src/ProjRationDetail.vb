@@ -198,12 +198,13 @@ Public Class ProjRationDetail
     End Sub
 
     ''' <summary>
-    ''' Any exception is swallowed, and no value is ever returned, so callers always get 0.
+    ''' Any exception is passed on to the caller; no value is returned on success, so callers get 0.
     ''' </summary>
     Public Shared Function UpdateDetailPrice(ByVal conn As SqlClient.SqlConnection) As Integer
         Try
             SqlHelper.ExecuteNonQuery(conn, CommandType.StoredProcedure, "dbo.PR_ProjRationDetail_UpdatePrice")
         Catch ex As Exception
+            Throw
 
         End Try
     End Function
