@@ -206,7 +206,7 @@ Public Class ProjTable
         ' Only top-level rows (4-character tree code) that are not sum rows and not summary rows
         ' are summed, and only in sort-type-0 lists. A summary row therefore never counts its own
         ' amount.
-        Dim fotmatStr2 As String = "SELECT SUM(total) as foundationfee,SUM(FixtureTotal) as Fixturefee,SUM(total+FixtureTotal) as Allfee FROM projtable WHERE LEN(treecode)=4 AND issum<>1 AND sort not in('{0}','{1}','{2}','{3}') and SortID in (select SortID from dbo.ProjTableSort where SortType =0) "
+        Dim fotmatStr2 As String = "SELECT ISNULL(SUM(total),0) as foundationfee,ISNULL(SUM(FixtureTotal),0) as Fixturefee,ISNULL(SUM(total+FixtureTotal),0) as Allfee FROM projtable WHERE LEN(treecode)=4 AND issum<>1 AND sort not in('{0}','{1}','{2}','{3}') and SortID in (select SortID from dbo.ProjTableSort where SortType =0) "
 
         Dim tb2 As DataTable = SqlHelper.ExecuteDataset(conn, CommandType.Text, String.Format(fotmatStr2, DicForFoundationFee, DicForSBFee, DicForALLFee, DicForALLandOther)).Tables(0)
         If tb2.Rows.Count > 0 Then
@@ -342,7 +342,7 @@ Public Class ProjTable
         params(0) = New SqlParameter("@SortID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Default, sortId)
         params(1) = New SqlParameter("@TreeCode", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, row(ColTreeCode))
         params(2) = New SqlParameter("@Code", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, row(ColCode))
-        params(3) = New SqlParameter("@Name", SqlDbType.VarChar, 100, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, row(ColName))
+        params(3) = New SqlParameter("@Name", SqlDbType.VarChar, 500, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, row(ColName))
         params(4) = New SqlParameter("@Unit", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, row(ColUnit))
         params(5) = New SqlParameter("@TypeName", SqlDbType.VarChar, 50, ParameterDirection.Input, False, 0, 0, "", DataRowVersion.Default, row(ColTypeName))
         params(6) = New SqlParameter("@Amount", SqlDbType.Decimal, 9, ParameterDirection.Input, False, 18, 4, "", DataRowVersion.Default, row(ColAmount))
@@ -623,7 +623,7 @@ Public Class ProjTable
             ' Returns b(0) unscaled, unlike GetInterruptFee.
             Return b(0)
         ElseIf tmpdiv >= a((a.Length - 1)) Then
-            Return AllFee & " * 0.121 / 100"
+            Return AllFee & " * " & maxd & " / 100"
         End If
         '分段直线法
         'resultTmp=(V-a（p-1）)*（b(p)-b(p-1)）/(a(p-9-a(p-1))+b(p-1);p为判定所处层次中 的 段 序号
