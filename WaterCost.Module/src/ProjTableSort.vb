@@ -111,6 +111,9 @@ Public Class ProjTableSort
             ColTypeName = -1
             ColItemCode = -1
             ColMainTechCode = -1
+            ColFixtureTotal = -1
+            ColDriveTotal = -1
+            ColOtherTotal = -1
         End Sub
 
         ''' <summary>
