@@ -23,7 +23,7 @@ Public Class GljSemi
         ' m_Units is Shared, so a reload of any instance replaces the list that every instance
         ' sees.
         m_Units = New StringCollection
-        Dim reader As SqlClient.SqlDataReader
+        Dim reader As SqlClient.SqlDataReader = Nothing
         Try
             reader = SqlHelper.ExecuteReader(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_GljSemi_GetUnit]")
             While reader.Read
@@ -32,7 +32,7 @@ Public Class GljSemi
                 m_Units.Add(reader.GetString(0))
             End While
         Finally
-            reader.Close()
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 
