@@ -142,6 +142,7 @@ Public Class ReportNotMasterGiveMaterialList
             ' the show-all switch.
             rl0.Option1 = f0.NotShow
             Dim OL0 As Object = rl0
+            f0.Dispose()
             f0 = Nothing
             ' Saves and returns True only when the choice differs from the stored one.
             ' Unchanged input, or any exception swallowed below, yields False.
