@@ -54,13 +54,13 @@ Public Class ReportAssort
 
                 Dim PB As New frmReportPB
                 PB.Show()
-                Dim sqlStr As String
-                sqlStr = "select * from PriceAssort"
-                Dim dtAssort As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
-                sqlStr = "exec PR_Report_AssortSelectDistinctDetail "
-                Dim dtTitle As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
-
                 Try
+                    Dim sqlStr As String
+                    sqlStr = "select * from PriceAssort"
+                    Dim dtAssort As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
+                    sqlStr = "exec PR_Report_AssortSelectDistinctDetail "
+                    Dim dtTitle As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
+
                     With cell
                         Dim beginRowIndex As Integer
                         Dim rowOffset As Integer
