@@ -93,6 +93,8 @@ Public Class ReportAssort02
                         ' rowCount-1 gives the price difference.
                         .MergeCells(totalColCount + 1, rowCount - 4, totalColCount + (dtTitle.Rows.Count - 1) * 2 + 2, rowCount - 4)
                         Dim dbDifPrice As Double
+                        Dim varOption As Object = LoadOption()
+                        Dim bNotShow As Boolean = varOption Is Nothing OrElse DirectCast(varOption, ReportOption.AssortList).Option1
                         For i As Integer = 0 To dtTitle.Rows.Count - 1
                             .MergeCells(totalColCount + i * 2 + 1, rowCount - 3, totalColCount + i * 2 + 2, rowCount - 3)
                             .SetCellString(totalColCount + i * 2 + 1, rowCount - 3, 0, dtTitle.Rows(i).Item("name") & "(" & dtTitle.Rows(i).Item("unit") & ")")
@@ -111,9 +113,9 @@ Public Class ReportAssort02
                             If dbDifPrice <> 0 Then
                                 .SetCellDouble(totalColCount + i * 2 + 1, rowCount - 1, 0, Convert.ToDouble(WinUtility.RoundEx(dbDifPrice, 4)))
                             End If
-                            ' Every pair's money column is always hidden, though totals are
-                            ' still written into it below.
-                            .SetColHidden(totalColCount + i * 2 + 2, totalColCount + i * 2 + 2)
+                            ' Each pair's money column is hidden unless the user chose to show it;
+                            ' totals are still written into it below.
+                            If bNotShow Then .SetColHidden(totalColCount + i * 2 + 2, totalColCount + i * 2 + 2)
                         Next
 
                         .ClearArea(1, rowCount, 1, rowCount + rowOffset, 0, 1)
