@@ -79,6 +79,7 @@ Public Class ReportAssortList
                             For k As Integer = 0 To dt.Columns.Count - 1
 
                                 Dim key As String = dt.Columns(k).ColumnName
+                                If Not val.Contains("{" & key & "}") Then Continue For
 
                                 If key.ToLower = "totalfee" Then
                                     val = val.Replace("{" & key & "}", CInt(dt.Rows(0).Item(key)) + GetTimPriceFee)
