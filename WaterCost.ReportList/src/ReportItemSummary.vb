@@ -56,7 +56,7 @@ Public Class ReportItemSummary
                         For k As Integer = 0 To dt.Columns.Count - 1
 
                             Dim key As Object = dt.Columns(k).ColumnName
-                            val = val.Replace("{" + key + "}", dt.Rows(0).Item(key))
+                            val = val.Replace("{" + key + "}", Convert.ToString(dt.Rows(0).Item(key)))
 
                         Next
                         .SetCellString(i, j, 0, val)
