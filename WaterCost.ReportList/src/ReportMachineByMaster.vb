@@ -50,8 +50,6 @@ Public Class ReportMachineByMaster
 
 
         Dim pb As frmReportPB
-        pb = New frmReportPB
-        pb.Show()
 
         sql = "select * from dbo.PriceMachine 	where " & _
         " (machinecode in(select distinct gljcode from dbo.ProjRationDetail " & _
@@ -89,6 +87,8 @@ Public Class ReportMachineByMaster
         End If
 
 
+        pb = New frmReportPB
+        pb.Show()
         Try
             With cell
                 Dim sheetIndex As Integer = beginSheetIndex
@@ -215,7 +215,7 @@ Public Class ReportMachineByMaster
                     ' Example: items 10 and 20 plus a matched 5 give 35 - 5 = 30 in the total
                     ' column, with 5 in column 5.
                     twoTotol -= oneTotol
-                    cell.SetCellDouble(tableOneTotol.Rows.Count + 6, reportCol, 0, Format(twoTotol, "0.00"))
+                    cell.SetCellDouble(Math.Max(tableOneTotol.Rows.Count, 3) + 6, reportCol, 0, Format(twoTotol, "0.00"))
                     If _sumRowIndex <> -1 Then
                         If oneTotol > 0 Then
                             cell.SetCellDouble(5, reportCol, 0, Format(oneTotol, "0.00"))
