@@ -169,7 +169,7 @@ Public Class ReportMachineNotByMaster
                     ' Otherwise it shows the machine code without its first character, so
                     ' "J1001" becomes "1001".
                     If strFontName(1) & "" = "[1]" Then
-                        .SetCellString(1, iRow, beginSheetIndex, icount.ToString)
+                        .SetCellString(1, iRow, 0, icount.ToString)
                     Else
                         .SetCellString(1, iRow, 0, Right(CStr(row("machinecode")), Len(row("machinecode")) - 1))
                     End If
@@ -224,8 +224,9 @@ Public Class ReportMachineNotByMaster
             End With
             MsgBoxEx("操作完成！", MessageBoxIcon.Information)
         Catch ex As Exception
-            ' Any failure shows only a generic message, and the method still returns True.
+            ' Any failure shows only a generic message, and the method returns False.
             MsgBox("报表生成错误，请检查后重新生成！", vbInformation, "提示信息")
+            Return False
         Finally
             f.Close()
             f = Nothing
