@@ -91,6 +91,7 @@ Public Class ReportMachineNotByMaster001
 
         pb = New frmReportPB()
         pb.Show()
+        Try
         ' Machines used by ration details (no team, or a team with calstate 1, excluding symbol 4)
         ' or by semi-ration details. Percentage and currency units are dropped, as are machines
         ' marked as provided by the tenderer.
@@ -132,7 +133,6 @@ Public Class ReportMachineNotByMaster001
             RecSrc0.Rows.Add(RowValue0)
         End If
 
-        Try
             With cell
                 '定义一些相关的参数
                 SheecCol = beginSheetIndex
@@ -343,7 +343,7 @@ Public Class ReportMachineNotByMaster001
         Catch ErrInfo
 
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.OKOnly + MsgBoxStyle.Information, "提示信息")
-            isSucceed = True
+            isSucceed = False
         Finally
         End Try
 
