@@ -236,7 +236,7 @@ Public Class ReportMachineNotByMaster002
                     ' Without the "[1]" marker, column 1 shows the machine code with its first
                     ' character dropped.
                     If headCols(1) & "" = "[1]" Then
-                        cell.SetCellString(1, curLine, beginSheetIndex, xuhao.ToString)
+                        cell.SetCellString(1, curLine, 0, xuhao.ToString)
                     Else
                         cell.SetCellString(1, curLine, 0, Right(dr.Item("machinecode"), Len(dr.Item("machinecode")) - 1))
                     End If
