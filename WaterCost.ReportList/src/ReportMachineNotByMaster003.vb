@@ -56,6 +56,7 @@ Public Class ReportMachineNotByMaster003
         Dim pb As frmReportPB
         pb = New frmReportPB
         pb.Show()
+        Try
 
         ' Selects machines used by ration details (no team, or a team with calstate=1, excluding
         ' symbol 4) or by semi-ration details. Units '%' and '元' are excluded.
@@ -296,8 +297,10 @@ Public Class ReportMachineNotByMaster003
         Finally
         End Try
 
-        pb.Close()
-        pb = Nothing
+        Finally
+            pb.Close()
+            pb = Nothing
+        End Try
 
         Return Onofresble
     End Function
