@@ -80,6 +80,7 @@ Public Class ReportOtherList
             Dim rl0 As New WayList
             rl0.Option3 = f0.level
             Dim OL0 As Object = rl0
+            f0.Dispose()
             f0 = Nothing
             ' Saves and returns True only on a change. Otherwise, or after a swallowed
             ' exception, it returns False.
