@@ -363,9 +363,9 @@ Public Class ReportProjPrice
                                                 cell.SetCellString(1, curRow, sheetIndex, strPoint)
                                             ElseIf TypeSort = 50 Then
                                                 ' Entry p_num - 1 of the list is used only when the
-                                                ' list has at least p_num + 2 entries; otherwise
+                                                ' list has at least p_num entries; otherwise
                                                 ' strPoint keeps its previous value.
-                                                If UBound(strSplit, 1) >= p_num + 1 Then
+                                                If UBound(strSplit, 1) >= p_num - 1 Then
                                                     strPoint = strSplit(p_num - 1)
                                                 End If
                                                 If Not strSplit Is Nothing Then
