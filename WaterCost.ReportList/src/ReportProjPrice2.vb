@@ -511,7 +511,7 @@ Public Class ReportProjPrice2
 
                         new_Data = s
                         '取出其中的{}
-                        If ((InStr(s, "{") > 0) And (InStr(s, "}") > 0) And (InStr(s, "{") > 0 < InStr(s, "}"))) Then
+                        If ((InStr(s, "{") > 0) And (InStr(s, "}") > 0) And (InStr(s, "{") < InStr(s, "}"))) Then
                             old_Data = s.Substring(InStr(s, "{") - 1, InStr(s, "}") - InStr(s, "{") + 1)
                             If old_Data.ToUpper = "{deunit}".ToUpper Then
                                 s = Replace(s, old_Data, CType(dtRow(old_Data.Substring(1, old_Data.Length - 2)), String))
@@ -537,6 +537,7 @@ Public Class ReportProjPrice2
                                     Deode_Data = Right(Deode_Data, Deode_Data.Length - 1)
                                 End If
                                 s = Replace(s, old_Data, Deode_Data) '替换字符串
+                                Deode_Data = ""
                             ElseIf old_Data = "{DECODEANDNUM}" Then
 
                                 Dim Str As String
