@@ -64,8 +64,6 @@ Public Class ReportProjSSLSumPrice
             col = str.Split(",")
             Dim nColNumber As Integer       '所需要的栏目数
             nColNumber = col.Length + 4 - 1
-            frmpb = New frmReportPB
-            frmpb.Show()
 
             Dim prjAllDataTable As DataTable, tableCLBY As DataTable
             Dim strSql As String
@@ -85,6 +83,8 @@ Public Class ReportProjSSLSumPrice
                      "Where A.MaterialCode=B.MaterialCode  order by B.MaterialCode"
             prjAllDataTable = WaterCost.Module.SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, strSql).Tables(0)
 
+            frmpb = New frmReportPB
+            frmpb.Show()
             Try
                 With cell
 
@@ -181,7 +181,7 @@ Public Class ReportProjSSLSumPrice
                         ' A negative fee sort stops the whole report with a warning. Rows already
                         ' written stay on the sheet.
                         If intFeeSortID < 0 Then
-                            MessageBox.Show("清单项【" & prjRow("code") & "  " & prjRow("name") & "】 没有选择正确的取费方式，请检查后重新生成！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            MessageBox.Show("清单项【" & prjRow("PriceCode") & "  " & prjRow("name") & "】 没有选择正确的取费方式，请检查后重新生成！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             frmpb.Close()
                             frmpb = Nothing
                             WriteWorkSheet = True
@@ -329,12 +329,14 @@ Public Class ReportProjSSLSumPrice
                 WriteWorkSheet = True
             Catch ex As Exception
                 ' Errors are only reported, and the method still returns True.
-                MessageBox.Show("单价生成错误，错误位置在清单项【" & prjRow("code") & "  " & prjRow("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Dim strPos As String = ""
+                If prjRow IsNot Nothing Then strPos = prjRow("PriceCode") & "  " & prjRow("name")
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & strPos & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 WriteWorkSheet = True
             Finally
+                If frmpb IsNot Nothing Then frmpb.Close()
+                frmpb = Nothing
             End Try
-            frmpb.Close()
-            frmpb = Nothing
             WriteWorkSheet = True
         End If
     End Function
