@@ -246,8 +246,9 @@ Public Class ReportProjSumPrice
                             If TexFee3.Rows(0)(0) Is DBNull.Value = False Then
                                 TotalValue3 = TexFee3.Rows(0)(0)
                             End If
-                            ' constructplan is declared outside the loop, so a null value here
-                            ' keeps the previous item's plan.
+                            ' constructplan is declared outside the loop, so it is cleared first
+                            ' and a null value here leaves it empty for this item.
+                            constructplan = ""
                             If TexFee.Rows(0)(1) Is DBNull.Value = False Then
                                 constructplan = TexFee.Rows(0)(1)
                             End If
@@ -417,7 +418,11 @@ Public Class ReportProjSumPrice
                     bOk = True
                 Catch ex As Exception
                     '生成出错
-                    MessageBox.Show(CStr("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！"), "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    If dr Is Nothing Then
+                        MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Else
+                        MessageBox.Show(CStr("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！"), "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    End If
                     ' The message names the item being processed when the error occurred, and bOk
                     ' stays True either way.
                     bOk = True
