@@ -145,7 +145,6 @@ Public Class ReportProjSumPrice02
         Dim fieldCount As Integer = feesortArr.Length + 4 - 1
 
         Dim frmPb As New frmReportPB
-        frmPb.Show()
 
         '获取报表基本数据源
         Dim sql As String = "  SELECT A.* , B.FeeSortID ,isnull(B.ConstructPlan,'') AS ConstructPlan ,[DBO].FUN_GetUnitPreNum(B.unit) unitnum   " & _
@@ -155,6 +154,7 @@ Public Class ReportProjSumPrice02
 
         ' Only sections with C.IsFixture=1 are listed.
         Dim dtSource As DataTable = WaterCost.Module.SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sql).Tables(0)
+        frmPb.Show()
 
         Try
             With cell
@@ -480,18 +480,25 @@ Public Class ReportProjSumPrice02
 
         Catch ex As Exception
 
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & drSource("code") & "  " & drSource("name") & "】！", "报表信息", _
+            If drSource Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", _
                                                         MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & drSource("code") & "  " & drSource("name") & "】！", "报表信息", _
+                                                        MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
 
             ' An error still returns True after the message, so the caller receives the partly
             ' written sheet.
             WriteWorkSheet = True
+        Finally
+            ' Both the normal and the Catch path close the progress window here; the early return
+            ' above closes it itself.
+            If frmPb IsNot Nothing Then
+                frmPb.Close()
+                frmPb = Nothing
+            End If
         End Try
-
-        ' Both the normal and the Catch path close the progress window here; the early return
-        ' above closes it itself.
-        frmPb.Close()
-        frmPb = Nothing
 
     End Function
 
