@@ -230,6 +230,7 @@ Public Class ReportProjTableClassList
             Catch ex As Exception
                 Return False
             Finally
+                If frm IsNot Nothing Then frm.Close()
             End Try
         End If
         Return bTotal
