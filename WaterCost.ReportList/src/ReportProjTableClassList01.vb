@@ -216,6 +216,10 @@ Public Class ReportProjTableClassList01
                 WriteWorkSheet = True
             Catch ex As Exception
                 ' Any exception returns False. The sheet may hold a partial fill.
+                If Not fpb Is Nothing Then
+                    fpb.Close()
+                    fpb = Nothing
+                End If
                 WriteWorkSheet = False
             End Try
         End If
@@ -396,6 +400,7 @@ Public Class ReportProjTableClassList01
 
                 NewOption = param1
             End With
+            f.Dispose()
 
             '如果两个个对象不同，则保存
             If obj Is Nothing OrElse obj.Equals(NewOption) = False Then
