@@ -40,6 +40,7 @@ Public Class ReportProjTableContract
         Dim PBForm As New frmReportPB()
         PBForm.Show()
 
+        Try
         Dim g_Str As String = "select *,cast(total as int  ) sortTotalProce from ProjTable  where Contract=1 order by sortID,Treecode "
 
         Dim dt As DataTable = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, g_Str).Tables(0)
@@ -48,7 +49,6 @@ Public Class ReportProjTableContract
         dt.Columns.Add(New DataColumn("SortName", GetType(System.String)))
         dt.Columns.Add(New DataColumn("SortCode", GetType(System.String)))
 
-        Try
             Dim c As AxCELL50Lib.AxCell = cell
             Dim CellP As Integer
             Dim iCurIndex As Integer = beginSheetIndex
@@ -151,7 +151,7 @@ Public Class ReportProjTableContract
             WriteWorkSheet = True
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information, "提示信息")
-            WriteWorkSheet = True
+            WriteWorkSheet = False
         Finally
         End Try
         PBForm.Close()
