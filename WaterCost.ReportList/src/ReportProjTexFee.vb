@@ -68,10 +68,10 @@ Public Class ReportProjTexFee
                      "  select feesortid, name,fee from dbo.ItemFetchFee where unit='%' ORDER BY feesortid"
                 ' Only fees whose unit is '%' are read into jBusiness, which matches the rate (%)
                 ' heading.
+                Try
                 proj = _
                       SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sql).Tables(0)
                 jBusiness = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sql1).Tables(0)
-                Try
                     With cell
 
                         Dim bottomHead As Integer    ' 底部固定行数
@@ -159,7 +159,7 @@ Public Class ReportProjTexFee
 
                 Catch ex As Exception
                     MessageBox.Show("生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                    bOk = True
+                    bOk = False
                 Finally
 
                 End Try
