@@ -37,7 +37,6 @@ Public Class ReportProjTexFee01
         End If
 
         Dim pb As New frmReportPB
-        pb.Show()
         Dim bRet As Boolean
         '*****数据取得*****************************************************
         Dim strSql1, strsql2, strsql3 As String
@@ -79,6 +78,7 @@ Public Class ReportProjTexFee01
         Dim dt2 As DataTable = ds2.Tables(0)
         Dim ds3 As DataSet = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, strSql3)
         Dim dt3 As DataTable = ds3.Tables(0)
+        pb.Show()
 
         Try
             With cell
@@ -164,7 +164,7 @@ Public Class ReportProjTexFee01
             bRet = True
         Catch ex As Exception
             MessageBox.Show("生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            bRet = True
+            bRet = False
         Finally
         End Try
         ' Runs after the Try whether or not an error was caught there.
