@@ -98,6 +98,7 @@ Public Class ReportWayList
 
             Dim op1 As New ReportOption.WayList()
             op1.Option3 = frm.level
+            frm.Dispose()
 
             Dim obj1 As Object = op1
 
