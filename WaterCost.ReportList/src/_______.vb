@@ -97,7 +97,7 @@ Public Class ReportProjTableSum
             strSORTTYPE2 = Replace(SqlHelper.ExecuteScalar(_item.Connection, CommandType.Text, "select top 1  isnull(  sortname,'') from dbo.ProjTableSort where SortType=2"), "'", "''")
         End If
 
-        Dim intTimeFee As Integer = 0
+        Dim intTimeFee As Decimal = 0
         If IsTimeFee Then
             ' Day-work fee is the sum of TimePrice × Amount over PriceTime, or 0 when the
             ' table is empty. It shows as its own row and is added to the grand total.
@@ -256,7 +256,7 @@ Public Class ReportProjTableSum01
         Dim strSql As String
         ' select * keeps every ProjTableSort column available to the template. Memo is a blank
         ' column for it, and rows follow smallorder.
-        strSql = " select *,SortTotalProce +SortDriveTotal+SortFixtureTotal as Total ,''as Memo from ProjTableSort where sorttype=0 order by smallorder"
+        strSql = " select *,SortTotalProce +SortDriveTotal+SortOtherTotal+SortFixtureTotal as Total ,''as Memo from ProjTableSort where sorttype=0 order by smallorder"
         Return ReportCommon.FillDataListCopy(_item, strSql, cell, 0, 0)
     End Function
     ''' <summary>
@@ -334,7 +334,7 @@ Public Class ReportProjTableSum02
     "FROM ProjTable A,ProjTableSort B where A.sortID=B.sortID and len(A.treecode)/4<={1} AND B.SortType=1 " & _
     " UNION " & _
     "SELECT B.smallorder as smallorder ,A.treecode as treecode ,A.Code as code ,A.Name as name,(A.FixtureTotal+A.Total+A.OtherTotal+A.DriveTotal) as total ,0 as orderID " & _
-    "FROM ProjTable A,ProjTableSort B where A.sortID=B.sortID and len(A.treecode)/4<={2} AND B.SortType=2 "
+    "FROM ProjTable A,ProjTableSort B where A.sortID=B.sortID and len(A.treecode)/4<={2} AND B.SortType=2 order by orderID,smallorder,treecode "
         strSql = String.Format(strSql, labourlevel, materiallevel, levelQ)
         Dim TotalSORTTYPE0, TotalSORTTYPE1, TotalSORTTYPE2 As Double
         TotalSORTTYPE0 = 0
@@ -353,7 +353,7 @@ Public Class ReportProjTableSum02
             strSORTTYPE2 = Replace(SqlHelper.ExecuteScalar(_item.Connection, CommandType.Text, "select top 1  isnull(  sortname,'') from dbo.ProjTableSort where SortType=2"), "'", "''")
         End If
 
-        Dim intTimeFee As Integer = 0
+        Dim intTimeFee As Decimal = 0
         If IsTimeFee Then
             intTimeFee = SqlHelper.ExecuteScalar(_item.Connection, CommandType.Text, "select  isnull (sum(TimePrice *Amount ),0) from dbo.PriceTime")
             If IsAdd Then
@@ -375,7 +375,7 @@ Public Class ReportProjTableSum02
 "FROM ProjTable A,ProjTableSort B where A.sortID=B.sortID and len(A.treecode)/4<={2} AND B.SortType=2 " & _
 " union " & _
 "select 0 as smallorder, '' as treecode,'' as code,'{3}' as name,  {4} as total ,3 as orderID   " & _
-                " "
+                " order by orderID,smallorder,treecode "
                 strSql = String.Format(strSql, labourlevel, materiallevel, levelQ, strSpecial, intTimeFee, strSORTTYPE0, TotalSORTTYPE0, strSORTTYPE1, TotalSORTTYPE1, strSORTTYPE2, TotalSORTTYPE2)
                 strtotal2 = String.Format(strtotal2, intTimeFee)
             Else
