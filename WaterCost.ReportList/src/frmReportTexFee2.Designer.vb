@@ -70,7 +70,7 @@ Partial Class frmReportTexFee2
         'btnConfig
         '
         Me.btnConfig.Anchor = (System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right)
-        Me.btnConfig.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnConfig.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnConfig.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btnConfig.Location = New System.Drawing.Point(336, 232)
         Me.btnConfig.Name = "btnConfig"

@@ -59,9 +59,7 @@ Public Class frmReportTexFee2
     End Sub
 
     ''' <summary>
-    ''' Builds ",name,name" in the current list order, the format loadData splits. The designer
-    ''' gives this button and Cancel the same DialogResult, so callers cannot tell them apart by
-    ''' result.
+    ''' Builds ",name,name" in the current list order, the format loadData splits.
     ''' </summary>
     Private Sub btnConfig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConfig.Click
         Dim i As Integer
