@@ -21,9 +21,9 @@ Public Class frmReportTexFee2
         dt = SqlHelper.ExecuteDataset(sql, CommandType.Text, mStr).Tables(0)
 
         Dim blnExist As Boolean
-        ' strSetup is overwritten here, so a value set by the caller beforehand does not affect
-        ' which items are ticked.
-        strSetup = ",企业利润,利润,税金"
+        ' A value set by the caller beforehand decides which items are ticked; the default list
+        ' is used only when none was given.
+        If String.IsNullOrEmpty(strSetup) Then strSetup = ",企业利润,利润,税金"
         ' The leading comma makes element 0 empty, which is why the tick loop starts at 1.
         Dim ArrList() As String = strSetup.Split(",")    '有的选择列。
 
