@@ -13,7 +13,7 @@ Public Class frmSelSort
     Private Sub btnConfig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConfig.Click
         ' Maps the chosen item back to its sortid; the button's Cancel DialogResult then closes
         ' the form.
-        iD = idSelqd(combQD.SelectedIndex)
+        If combQD.SelectedIndex >= 0 Then iD = idSelqd(combQD.SelectedIndex)
     End Sub
 
     Private Sub frmSelSort_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
