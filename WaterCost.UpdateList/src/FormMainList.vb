@@ -506,6 +506,7 @@ Public Class FormMainList
 
         ' Runs before the version and dongle checks, so A.dll is copied even when the update is
         ' later cancelled.
+        Try
         UpdateA()
 
         ' On success UpdateWaterCost calls Application.Exit itself. On failure the form closes
@@ -515,11 +516,13 @@ Public Class FormMainList
             Me.Close()
         End If
 
+        Finally
         BeginSign.ReleaseMutex()
         BeginSign.Close()
 
         OpenSign.ReleaseMutex()
         OpenSign.Close()
+        End Try
     End Sub
 
     Private Function UpdateWaterCost() As Boolean
@@ -729,11 +732,11 @@ Public Class FormMainList
         End If
 
         If KeyResult Then
-            ' Repeats until the registry write reports success. There is no retry limit, and the
-            ' UI thread waits here.
-            Do
-            Loop While Not UtilityList.WriteReg(SubKey, VersionKey, NowVersion)       '写版本号信息
+            ' A failed registry write counts as a failed update and goes to the restore branch.
+            KeyResult = UtilityList.WriteReg(SubKey, VersionKey, NowVersion)       '写版本号信息
+        End If
 
+        If KeyResult Then
             LabelOldVersion.Text = ResourceList.Items("VERSION_NOW", NowVersion)
 
             ProgBar.Value = ProgBar.Maximum
@@ -772,54 +775,54 @@ Public Class FormMainList
         If old <= "2008.15" Then
             KeyResult = UpdateReports(old, dir, ReportList)         '更新清单报表
         End If
-        If old <= "2009.03" Then
+        If KeyResult AndAlso old <= "2009.03" Then
             KeyResult = UpdateReports(old, dir, ReportList0903)       '更新清单0903的报表
         End If
-        If old <= "2010.01" Then
+        If KeyResult AndAlso old <= "2010.01" Then
             KeyResult = UpdateReports(old, dir, ReportList1001)       '更新清单1001的报表
         End If
-        If old <= "2010.07" Then
+        If KeyResult AndAlso old <= "2010.07" Then
             KeyResult = UpdateReports(old, dir, ReportList1005)       '更新清单1005的报表
         End If
-        If old <= "2011.04" Then
+        If KeyResult AndAlso old <= "2011.04" Then
             KeyResult = UpdateReports(old, dir, ReportList1104)       '更新清单1104的报表
         End If
-        If old <= "2011.07" Then
+        If KeyResult AndAlso old <= "2011.07" Then
             KeyResult = UpdateReports(old, dir, ReportList1105)       '更新清单1105的报表
         End If
-        If old <= "2011.12" Then
+        If KeyResult AndAlso old <= "2011.12" Then
             KeyResult = UpdateReports(old, dir, ReportList1112)       '更新清单1112的报表
         End If
-        If old <= "2012.02" Then
+        If KeyResult AndAlso old <= "2012.02" Then
             KeyResult = UpdateReports(old, dir, ReportList1202)       '更新清单1202的报表
         End If
-        If old <= "2012.09" Then
+        If KeyResult AndAlso old <= "2012.09" Then
             KeyResult = UpdateReports(old, dir, ReportList1209)       '更新清单1209的报表
         End If
-        If old <= "2012.11" Then
+        If KeyResult AndAlso old <= "2012.11" Then
             KeyResult = UpdateReports(old, dir, ReportList1211)       '更新清单1211的报表
         End If
-        If old <= "2013.03" Then
+        If KeyResult AndAlso old <= "2013.03" Then
             KeyResult = UpdateReports(old, dir, ReportList1303)       '更新清单1303的报表
         End If
-        If old <= "2013.06" Then
+        If KeyResult AndAlso old <= "2013.06" Then
             KeyResult = UpdateReports(old, dir, ReportList1306)       '更新清单1306的报表
         End If
-        If old <= "2014.12" Then
+        If KeyResult AndAlso old <= "2014.12" Then
             KeyResult = UpdateReports(old, dir, ReportList1412)       '更新清单1412的报表
         End If
-        If old <= "2015.03" Then
+        If KeyResult AndAlso old <= "2015.03" Then
             KeyResult = UpdateReports(old, dir, ReportList1503)       '更新清单1503的报表
         End If
-        If old <= "2015.11" Then
+        If KeyResult AndAlso old <= "2015.11" Then
             KeyResult = UpdateReports(old, dir, ReportList1511)       '更新清单1511的报表
         End If
-        If old <= "2016.03" Then
+        If KeyResult AndAlso old <= "2016.03" Then
             KeyResult = UpdateReports(old, dir, ReportList1603)       '更新清单1603的报表
         End If
-        ' UpdateWaterCost already stopped when NowVersion < old, so this condition always holds
-        ' and ReportList1606 is always applied.
-        If old <= NowVersion Then
+        ' UpdateWaterCost already stopped when NowVersion < old, so this version check always
+        ' holds and ReportList1606 is applied unless an earlier list failed.
+        If KeyResult AndAlso old <= NowVersion Then
             KeyResult = UpdateReports(old, dir, ReportList1606)       '更新清单1606的报表
         End If
         Return KeyResult
