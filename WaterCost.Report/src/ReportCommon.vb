@@ -125,10 +125,10 @@ Public Module ReportCommon
                         Dim StrsqlCodelist As String, StrsqlitemCodelist As String
                         Dim dtCodeist As DataTable, dtItemCodeist As DataTable
                         Dim codelist As String, Itemlist As String
-                        Dim strcodelist As String, stritemcodelist As String
+                        Dim strcodelist As String = "", stritemcodelist As String = ""
 
                         '任意转化
-                        If InStr(OrdefineValue, "{") > 0 And InStr(OrdefineValue, "}") > 0 And InStr(OrdefineValue, "{") > 0 < InStr(OrdefineValue, "}") Then
+                        If InStr(OrdefineValue, "{") > 0 And InStr(OrdefineValue, "}") > 0 And InStr(OrdefineValue, "{") < InStr(OrdefineValue, "}") Then
                             ' DefineCaption runs from the first "{" to the first "}", braces
                             ' included, so only one placeholder per cell is replaced.
                             DefineCaption = OrdefineValue.Substring(InStr(OrdefineValue, "{") - 1, InStr(OrdefineValue, "}") - InStr(OrdefineValue, "{") + 1)
@@ -216,7 +216,7 @@ Public Module ReportCommon
                             ' The weekday names are removed from the long date string so only the
                             ' date remains.
                             defineValue = Replace(OrdefineValue, "&日期&", Replace(Replace(Replace(Replace(Replace(Replace(Replace(item.TheProperty.EditTime.ToLongDateString, "星期一", ""), "星期二", ""), "星期三", ""), "星期四", ""), "星期五", ""), "星期六", ""), "星期日", ""))
-                        ElseIf InStr(OrdefineValue, "{") > 0 And InStr(OrdefineValue, "}") > 0 And InStr(OrdefineValue, "{") > 0 < InStr(OrdefineValue, "}") Then
+                        ElseIf InStr(OrdefineValue, "{") > 0 And InStr(OrdefineValue, "}") > 0 And InStr(OrdefineValue, "{") < InStr(OrdefineValue, "}") Then
                             DefineCaption = OrdefineValue.Substring(InStr(OrdefineValue, "{") - 1, InStr(OrdefineValue, "}") - InStr(OrdefineValue, "{") + 1)
                             '过滤掉定义的预留字段
                             '预算书的
@@ -425,7 +425,7 @@ Public Module ReportCommon
                             defineValue = Replace(OrdefineValue, "&审核人&", item.TheProperty.CheckerName)
                         ElseIf InStr(OrdefineValue, "&日期&") > 0 Then
                             defineValue = Replace(OrdefineValue, "&日期&", Replace(Replace(Replace(Replace(Replace(Replace(Replace(item.TheProperty.EditTime.ToLongDateString, "星期一", ""), "星期二", ""), "星期三", ""), "星期四", ""), "星期五", ""), "星期六", ""), "星期日", ""))
-                        ElseIf InStr(OrdefineValue, "{") > 0 And InStr(OrdefineValue, "}") > 0 And InStr(OrdefineValue, "{") > 0 < InStr(OrdefineValue, "}") Then
+                        ElseIf InStr(OrdefineValue, "{") > 0 And InStr(OrdefineValue, "}") > 0 And InStr(OrdefineValue, "{") < InStr(OrdefineValue, "}") Then
                             '任意转化
 
                             DefineCaption = OrdefineValue.Substring(InStr(OrdefineValue, "{") - 1, InStr(OrdefineValue, "}") - InStr(OrdefineValue, "{") + 1)
@@ -476,9 +476,10 @@ Public Module ReportCommon
                 End If
                 oCell.ReDraw()
                 Try
-                    ' Insert errors are ignored, and the break, paste and counters still run.
-                    oCell.InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                    ' An insert error ends the call before the break, paste and counters run.
+                    oCell.InsertRow(oCell.GetRows(curSheet), RowPageCount, curSheet)
                 Catch ex As Exception
+                    Exit Function
                 End Try
                 ' The page break goes on the first row of the appended block, where the copy is
                 ' pasted.
@@ -637,7 +638,7 @@ Public Module ReportCommon
                             strValue = Replace(strValue, "&审核人&", item.TheProperty.CheckerName)
                         ElseIf InStr(strValue, "&日期&") > 0 Then
                             strValue = Replace(strValue, "&日期&", Replace(Replace(Replace(Replace(Replace(Replace(Replace(item.TheProperty.EditTime.ToLongDateString, "星期一", ""), "星期二", ""), "星期三", ""), "星期四", ""), "星期五", ""), "星期六", ""), "星期日", ""))
-                        ElseIf InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") > 0 < InStr(strValue, "}") Then
+                        ElseIf InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") < InStr(strValue, "}") Then
                             ' The placeholder is the text from the first { to the first }, with
                             ' the column name between the braces. Only that one placeholder per
                             ' cell is filled.

@@ -420,7 +420,7 @@ Public Class ReportProjPrice_JCMX001
                                 ' parent. The marker is removed from that row, and its children
                                 ' are numbered from it below.
                                 If srcGljv.EndsWith(".") Then
-                                    .SetCellString(1, sp - 1, selSheet, srcGljv.Replace(".", ""))
+                                    .SetCellString(1, sp - 1, selSheet, srcGljv.Substring(0, srcGljv.Length - 1))
                                 End If
                                 If srcGljv.EndsWith("*") Then
                                     .SetCellString(1, sp - 1, selSheet, srcGljv.Replace("*", ""))

@@ -378,7 +378,7 @@ Public Class ReportProjPrice_JCMX20160604
                                     Dim strlbh As String = cell.GetCellString(1, clTempRow - 1, icurrentsheet)
 
                                     If strlbh.EndsWith(".") Then
-                                        cell.SetCellString(1, clTempRow - 1, icurrentsheet, strlbh.Replace(".", ""))
+                                        cell.SetCellString(1, clTempRow - 1, icurrentsheet, strlbh.Substring(0, strlbh.Length - 1))
                                     End If
                                     If strlbh.EndsWith("*") Then
                                         cell.SetCellString(1, clTempRow - 1, icurrentsheet, strlbh.Replace("*", ""))

@@ -106,6 +106,7 @@ Public Class FormMain
             ProgBar.Increment(1)
 
             '先升级A
+            Try
             UpdateA()
 
             '第二部:
@@ -115,10 +116,12 @@ Public Class FormMain
                 ProgBar.Visible = False
                 Close()
             End If
+            Finally
             mymy.ReleaseMutex()
             mymy.Close()
             myfo.ReleaseMutex()
             myfo.Close()
+            End Try
         End If
     End Sub
 
@@ -238,9 +241,11 @@ Public Class FormMain
 
             ' '写入注册表
             If UpdateWaterCost Then
-                ' This retries until the registry write succeeds and never gives up.
-                Do While Not Utility.WriteReg(SubKey, VersionKey, NowVersion)
-                Loop
+                ' A failed registry write counts as a failed update and goes to the restore branch.
+                UpdateWaterCost = Utility.WriteReg(SubKey, VersionKey, NowVersion)
+            End If
+
+            If UpdateWaterCost Then
                 LabelOldVersion.Text = Resource.Items("VERSION_NOW", NowVersion)
 
                 ProgBar.Value = ProgBar.Maximum
@@ -275,8 +280,7 @@ Public Class FormMain
     ''' <param name="old">老的版本号</param>
     ''' <param name="dir">安装目录</param>
     Private Function UpdateSpecial(ByVal old As String, ByVal dir As String) As Boolean
-        ' Each UpdateReports call overwrites the result, so the value returned is that of the last
-        ' list applied.
+        ' A failed list stops the later ones, so False is returned when any list failed.
         UpdateSpecial = True
         '最先要做的事
         '首先删除文件
@@ -293,29 +297,29 @@ Public Class FormMain
         End Try
 
         '然后是升级那些早期版本的报表
-        If old <= "2005.04" Then UpdateSpecial = UpdateReports(old, dir, ReportList)
-        If old <= "2005.08" Then UpdateSpecial = UpdateReports(old, dir, ReportMemoList)
-        If old <= "2005.10" Then UpdateSpecial = UpdateReports(old, dir, ReportList10)
-        If old <= "2005.12" Then UpdateSpecial = UpdateReports(old, dir, ReportList12)
-        If old <= "2006.01" Then UpdateSpecial = UpdateReports(old, dir, ReportList0601)
-        If old <= "2006.05" Then UpdateSpecial = UpdateReports(old, dir, ReportList0604)
-        If old <= "2006.08" Then UpdateSpecial = UpdateReports(old, dir, ReportList0609)
-        If old <= "2006.11" Then UpdateSpecial = UpdateReports(old, dir, ReportList0611)
-        If old <= "2007.01" Then UpdateSpecial = UpdateReports(old, dir, ReportList0701)
+        If UpdateSpecial AndAlso old <= "2005.04" Then UpdateSpecial = UpdateReports(old, dir, ReportList)
+        If UpdateSpecial AndAlso old <= "2005.08" Then UpdateSpecial = UpdateReports(old, dir, ReportMemoList)
+        If UpdateSpecial AndAlso old <= "2005.10" Then UpdateSpecial = UpdateReports(old, dir, ReportList10)
+        If UpdateSpecial AndAlso old <= "2005.12" Then UpdateSpecial = UpdateReports(old, dir, ReportList12)
+        If UpdateSpecial AndAlso old <= "2006.01" Then UpdateSpecial = UpdateReports(old, dir, ReportList0601)
+        If UpdateSpecial AndAlso old <= "2006.05" Then UpdateSpecial = UpdateReports(old, dir, ReportList0604)
+        If UpdateSpecial AndAlso old <= "2006.08" Then UpdateSpecial = UpdateReports(old, dir, ReportList0609)
+        If UpdateSpecial AndAlso old <= "2006.11" Then UpdateSpecial = UpdateReports(old, dir, ReportList0611)
+        If UpdateSpecial AndAlso old <= "2007.01" Then UpdateSpecial = UpdateReports(old, dir, ReportList0701)
         ' Compared as a string, "200710" without the dot matches every 2007.xx version and
         ' earlier, because "." sorts below "1".
-        If old <= "200710" Then UpdateSpecial = UpdateReports(old, dir, ReportList0710)
-        If old <= "2008.01" Then UpdateSpecial = UpdateReports(old, dir, ReportList0801)
-        If old <= "2008.03" Then UpdateSpecial = UpdateReports(old, dir, ReportList0802)
+        If UpdateSpecial AndAlso old <= "200710" Then UpdateSpecial = UpdateReports(old, dir, ReportList0710)
+        If UpdateSpecial AndAlso old <= "2008.01" Then UpdateSpecial = UpdateReports(old, dir, ReportList0801)
+        If UpdateSpecial AndAlso old <= "2008.03" Then UpdateSpecial = UpdateReports(old, dir, ReportList0802)
         If old <= "2008.04" Then
         End If
-        If old <= "2008.05" Then UpdateSpecial = UpdateReports(old, dir, ReportList080401)
+        If UpdateSpecial AndAlso old <= "2008.05" Then UpdateSpecial = UpdateReports(old, dir, ReportList080401)
 
-        If old <= "2008.12" Then UpdateSpecial = UpdateReports(old, dir, ReportList080601)
-        If old <= "2009.03" Then UpdateSpecial = UpdateReports(old, dir, ReportList0903)
-        ' This is always true, because UpdateWaterCost has already returned when the installed
-        ' version is newer. So ReportList1005 is reapplied on every upgrade.
-        If old <= NowVersion Then UpdateSpecial = UpdateReports(old, dir, ReportList1005)
+        If UpdateSpecial AndAlso old <= "2008.12" Then UpdateSpecial = UpdateReports(old, dir, ReportList080601)
+        If UpdateSpecial AndAlso old <= "2009.03" Then UpdateSpecial = UpdateReports(old, dir, ReportList0903)
+        ' UpdateWaterCost has already returned when the installed version is newer, so this
+        ' version check always holds and ReportList1005 is applied unless an earlier list failed.
+        If UpdateSpecial AndAlso old <= NowVersion Then UpdateSpecial = UpdateReports(old, dir, ReportList1005)
     End Function
 
     Private Function UpdateReports(ByVal oldVersion As String, ByVal setupDir As String, ByVal fileList As String) As Boolean
