@@ -38,9 +38,6 @@ Public Class ReportAssort
 
     Public Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
 
-        Dim fpb As New frmReportPB
-        fpb.Show()
-
         ' Stays at its default, not Yes, when the project has no material price limit, so actual
         ' prices are printed.
         Dim LimitRate As DialogResult
@@ -69,6 +66,8 @@ Public Class ReportAssort
         Dim drSetup As DataRow
         drSetup = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, " select * from ItemSetup ").Tables(0).Rows(0)
 
+        Dim fpb As New frmReportPB
+        fpb.Show()
         Try
             With cell
 

@@ -153,7 +153,7 @@ Public Class ReportAssort001
                         Dim Unit As String = feeTable.Rows(icol)("unit")
                         ' A fee is filled only when exactly one detail row matches both code
                         ' and unit. No match or several matches leave its cells blank.
-                        detailTable.DefaultView.RowFilter = "detailCode = '" & code & "' and unit='" & Unit & "'"
+                        detailTable.DefaultView.RowFilter = "detailCode = '" & Replace(code, "'", "''") & "' and unit='" & Replace(Unit, "'", "''") & "'"
                         If detailTable.DefaultView.Count = 1 Then
 
                             Dim number As Double = CDbl(detailTable.DefaultView.Item(0)("newamount"))

@@ -223,7 +223,7 @@ Public Class ReportCommon001
                             strValue = Replace(strValue, "&审核人&", item.TheProperty.CheckerName)
                         ElseIf InStr(strValue, "&日期&") > 0 Then
                             strValue = Replace(strValue, "&日期&", Replace(Replace(Replace(Replace(Replace(Replace(Replace(item.TheProperty.EditTime.ToLongDateString, "星期一", ""), "星期二", ""), "星期三", ""), "星期四", ""), "星期五", ""), "星期六", ""), "星期日", ""))
-                        ElseIf InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") > 0 < InStr(strValue, "}") Then
+                        ElseIf InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") < InStr(strValue, "}") Then
                             ' The placeholder is the text from the first { to the first }, with
                             ' the column name between the braces. Only that one placeholder per
                             ' cell is filled.

@@ -253,7 +253,7 @@ Public Class ReportMachineNotByMaster001
                         End If
                         ' Only a single matching detail row counts. No match or several matches
                         ' leave the cells blank and add nothing.
-                        detailSouce.Tables(0).DefaultView.RowFilter = "detailCode = '" + detailCode + "'"
+                        detailSouce.Tables(0).DefaultView.RowFilter = "detailCode = '" + Replace(detailCode, "'", "''") + "'"
                         If detailSouce.Tables(0).DefaultView.Count = 1 Then
                             total = detailSouce.Tables(0).DefaultView(0).Item("total")
                             Dim amount As Double = detailSouce.Tables(0).DefaultView(0).Item("amount")
@@ -498,7 +498,7 @@ Public Class ReportMachine
                         If bPvr AndAlso detailCode = "J3fee" Then
                             .SetCellDouble(i + 5, curDestRow, 0, Format(row.Item("ThreeTotol"), "0.00"))
                         End If
-                        detailSouce.DefaultView.RowFilter = "detailCode = '" + detailCode + "'"
+                        detailSouce.DefaultView.RowFilter = "detailCode = '" + Replace(detailCode, "'", "''") + "'"
                         If detailSouce.DefaultView.Count = 1 Then
                             total = detailSouce.DefaultView(0).Item("total")
                             ' Zeroing from iDetail onward applies only to options 1 and 2, for the

@@ -765,7 +765,7 @@ Public Class ReportProjPrice02
             SaveOptionAddPar(strOptions3)
             ' Returns True only after SaveOption. Otherwise the function ends with Boolean's
             ' default, False.
-            If .st Is Nothing OrElse (Not (.st.Equals(i))) Then
+            If Not (.st Is Nothing) AndAlso (Not (.st.Equals(strOptions))) Then
                 SaveOption(.st)
                 Return True
             End If
@@ -911,7 +911,7 @@ Public Class ReportProjPrice02
                     For j = 1 To .GetCols(curSheet) - 1
                         strData = .GetCellString(j, i, curSheet) & ""
                         strSource = strData
-                        If InStr(strData, "{") > 0 And InStr(strData, "}") > 0 And InStr(strData, "{") > 0 < InStr(strData, "}") Then
+                        If InStr(strData, "{") > 0 And InStr(strData, "}") > 0 And InStr(strData, "{") < InStr(strData, "}") Then
 
                             strFilter = strData.Substring(InStr(strData, "{") - 1, InStr(strData, "}") - InStr(strData, "{") + 1)
 
@@ -1031,7 +1031,7 @@ Public Class ReportProjPrice02
                             End If
                             strData = Replace(strData, strField, strTmpData)
 
-                        ElseIf InStr(strData, "{") > 0 And InStr(strData, "}") > 0 And InStr(strData, "{") > 0 < InStr(strData, "}") Then
+                        ElseIf InStr(strData, "{") > 0 And InStr(strData, "}") > 0 And InStr(strData, "{") < InStr(strData, "}") Then
                             Dim strTmp As String
                             Dim Sfield As String
                             strTmp = strData.Substring(InStr(strData, "{") - 1, InStr(strData, "}") - InStr(strData, "{") + 1)

@@ -565,7 +565,11 @@ Public Class ReportProjPrice04
 
             End With
         Catch ex As Exception
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & drLJ("code") & "  " & drLJ("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If drLJ Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & drLJ("code") & "  " & drLJ("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
 
 
@@ -737,8 +741,7 @@ Public Class ReportProjPrice04
         End If
         Me.SaveOptionAddPar(option1)
 
-        ' curOption is never assigned, so it stays 0.
-        If frmProjPrice.st Is Nothing OrElse Not frmProjPrice.st.Equals(curOption) Then
+        If Not frmProjPrice.st Is Nothing AndAlso Not frmProjPrice.st.Equals(options) Then
             Me.SaveOption(frmProjPrice.st)
             Return True
         Else
@@ -806,7 +809,7 @@ Public Class ReportProjPrice04
                     For cCol = 1 To .GetCols(curSheet) - 1
                         Dim strValue As String = (.GetCellString(cCol, cRow, curSheet) & "")
                         Dim strValueOld As String = strValue
-                        If InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") > 0 < InStr(strValue, "}") Then
+                        If InStr(strValue, "{") > 0 And InStr(strValue, "}") > 0 And InStr(strValue, "{") < InStr(strValue, "}") Then
                             Dim deCode As String
                             ' Only the first {...} token in a cell is replaced.
                             deCode = strValue.Substring(InStr(strValue, "{") - 1, InStr(strValue, "}") - InStr(strValue, "{") + 1)

@@ -730,9 +730,9 @@ SetPageProp:
         End If
         Call SaveOptionAddPar(retOption)
 
-        ' The options are saved and True is returned when st is Nothing or differs from OldOption;
+        ' The options are saved and True is returned when st is set and differs from AddfpList;
         ' otherwise nothing is saved and False is returned.
-        If frmprice.st Is Nothing OrElse Not frmprice.st.Equals(OldOption) = True Then
+        If frmprice.st IsNot Nothing AndAlso Not frmprice.st.Equals(AddfpList) = True Then
             SaveOption(frmprice.st)
             Return True
         Else
@@ -892,6 +892,7 @@ SetPageProp:
                             " B.priceid=" & dtRow("priceId")
                             dtNum = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, sqlstr).Tables(0)
 
+                            dgjamount = ""
                             For Each drTemp In dtNum.Rows
                                 dgjcode = Trim(drTemp(0))
                                 If dgjcode.Length > 2 Then

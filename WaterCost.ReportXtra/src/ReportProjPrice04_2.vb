@@ -495,9 +495,13 @@ Public Class ReportProjPrice04_2
 ErrorA:
             End With
         Catch ex As Exception
-            ' Any error stops the loop and names the row being processed. Page setup still
-            ' runs and True is still returned.
-            MessageBox.Show("单价生成错误，错误位置在清单项【" & dtp("code") & "  " & dtp("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' Any error stops the loop and names the row being processed, once there is one.
+            ' Page setup still runs and True is still returned.
+            If dtp Is Nothing Then
+                MessageBox.Show("单价生成错误！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("单价生成错误，错误位置在清单项【" & dtp("code") & "  " & dtp("name") & "】！", "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         End Try
         '设置页眉页脚
         Dim objSetPage As New SetPage

@@ -729,7 +729,7 @@ Ebreak:
                 stradd = stradd & "%@*" & "0"
             End If
             SaveOptionAddPar(stradd)
-            If .st Is Nothing OrElse Not .st.Equals(strOrder) Then
+            If Not .st Is Nothing AndAlso Not .st.Equals(strOption) Then
                 SaveOption(.st)
                 Return True
             End If
@@ -812,7 +812,7 @@ Ebreak:
                         str = .GetCellString(c, r, curSheet) & ""
                         s = str
 
-                        If InStr(str, "{") > 0 And InStr(str, "}") > 0 And InStr(str, "{") > 0 < InStr(str, "}") Then
+                        If InStr(str, "{") > 0 And InStr(str, "}") > 0 And InStr(str, "{") < InStr(str, "}") Then
                             Dim methodName As String
 
                             ' Only the first {...} in a cell is replaced.

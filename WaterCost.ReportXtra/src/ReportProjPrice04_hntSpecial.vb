@@ -775,8 +775,7 @@ Public Class ReportProjPrice04_hntSpecial
             strAddpar = strAddpar & "%@*" & "0"
         End If
         Me.SaveOptionAddPar(strAddpar)
-        ' ret is never assigned, so the comparison is against 0.
-        If dlg.st Is Nothing OrElse Not dlg.st.Equals(ret) Then
+        If dlg.st IsNot Nothing AndAlso Not dlg.st.Equals(option1) Then
             Me.SaveOption(dlg.st)
             Return True
         End If
@@ -906,6 +905,7 @@ Public Class ReportProjPrice04_hntSpecial
                                 strFormat = Replace(strFormat, strDecodeCode, strTemp)
 
                             ElseIf strDecodeCode = "{DECODEANDNUM}" Then
+                                strDecodeNum = ""
 
                                 strSql = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B  where   a.rationid=B.rationid and  B.priceid=" & CInt(dtRow.Item("priceId"))
                                 dtDecode = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, strSql).Tables(0)

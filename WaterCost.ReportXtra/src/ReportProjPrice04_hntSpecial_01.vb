@@ -743,10 +743,10 @@ ReportExit:
                 SetPar = SetPar & strSplit & "0"
             End If
             Me.SaveOptionAddPar(SetPar)
-            ' The option string is saved, and True returned, only when .st is empty or differs
-            ' from IsNotShowFeeBase, which is 0 here. Otherwise False is returned, though the
-            ' extra settings were already saved.
-            If .st Is Nothing OrElse Not .st.Equals(IsNotShowFeeBase) Then
+            ' The option string is saved, and True returned, only when .st is set and differs
+            ' from the loaded option1. Otherwise False is returned, though the extra settings
+            ' were already saved.
+            If Not .st Is Nothing AndAlso Not .st.Equals(option1) Then
                 Me.SaveOption(.st)
                 Return True
             End If

@@ -2034,9 +2034,9 @@ lab:
                             End If
                             ' For a fee row whose calbase contains "{价差}" anywhere (W04 needs an
                             ' exact match), the row just above curRowPrice is adjusted. Its TOTAL
-                            ' cell is rewritten with its own value and set to hide zero. Any "."
-                            ' or "*" is removed from its column 1 serial when the serial ends in
-                            ' that character. The cell after TOTAL is cleared.
+                            ' cell is rewritten with its own value and set to hide zero. A trailing
+                            ' "." is removed from its column 1 serial, or every "*" when it ends in
+                            ' "*". The cell after TOTAL is cleared.
                             Dim dvFee As DataView = dtFeeChaList.DefaultView
                             dvFee.RowFilter = "treeid=" & Drfee.Item(0)
                             If Replace(CStr(dvFee(0).Row("calbase")), "{价差}", "") <> dvFee(0).Row("calbase") Then
@@ -2045,7 +2045,7 @@ lab:
                                 .SetCellHideZero(intCol, curRowPrice - 1, curSheet, 1)
                                 Dim serial As String = .GetCellString(1, curRowPrice - 1, curSheet)
                                 If serial.EndsWith(".") Then
-                                    .SetCellString(1, curRowPrice - 1, curSheet, serial.Replace(".", ""))
+                                    .SetCellString(1, curRowPrice - 1, curSheet, serial.Substring(0, serial.Length - 1))
                                 End If
                                 If serial.EndsWith("*") Then
                                     .SetCellString(1, curRowPrice - 1, curSheet, serial.Replace("*", ""))
@@ -2394,7 +2394,7 @@ lab:
                     For j = 1 To .GetCols(curSheet) - 1
                         strData = .GetCellString(j, i, curSheet) & ""
                         strC = strData
-                        If InStr(strData, "{") > 0 And InStr(strData, "}") > 0 And InStr(strData, "{") > 0 < InStr(strData, "}") Then
+                        If InStr(strData, "{") > 0 And InStr(strData, "}") > 0 And InStr(strData, "{") < InStr(strData, "}") Then
                             strF = strData.Substring(InStr(strData, "{") - 1, InStr(strData, "}") - InStr(strData, "{") + 1)
                             ' "{deunit}" in any letter case is replaced by the dtRow column named
                             ' by the text inside the braces.
