@@ -193,9 +193,10 @@ Public Class ReportAssort
                             .SetCellString(1, i * rowPerPage + 1, 0, "")
                         Next
                     End With
+                    WriteWorkSheet = True
                 Catch ex As Exception
                     ' Any failure while filling ends here. The message is shown and the method
-                    ' still returns True.
+                    ' returns False.
                     MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.OkOnly, "提示信息")
                 Finally
                     cell = Nothing
@@ -203,7 +204,6 @@ Public Class ReportAssort
                 ' The progress form is closed whether or not filling failed.
                 PB.Close()
                 PB = Nothing
-                WriteWorkSheet = True
         End Select
     End Function
     Public Overrides ReadOnly Property NeedSetFormat() As Boolean
@@ -237,6 +237,7 @@ Public Class ReportAssort
                 newOpt.Option1 = .NotShow
                 newOpt.Option2 = .ShowTotal
                 Dim varNewOpt As Object = newOpt
+                .Dispose()
 
                 ' Whether the choice changed is decided by AssortList.Equals.
                 If varOption Is Nothing OrElse Not varOption.Equals(varNewOpt) Then

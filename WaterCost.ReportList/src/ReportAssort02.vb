@@ -40,20 +40,20 @@ Public Class ReportAssort02
             Case [Module].EItemType.Assort
                 Dim PB As New frmReportPB
                 PB.Show()
-                Dim sqlStr As String
-                sqlStr = "select * from PriceAssort"
-                Dim dtAssort As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
-                ' For materials with unit t, price and limit price are divided by 1000, e.g.
-                ' 3500 becomes 3.5. DISTINCT covers every selected column, so one code with
-                ' two units gives two pairs. Order is by code, then unit.
-                sqlStr = _
-                "select  distinct  detailcode, " & _
-                " B.name, A.unit,case b.unit when 't' then " & _
-                " B.price/1000 else B.price end as price ,case b.unit when 't' then " & _
-                " B.Limitprice/1000 else B.Limitprice end as Limitprice from priceAssortdetail A , PriceMaterial B" & _
-                " where a.detailcode=b.materialcode order by detailcode , a.unit"
-                Dim dtTitle As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
                 Try
+                    Dim sqlStr As String
+                    sqlStr = "select * from PriceAssort"
+                    Dim dtAssort As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
+                    ' For materials with unit t, price and limit price are divided by 1000, e.g.
+                    ' 3500 becomes 3.5. DISTINCT covers every selected column, so one code with
+                    ' two units gives two pairs. Order is by code, then unit.
+                    sqlStr = _
+                    "select  distinct  detailcode, " & _
+                    " B.name, A.unit,case b.unit when 't' then " & _
+                    " B.price/1000 else B.price end as price ,case b.unit when 't' then " & _
+                    " B.Limitprice/1000 else B.Limitprice end as Limitprice from priceAssortdetail A , PriceMaterial B" & _
+                    " where a.detailcode=b.materialcode order by detailcode , a.unit"
+                    Dim dtTitle As DataTable = [Module].SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sqlStr).Tables(0)
                     With cell
                         Dim beginRowIndex As Integer
                         Dim rowOffset As Integer
@@ -188,16 +188,16 @@ Public Class ReportAssort02
                         Next
                         ReportCommon.ReportFillHeadAndBootom(_item, cell, beginSheetIndex, dtAssort, rowPerPage, rowOffset, totalrowCount, beginRowIndex, beginRow, beginSheetRow, rowCount, 0)
                     End With
+                    WriteWorkSheet = True
                 Catch ex As Exception
                     ' Any failure while filling ends here. The message is shown and the method
-                    ' still returns True.
+                    ' returns False.
                     MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.OkOnly, "提示信息")
                 Finally
                     cell = Nothing
                 End Try
                 PB.Close()
                 PB = Nothing
-                WriteWorkSheet = True
         End Select
     End Function
     Public Overrides ReadOnly Property NeedSetFormat() As Boolean
@@ -230,6 +230,7 @@ Public Class ReportAssort02
                 newOpt.Option1 = .NotShow
                 newOpt.Option2 = .ShowTotal
                 Dim varNewOpt As Object = newOpt
+                .Dispose()
 
                 If varOption Is Nothing OrElse Not varOption.Equals(varNewOpt) Then
                     SaveOption(varNewOpt)

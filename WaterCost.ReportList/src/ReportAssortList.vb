@@ -96,8 +96,8 @@ Public Class ReportAssortList
             Return True
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！错误信息：" & ex.Message, MsgBoxStyle.Information, "提示信息")
-            ' The result is True whether or not an error occurred.
-            Return True
+            ' The result is False after an error.
+            Return False
         Finally
 
         End Try

@@ -65,12 +65,11 @@ Public Class ReportItemSummary
                 Next
             End With
 
-            ' The result is True whether or not an error occurred; errors surface only through the
-            ' message box.
+            ' Errors surface through the message box and return False.
             Return True
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information, "提示信息")
-            Return True
+            Return False
         Finally
 
         End Try

@@ -168,7 +168,7 @@ Public Class ReportMachineByMaster
                     _dataset = SqlHelper.ExecuteDataset(_item.Connection, CommandType.Text, sql).Tables(0)
 
                     If pa5(1) & "" = "[1]" Then
-                        cell.SetCellString(1, reportCol, sheetIndex, ReportIndex.ToString)
+                        cell.SetCellString(1, reportCol, 0, ReportIndex.ToString)
                     Else
                         cell.SetCellString(1, reportCol, 0, Microsoft.VisualBasic.Right(row.Item("machinecode"), Len(row.Item("machinecode")) - 1))
                     End If
@@ -237,7 +237,7 @@ Public Class ReportMachineByMaster
             Onofresble = True
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "提示信息")
-            Onofresble = True
+            Onofresble = False
         Finally
         End Try
 

@@ -45,8 +45,6 @@ Public Class ReportMachineNotByMaster
             OL = LoadOption()
         End If
         Dim Level As Integer = CInt(OL)
-        Dim f As New frmReportPB
-        f.Show()
         ' Machines used in ration details (either with an empty team, or with a team and
         ' calstate=1, and symbol<>4) or in semi-ration details. Units '%' and '元' and machines
         ' whose memo is tagged {招标人提供机械} are left out.
@@ -83,6 +81,8 @@ Public Class ReportMachineNotByMaster
             End If
 
         End If
+        Dim f As New frmReportPB
+        f.Show()
         Try
             With cell
                 Dim j As Integer

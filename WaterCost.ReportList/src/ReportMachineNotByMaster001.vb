@@ -236,7 +236,7 @@ Public Class ReportMachineNotByMaster001
                     ' A "[1]" template header means a running serial number. Otherwise the machine
                     ' code is shown without its first character.
                     If ColNumber(1) & "" = "[1]" Then
-                        .SetCellString(1, BoligNo, SheecCol, total.ToString())
+                        .SetCellString(1, BoligNo, 0, total.ToString())
                     Else
                         .SetCellString(1, _
                                    BoligNo, 0, Right(CType(rd("machinecode"), String), Len(rd("machinecode")) - 1))

@@ -40,9 +40,6 @@ Public Class ReportMachineNotByMaster002
         ' Passed as-is to PR_Report_PriceMachineSelectDistinctDetail.
         Dim myCurLine As Integer = 1
 
-        Dim frm As New frmReportPB
-        frm.Show()
-
         Dim bRet As Boolean
         Dim strSQL As String
 
@@ -81,6 +78,8 @@ Public Class ReportMachineNotByMaster002
         End If
 
 
+        Dim frm As New frmReportPB
+        frm.Show()
         Try
             With cell
                 Dim retValue As Boolean
@@ -311,12 +310,11 @@ Public Class ReportMachineNotByMaster002
                 .SetTopRow(1)
             End With
 
-            ' The result is True whether or not an error occurred; errors surface only through the
-            ' message box.
+            ' Errors surface through the message box and return False.
             bRet = True
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information, "提示信息")
-            bRet = True
+            bRet = False
         Finally
 
         End Try

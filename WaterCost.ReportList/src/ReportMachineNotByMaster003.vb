@@ -205,7 +205,7 @@ Public Class ReportMachineNotByMaster003
                     ' "[1]" in pa5(1) numbers rows sequentially; otherwise the machine code is
                     ' shown without its first character.
                     If pa5(1) & "" = "[1]" Then
-                        cell.SetCellString(1, reportCol, sheetIndex, ReportIndex.ToString)
+                        cell.SetCellString(1, reportCol, 0, ReportIndex.ToString)
                     Else
                         cell.SetCellString(1, reportCol, 0, Microsoft.VisualBasic.Right(row.Item("machinecode"), Len(row.Item("machinecode")) - 1))
                     End If
@@ -293,7 +293,7 @@ Public Class ReportMachineNotByMaster003
             Onofresble = True
         Catch ex As Exception
             MsgBox("报表生成错误，请检查后重新生成！", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "提示信息")
-            Onofresble = True
+            Onofresble = False
         Finally
         End Try
 

@@ -667,7 +667,7 @@ ByVal RowBottonEnd As Integer, ByVal inReport As Boolean)
                     For intColIndex = 1 To .GetCols(curSheet) - 1 Step 1
                         Dim strOld As String = .GetCellString(intColIndex, intRowIndex, curSheet) + ""
                         Dim strNew As String = strOld
-                        If InStr(strOld, "{") > 0 And InStr(strOld, "}") > 0 And InStr(strOld, "{") > 0 < InStr(strOld, "}") Then
+                        If InStr(strOld, "{") > 0 And InStr(strOld, "}") > 0 And InStr(strOld, "{") < InStr(strOld, "}") Then
                             Dim strField As String = strOld.Substring(InStr(strOld, "{") - 1, InStr(strOld, "}") - InStr(strOld, "{") + 1)
                             ' The column name is the text between the braces as written in the
                             ' template, so the row must have a column by that name.

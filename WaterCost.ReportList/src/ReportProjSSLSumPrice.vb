@@ -204,7 +204,7 @@ Public Class ReportProjSSLSumPrice
                             total3 = 0
                             If dataF.Rows(0)(0) IsNot DBNull.Value Then total3 = CDbl(dataF.Rows(0)(0))
 
-                            Dim strName11 As String
+                            Dim strName11 As String = ""
                             ' This name picks the row in tableCL whose total is split into the
                             ' three classes.
                             If dataQD.Rows(0)(1) IsNot DBNull.Value Then strName11 = dataQD.Rows(0)(1)

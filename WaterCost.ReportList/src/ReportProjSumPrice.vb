@@ -424,8 +424,8 @@ Public Class ReportProjSumPrice
                         MessageBox.Show(CStr("单价生成错误，错误位置在清单项【" & dr("code") & "  " & dr("name") & "】！"), "报表信息", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
                     ' The message names the item being processed when the error occurred, and bOk
-                    ' stays True either way.
-                    bOk = True
+                    ' is False.
+                    bOk = False
                 Finally
                 End Try
                 fp.Close()

@@ -300,9 +300,9 @@ Public Class ReportProjSumPrice02
                     If Not dtTemp3.Rows(0).Item(0) Is System.DBNull.Value Then
                         sumglprice = CDbl(dtTemp3.Rows(0).Item(0))
                     End If
-                    Dim jzCatary As String
+                    Dim jzCatary As String = ""
                     ' Column 1 holds the category name matched against dt01 below. On DBNull
-                    ' it stays unset.
+                    ' it stays empty.
                     If Not dtTemp.Rows(0).Item(1) Is System.DBNull.Value Then
                         jzCatary = CStr(dtTemp.Rows(0).Item(1))
                     End If
@@ -488,9 +488,9 @@ Public Class ReportProjSumPrice02
                                                         MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
 
-            ' An error still returns True after the message, so the caller receives the partly
+            ' An error returns False after the message, so the caller discards the partly
             ' written sheet.
-            WriteWorkSheet = True
+            WriteWorkSheet = False
         Finally
             ' Both the normal and the Catch path close the progress window here; the early return
             ' above closes it itself.

@@ -334,6 +334,7 @@ Public Class ReportProjTableClassList
                 roto.Option4 = frm.b1
                 o2 = roto
             End With
+            frm.Dispose()
             ' Saves and returns True only when nothing was saved before or the new options do not
             ' equal the old. Any exception returns False without saving.
             If o1 Is Nothing OrElse Not o1.Equals(o2) Then

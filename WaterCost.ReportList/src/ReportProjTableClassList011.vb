@@ -193,6 +193,7 @@ Public Class ReportProjTableClassList011
                 roto.Option4 = frm.b1
                 o2 = roto
             End With
+            frm.Dispose()
             ' Saves and returns True only when nothing was saved before or the options changed. An
             ' exception returns False.
             If o1 Is Nothing OrElse Not o1.Equals(o2) Then

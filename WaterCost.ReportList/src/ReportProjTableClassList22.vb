@@ -293,6 +293,7 @@ Public Class ReportProjTableClassList22
                 cl.Option4 = .b1
                 newID = cl
             End With
+            frmset.Dispose()
             If rid Is Nothing OrElse Not rid.Equals(newID) Then
                 Me.SaveOption(newID)
                 Return True

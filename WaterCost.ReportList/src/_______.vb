@@ -389,7 +389,7 @@ Public Class ReportProjTableSum02
     "FROM ProjTable A,ProjTableSort B where A.sortID=B.sortID and len(A.treecode)/4<={2} AND B.SortType=2 " & _
     " union " & _
     "select 0 as smallorder, '' as treecode,'' as code,'{3}' as name,  {4} as total ,1 as orderID   " & _
-    " "
+    " order by orderID,smallorder,treecode "
                 strtotal2 = String.Format(strtotal2, intTimeFee)
                 strSql = String.Format(strSql, labourlevel, materiallevel, levelQ, strSpecial, intTimeFee)
             End If

@@ -34,8 +34,8 @@ Public Class frmReportTexFee
 
 
         ' Names in this list start ticked. The leading comma matches the format btnConfig_Click
-        ' writes.
-        strSetup = ",企业利润,利润,税金" '从现有基础资料里面提取的额外费用项目
+        ' writes. The default list is used only when the caller gave none.
+        If String.IsNullOrEmpty(strSetup) Then strSetup = ",企业利润,利润,税金" '从现有基础资料里面提取的额外费用项目
 
 
         Dim str() As String
