@@ -269,8 +269,8 @@ Public Class MaterialCtr
             End If
         Else
             If m_OnlyNotSort Then
-                ' iOldId is still -1 here, so a reset happens only when TreeId is -1.
-                needReset = m_GljMaterial.TreeId.Equals(iOldId)
+                ' iOldId is still -1 here, so a reset happens only when TreeId is not -1.
+                needReset = Not m_GljMaterial.TreeId.Equals(iOldId)
             Else
                 If m_Tree.Row < m_Tree.Rows.Fixed Then
                     m_OnlyNotSort = True
@@ -334,6 +334,7 @@ Public Class MaterialCtr
         ' example, with "TreeID in (3, 4)" and "ab" the filter becomes "TreeID in (3, 4) AND
         ' (Spell LIKE '%ab%' OR Name LIKE '%ab%' OR GljCode LIKE '%ab%')".
         txtName = txtName.Replace("%", "").Replace("'", "")
+        txtName = txtName.Replace("[", "[[]").Replace("*", "[*]")
         txtName = "%" + txtName + "%"
 
         ' The length is checked on the raw text, so text made only of % and ' becomes "%%" and

@@ -361,8 +361,8 @@ Public MustInherit Class TreeGridDetail
     End Sub
 
     Public Sub AfterTreeAction(ByVal action As GridTreeAction, ByVal affectedKeys() As Object) Implements IPageTreeEditor.AfterTreeAction
-        ' In unsorted mode the list does not depend on the tree, so tree actions are ignored.
-        If Me.m_OnlyNotSort Then Exit Sub
+        ' In unsorted mode the list does not depend on the tree, so tree actions other than deletion are ignored.
+        If Me.m_OnlyNotSort AndAlso action <> GridTreeAction.DeleteNode Then Exit Sub
 
         Select Case action
             Case GridTreeAction.MoveLeft, GridTreeAction.MoveRight

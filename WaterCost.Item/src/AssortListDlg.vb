@@ -41,7 +41,7 @@ Public Class AssortListDlg
     End Sub
 
     Private Sub TextBoxFind_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextBoxFind.TextChanged
-        Dim text As String = TextBoxFind.Text.Replace("'", "''")
+        Dim text As String = System.Text.RegularExpressions.Regex.Replace(TextBoxFind.Text.Replace("'", "''"), "[\[\]*]", "[$0]")
         m_Table.DefaultView.RowFilter = If(text.Length = 0, "", "GljCode LIKE '" & text & "%' OR Name LIKE '%" & text & "%'")
     End Sub
 

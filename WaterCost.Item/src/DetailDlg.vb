@@ -111,7 +111,7 @@ Public Class DetailDlg
 
     Private Sub Filter(ByVal sender As Object, ByVal e As EventArgs) Handles ComboBoxKind.SelectedIndexChanged, TextBoxFind.TextChanged
         Dim kind As Integer = If(m_IsSemi, 4, ComboBoxKind.SelectedIndex)
-        Dim text As String = TextBoxFind.Text.Replace("'", "''")
+        Dim text As String = System.Text.RegularExpressions.Regex.Replace(TextBoxFind.Text.Replace("'", "''"), "[\[\]*]", "[$0]")
         m_Table.DefaultView.RowFilter = "Kind = " & kind & If(text.Length = 0, "", " AND ([代号] LIKE '" & text & "%' OR [名称] LIKE '%" & text & "%')")
     End Sub
 

@@ -232,7 +232,7 @@ Partial Public Class OpenItemDlg
             Me.Cursor = Cursors.WaitCursor
 
             Dim _projectName As String = Me.ItemListGrid(_curSelection.r1, 1).ToString()
-            _projectName = _projectName.Substring(_projectName.IndexOf("."c) + 1)
+            _projectName = _projectName.Substring(If(CInt(Me.ItemListGrid(_curSelection.r1, 3)) = 1, _projectName.IndexOf("."c), -1) + 1)
 
             Dim _dlgSave As New Win.OpenSqlFileDialog(True, _projectName)
             If _dlgSave.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -248,7 +248,7 @@ Partial Public Class OpenItemDlg
                         filename = _dlgSave.FileName
                     Else
                         _projectName = Me.ItemListGrid(i, 1).ToString()
-                        _projectName = _projectName.Substring(_projectName.IndexOf("."c) + 1)
+                        _projectName = _projectName.Substring(If(CInt(Me.ItemListGrid(i, 3)) = 1, _projectName.IndexOf("."c), -1) + 1)
                         filename = _dirName + _projectName & "(" & DateTime.Now.ToString("yyyy-MM-dd HH-mm-ss") & ")"
                     End If
                     Me.Refresh()

@@ -904,7 +904,7 @@ Public Class PFeeCtr
         Dim col As Integer = 3 + m_GridTree.Cols.Fixed
         Dim nameText As String
         For i As Integer = m_GridTree.Rows.Fixed To m_GridTree.Rows.Count - 1
-            nameText = DirectCast(m_GridTree(i, col), String)
+            nameText = Convert.ToString(m_GridTree(i, col))
             If nameText.Length > 0 And Not result.Contains(nameText) Then
                 result.Add(nameText)
             End If

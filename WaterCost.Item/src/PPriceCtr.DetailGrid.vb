@@ -61,6 +61,8 @@ Partial Public Class PPriceCtr
                         e.Text = "单价=0"
                     End If
                     Return
+                ElseIf Not Me.m_GridDetail.GetCellStyle(e.Row, e.Col) Is Nothing Then
+                    Me.m_GridDetail.SetCellStyle(e.Row, e.Col, CType(Nothing, CellStyle))
                 End If
             ElseIf e.Col = Me.m_GridDetail.Cols.Fixed + Column.Amount Then
                 If CStr(dr(Column.Unit)).Trim.Equals("%") And CDbl(dr(Column.Amount)) <= 0 Then
@@ -69,6 +71,8 @@ Partial Public Class PPriceCtr
                     If Me.m_GridDetail.MouseRow = e.Row AndAlso Me.m_GridDetail.MouseCol = e.Col Then
                         e.Text = "数量=0"
                     End If
+                ElseIf Not Me.m_GridDetail.GetCellStyle(e.Row, e.Col) Is Nothing Then
+                    Me.m_GridDetail.SetCellStyle(e.Row, e.Col, CType(Nothing, CellStyle))
                 End If
             End If
 

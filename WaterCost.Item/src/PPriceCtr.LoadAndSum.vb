@@ -329,10 +329,13 @@ Partial Public Class PPriceCtr
                 Me.TextBoxConsPlane.ReadOnly = True
             End If
         Else    '没有选择行
+            Dim refreshOld As Boolean = m_NowRefresh
+            m_NowRefresh = True
             Me.ComboBoxFeeType.SelectedIndex = -1
             Me.ComboBoxFeeType.Enabled = False
             Me.TextBoxConsPlane.Text = ""
             Me.TextBoxConsPlane.ReadOnly = True
+            m_NowRefresh = refreshOld
         End If
     End Sub
     Private Sub JustComputePrice()

@@ -446,7 +446,7 @@ Public Class PReport
         ' A result of 0 or less means nothing usable has been found yet, so the search runs again.
         ' A hit on a row that carries a report also keeps the loop going.
         While result <= 0 OrElse m_Flex.Rows(result).UserData IsNot Nothing
-            result = m_Flex.FindRow(sort, result, 1, True, True, False)
+            result = m_Flex.FindRow(sort, result + 1, 1, True, True, False)
         End While
 
         Return result
@@ -669,7 +669,7 @@ Public Class PReport
     Private Sub COMM_GetPage_Click(ByVal sender As Object, ByVal e As C1.Win.C1Command.ClickEventArgs) Handles COMM_GetPage.Click
         Dim index As Integer = m_Flex.Row
 
-        If index = m_Flex.Rows.Count - 1 Then Exit Sub
+        If index < m_Flex.Rows.Fixed Then Exit Sub
         If Not m_AllowEdit Then Exit Sub
         If Not m_Flex.Selection.IsValid Then Exit Sub
 

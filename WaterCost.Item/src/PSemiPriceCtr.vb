@@ -451,7 +451,7 @@ Public Class PSemiPriceCtr
                 End If
             ElseIf e.Col = m_GridDetail.Cols.Fixed + 3 AndAlso isDetailTeam Then
                 e.Image = m_Images.Item(3)
-            ElseIf e.Col = m_GridDetail.Cols.Fixed + 12 AndAlso Char.IsDigit(e.Text.Chars(0)) Then
+            ElseIf e.Col = m_GridDetail.Cols.Fixed + 12 AndAlso Not String.IsNullOrEmpty(e.Text) AndAlso Char.IsDigit(e.Text.Chars(0)) Then
                 e.Text = ModuleUtility.GljMap(ToInt32(e.Text)).ToString
             ElseIf e.Col = m_GridDetail.Cols.Fixed + 8 AndAlso row(8).Equals("*1") Then
                 e.Text = ""
@@ -482,6 +482,8 @@ Public Class PSemiPriceCtr
                         If Me.m_GridDetail.MouseRow = e.Row AndAlso Me.m_GridDetail.MouseCol = e.Col Then
                             e.Text = "数量为0"
                         End If
+                    ElseIf Not Me.m_GridDetail.GetCellStyle(e.Row, e.Col) Is Nothing Then
+                        Me.m_GridDetail.SetCellStyle(e.Row, e.Col, CType(Nothing, CellStyle))
                     End If
                 End If
             Catch ex As Exception

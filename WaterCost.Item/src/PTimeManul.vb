@@ -102,8 +102,8 @@ Public Class PTimeManul
         If view Is Nothing Then Exit Sub
         ' Quotes are stripped because they would end the string literal in RowFilter. % is
         ' stripped so wildcards come only from the fuzzy checkbox. Empty text clears the filter
-        ' and shows every row.
-        Dim sFilter As String = TextBoxFilter.Text.Replace("%", "").Replace("'", "")
+        ' and shows every row. "*", "[" and "]" are wrapped in brackets so they match literally.
+        Dim sFilter As String = System.Text.RegularExpressions.Regex.Replace(TextBoxFilter.Text.Replace("%", "").Replace("'", ""), "[\[\]*]", "[$0]")
         If sFilter.Length = 0 Then
             view.RowFilter = ""
         Else

@@ -315,6 +315,7 @@ Public Class DBUtility
             SqlHelper.ExecuteNonQuery(FoundationConnstr.ConnStr, CommandType.Text, String.Format(str_TalreliaDetail, QuoteDbName(dbName)), _
                 New SqlParameter("@ItemDBName", If(dbName, "")))
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub

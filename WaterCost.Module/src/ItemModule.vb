@@ -159,11 +159,16 @@ Public Class ItemModule
 
         End Try
 
+        Try
         m_Version = VerInfo.UpdateVerInfo(m_Connection)
         New_Version = 201606
         Now_Version = VerInfo.VersionoldEst
 
         m_ItemProty = New ItemProperty(m_Connection)
+        Catch
+            m_Connection.Close()
+            Throw
+        End Try
     End Sub
 
 
