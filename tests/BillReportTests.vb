@@ -18,10 +18,11 @@ Public Class BillReportTests
         Return f
     End Function
 
-    Private Shared Sub Check(ByVal name As String, ByVal expected() As String)
+    Private Shared Sub Check(ByVal name As String, ByVal expected() As String, Optional ByVal setup As String = Nothing)
         Dim f As FormItem = OpenBill()
         Dim text As String
         Try
+            If setup IsNot Nothing Then SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, setup)
             text = ReportTests.Text(ReportTests.Generate(f, name))
         Finally
             ItemTests.Close(f)
@@ -52,5 +53,11 @@ Public Class BillReportTests
     <InlineData("5.2.1-19、措施项目清单表(总价承包)", "1|500103001001|施工临时工程|项|1.00|1000.00|1000.00")>
     Public Sub ListReports(ByVal name As String, ByVal ParamArray expected() As String)
         Check(name, expected)
+    End Sub
+
+    ''' <summary>A category's other fee counts in its total on 5.2.1-03-1, as it does in the 合计 of the other bill reports.</summary>
+    <Fact>
+    Public Sub CategoryTotalTakesItsOtherFee()
+        Check("5.2.1-03-1、工程项目总价表", {"1|1|建筑工程|1540.00"}, "UPDATE dbo.ProjTableSort SET SortOtherTotal = 100")
     End Sub
 End Class

@@ -333,7 +333,7 @@ Public Class BillTests
             "INSERT WaterCostFoundation.dbo.GljAssortDetail VALUES (0, '{1}', 'M001', 't', 0.35)", c20, c25))
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "INSERT dbo.AppendRationDetail (AppendRationCode, DetailCode, Unit, Amount, GljType) VALUES ('B001', '" & c20 & "', 'm3', 1.03, 2)")
         AddRation(page, f)
-        Drive(Of ReplaceAssort)(page, "COMM_RATION_REPLACEASSORT", Sub(d)
+        Dim refused As List(Of String) = Drive(Of ReplaceAssort)(page, "COMM_RATION_REPLACEASSORT", Sub(d)
                                                                        ' The ration's one mix-ratio line, none chosen for it yet.
                                                                        Dim g As C1FlexGrid = CType(Member(d, "m_Grid"), C1FlexGrid)
                                                                        Assert.Equal(2, g.Rows.Count)
@@ -341,9 +341,13 @@ Public Class BillTests
                                                                        Assert.Equal("C20混凝土", g(1, g.Cols.Fixed + ReplaceAssort.ColAssortNameNow))
                                                                        Assert.Equal(DBNull.Value, g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeChange))
                                                                        g(1, g.Cols.Fixed + ReplaceAssort.ColIsSelect) = True
+                                                                       ' A ticked line with no mix chosen is refused with a message, and the dialog stays open.
+                                                                       Press(d, "ButtonOk")
+                                                                       Assert.True(d.Visible)
                                                                        g(1, g.Cols.Fixed + ReplaceAssort.ColAssortCodeChange) = c25
                                                                        Press(d, "ButtonOk")
                                                                    End Sub)
+        Assert.Single(refused)
         ' The line takes the new mix, which the project gets from the library with its lines; the choice is kept.
         Assert.Equal(1, Count(f, "ProjRationDetail", "GljCode = '" & c25 & "'"))
         Assert.Equal(0, Count(f, "ProjRationDetail", "GljCode = '" & c20 & "'"))

@@ -179,6 +179,10 @@ Public Class ComputeTests
             ' As compute all runs it. Generators 200 / (50 × 1) / 0.8 + 1 = 6; grid 0.8 / 0.8 + 0.2 = 1.2; half each.
             Using fsd As New WaterCost.FSD.FormFSD(item.Connection, False)
                 fsd.ComputeFSD()
+                ' A manual price box left empty is reported, and the computed price stays.
+                CType(BillTests.Member(fsd, "CheckBoxManual"), CheckBox).Checked = True
+                CType(BillTests.Member(fsd, "TextBoxDPrice"), TextBox).Text = ""
+                Assert.Single(MessageBoxes.CloseAll(Sub() fsd.ComputeFSD()))
             End Using
             Assert.Equal(3.6D, Scalar(item, "SELECT Price FROM dbo.PriceMaterial WHERE MaterialCode = 'C110010'"))
         End Using
