@@ -602,7 +602,6 @@ Public Class ReportProjPrice02
     ''' </summary>
     Public Overrides Function SetReportFormat() As Boolean
         Dim strOptions As String
-        Dim i As Integer
         Try
             strOptions = LoadOption()
         Catch ex As Exception

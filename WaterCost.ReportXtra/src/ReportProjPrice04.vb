@@ -595,7 +595,6 @@ Public Class ReportProjPrice04
     ''' </summary>
     Public Overrides Function SetReportFormat() As Boolean
         Dim options As String
-        Dim curOption As Integer
         Try
             options = CStr(Me.LoadOption)
         Catch ex As Exception

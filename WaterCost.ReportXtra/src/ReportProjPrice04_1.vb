@@ -580,7 +580,6 @@ SetPageProp:
     ''' </summary>
     Public Overrides Function SetReportFormat() As Boolean
         Dim AddfpList As String
-        Dim OldOption As Integer
         Try
             AddfpList = LoadOption()
 

@@ -528,7 +528,6 @@ ErrorA:
         Catch ex As Exception
 
         End Try
-        Dim reportPriceZcKhEndNumber As Integer
         Dim f As New frmReportProjPrice
         With f
             If Not aa Is Nothing Then

@@ -566,7 +566,6 @@ Ebreak:
         ' fields exist. A missing earlier field throws and is ignored, leaving the later controls
         ' as the form sets them.
         Dim strOption As String
-        Dim strOrder As Integer
         Dim Changearray() As String
         Dim Result As Boolean
         Try

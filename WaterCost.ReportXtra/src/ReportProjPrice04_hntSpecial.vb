@@ -620,7 +620,6 @@ Public Class ReportProjPrice04_hntSpecial
     ''' </summary>
     Public Overrides Function SetReportFormat() As Boolean
         Dim option1 As String
-        Dim ret As Integer
         Try
             option1 = Me.LoadOption()
         Catch ex As Exception

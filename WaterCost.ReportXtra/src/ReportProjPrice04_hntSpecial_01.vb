@@ -583,7 +583,6 @@ ReportExit:
     Public Overrides Function SetReportFormat() As Boolean
         Dim Page As Boolean
         Dim option1 As String
-        Dim IsNotShowFeeBase As Integer
         Dim OptionArray() As String
         Try
             option1 = CType(Me.LoadOption, String)

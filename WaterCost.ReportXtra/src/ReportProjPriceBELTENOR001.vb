@@ -151,7 +151,6 @@ Public Class ReportProjPriceBELTENOR001
 
     Public Overrides Function SetReportFormat() As Boolean
         Dim IsEp As String
-        Dim savedState As Integer
 
         Try
             ' If loading fails, IsEp stays Nothing and the dialog opens with form defaults.
