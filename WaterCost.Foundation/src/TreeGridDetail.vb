@@ -298,7 +298,7 @@ Public MustInherit Class TreeGridDetail
     End Sub
 
     Public Sub Insert() Implements IPageGridEditor.Insert
-        Using dlg As Form = CType(Me.CreateInsertDlg, Form)
+        Using dlg As Form = Me.CreateInsertDlg
             dlg.ShowDialog()
         End Using
         Me.RefreshDetailList(False)

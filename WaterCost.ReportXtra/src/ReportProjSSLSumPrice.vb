@@ -184,8 +184,8 @@ Public Class ReportProjSSLSumPrice
                     End If
                     index += 1
                     .SetCellDouble(1, lngDataRow, 0, index)
-                    .SetCellString(3, lngDataRow, 0, CType(drSSL("Name") & "", String))
-                    .SetCellString(5, lngDataRow, 0, CType(drSSL("UnitM") & "", String))
+                    .SetCellString(3, lngDataRow, 0, drSSL("Name") & "")
+                    .SetCellString(5, lngDataRow, 0, drSSL("UnitM") & "")
                     If strPriceCode <> "" Then
 
                         Dim projFee As ProjFee = ProjFee.GetProjFee(_item.Connection, intAssort)
@@ -232,7 +232,7 @@ Public Class ReportProjSSLSumPrice
                         Next
 
                     End If
-                    cell.SetCellString(cell.GetCols(0) - 1, lngDataRow, 0, CType(drSSL("MemoM") & "", String))
+                    cell.SetCellString(cell.GetCols(0) - 1, lngDataRow, 0, drSSL("MemoM") & "")
 
                     lngDataRow += 1
                 Next
