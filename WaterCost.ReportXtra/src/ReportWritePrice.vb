@@ -371,7 +371,7 @@ Public Class ReportWritePrice
                                                     strM = intUno.ToString & ")"
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
                                                 ElseIf intGljCode = 50 Then
-                                                    If UBound(GljcodeUsered) >= intUno + 1 Then
+                                                    If UBound(GljcodeUsered) >= intUno - 1 Then
                                                         strM = GljcodeUsered(intUno - 1)
                                                     End If
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
@@ -900,7 +900,7 @@ lab:
                                                     strM = intUno.ToString & ")"
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
                                                 ElseIf intGljCode = 50 Then
-                                                    If UBound(GljcodeUsered) >= intUno + 1 Then
+                                                    If UBound(GljcodeUsered) >= intUno - 1 Then
                                                         strM = GljcodeUsered(intUno - 1)
                                                     End If
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
@@ -1311,7 +1311,7 @@ lab:
                                                     strM = intUno.ToString & ")"
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
                                                 ElseIf intGljCode = 50 Then
-                                                    If UBound(GljcodeUsered) >= intUno + 1 Then
+                                                    If UBound(GljcodeUsered) >= intUno - 1 Then
                                                         strM = GljcodeUsered(intUno - 1)
                                                     End If
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
@@ -1622,7 +1622,7 @@ lab:
                                                     strM = intUno.ToString & ")"
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
                                                 ElseIf intGljCode = 50 Then
-                                                    If UBound(GljcodeUsered) >= intUno + 1 Then
+                                                    If UBound(GljcodeUsered) >= intUno - 1 Then
                                                         strM = GljcodeUsered(intUno - 1)
                                                     End If
                                                     cell.SetCellString(1, curRowPrice, curSheet, strM)
@@ -1929,6 +1929,7 @@ lab:
 
                         Dim curRowPrice As Integer = icm * RowPageCount + ColCount
                         .ClearArea(1, curRowPrice, ColumnCount, curRowPrice + RowTextCount - 1, curSheet, 1)
+                        dtMain.Columns.Add(New DataColumn("memo", GetType(String)))
                         dtMain.Columns.Add(New DataColumn("DeAmount", GetType(Double)))
                         dtMain.Columns.Add(New DataColumn("Num", GetType(Double)))
                         ' DeAmount is the ration quantity from dtRatio, or 0 when there is none.
@@ -2105,7 +2106,7 @@ lab:
                                                 strM = intUno.ToString & ")"
                                                 cell.SetCellString(1, curRowPrice, curSheet, strM)
                                             ElseIf intGljCode = 50 Then
-                                                If UBound(GljcodeUsered) >= intUno + 1 Then
+                                                If UBound(GljcodeUsered) >= intUno - 1 Then
                                                     strM = GljcodeUsered(intUno - 1)
                                                 End If
                                                 cell.SetCellString(1, curRowPrice, curSheet, strM)
@@ -2178,7 +2179,7 @@ lab:
                                                         strM = intUno.ToString & ")"
                                                         cell.SetCellString(1, curRowPrice, curSheet, strM)
                                                     ElseIf intGljCode = 50 Then
-                                                        If UBound(GljcodeUsered) >= intUno + 1 Then
+                                                        If UBound(GljcodeUsered) >= intUno - 1 Then
                                                             strM = GljcodeUsered(intUno - 1)
                                                         End If
                                                         cell.SetCellString(1, curRowPrice, curSheet, strM)
@@ -2357,7 +2358,7 @@ lab:
                         ' The insert position is read from sheet 0 while the rows go into
                         ' curSheet. A failure of the insert alone is ignored, so the page break
                         ' and paste below still run.
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

@@ -405,10 +405,10 @@ Public Class ReportProjPrice_JCMX
                                             STR = Num.ToString & ")"
                                             cell.SetCellString(1, PrintTextBegin, sheetIndex, STR)
                                         ElseIf CodeIndex = 50 Then
-                                            ' A label is taken only while UBound(TextCodeArray) is
-                                            ' at least Num + 1. Otherwise STR keeps the text
-                                            ' written on the previous row.
-                                            If UBound(TextCodeArray) >= (Num + 1) Then
+                                            ' A label is taken while TextCodeArray holds one for
+                                            ' Num. Otherwise STR keeps the text written on the
+                                            ' previous row.
+                                            If UBound(TextCodeArray) >= (Num - 1) Then
                                                 STR = TextCodeArray(Num - 1)
                                             End If
 
@@ -461,7 +461,7 @@ Public Class ReportProjPrice_JCMX
                                         STR = Num.ToString & ")"
                                         cell.SetCellString(1, PrintTextBegin, sheetIndex, STR)
                                     ElseIf CodeIndex = 50 Then
-                                        If UBound(TextCodeArray) >= (Num + 1) Then
+                                        If UBound(TextCodeArray) >= (Num - 1) Then
                                             STR = TextCodeArray(Num - 1)
                                         End If
                                         cell.SetCellString(1, PrintTextBegin, sheetIndex, STR)
@@ -662,15 +662,15 @@ Public Class ReportProjPrice_JCMX
                     If CodeArray(7) = "1" Then
                         .CheckBoxContinues.Checked = True
                     End If
-                    ' With nine or more fields, CkbTotalEnd follows field 7 and CkbPriceEnd
-                    ' follows field 8.
-                    If CodeArray.Length >= 9 Then
-                        If CodeArray(7) = "1" Then
+                    ' With ten or more fields, CkbTotalEnd follows field 8 and CkbPriceEnd
+                    ' follows field 9.
+                    If CodeArray.Length >= 10 Then
+                        If CodeArray(8) = "1" Then
                             .CkbTotalEnd.Checked = True
                         Else
                             .CkbTotalEnd.Checked = False
                         End If
-                        If CodeArray(8) = "1" Then
+                        If CodeArray(9) = "1" Then
                             .CkbPriceEnd.Checked = True
                         Else
                             .CkbPriceEnd.Checked = False
@@ -722,7 +722,7 @@ Public Class ReportProjPrice_JCMX
 
                 cell1.ReDraw()
                 Try
-                    cell1.InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                    cell1.InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                 Catch ex As Exception
                 End Try
                 cell1.SetRowPageBreak(cell1.GetRows(curSheet) - RowPageCount, 1)
