@@ -593,7 +593,7 @@ Public Class ReportProjPrice_JCMX001
                             ' Memo prefixes [01]..[15] order the master list, since it is sorted
                             ' by Memo, and are removed before display. For example "[03]steel"
                             ' becomes "steel"; higher prefixes stay visible.
-                            Dim memoColumn As String = dtResultMa.Rows(i)("Memo")
+                            Dim memoColumn As String = dtResultMa.Rows(i)("Memo") & ""
                             memoColumn = memoColumn.Replace("[01]", "").Replace("[02]", "").Replace("[03]", "").Replace("[04]", "").Replace("[05]", "").Replace("[06]", "").Replace("[07]", "").Replace("[08]", "").Replace("[09]", "").Replace("[10]", "").Replace("[11]", "").Replace("[12]", "").Replace("[13]", "").Replace("[14]", "").Replace("[15]", "")
                             dtResultMa.Rows(i)("Memo") = memoColumn
                             ' FillCellData never writes numeric zeros, so zeroed price and total
@@ -714,13 +714,13 @@ Public Class ReportProjPrice_JCMX001
 
                     End If
 
-                    If var.Length >= 9 Then
-                        If var(7) = "1" Then
+                    If var.Length >= 10 Then
+                        If var(8) = "1" Then
                             .CkbTotalEnd.Checked = True
                         Else
                             .CkbTotalEnd.Checked = False
                         End If
-                        If var(8) = "1" Then
+                        If var(9) = "1" Then
                             .CkbPriceEnd.Checked = True
                         Else
                             .CkbPriceEnd.Checked = False
@@ -770,7 +770,7 @@ Public Class ReportProjPrice_JCMX001
                     Try
                         ' Insert failures are ignored; the page break and paste still use the
                         ' sheet's row count afterwards.
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

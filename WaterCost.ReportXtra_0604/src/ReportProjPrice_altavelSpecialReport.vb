@@ -412,11 +412,11 @@ ExitMe:
     End Property
 
     ''' <summary>
-    ''' Options are stored as one '@'-separated string, for example "1@0@50@3@0@0@0@1@1". The
+    ''' Options are stored as one '@'-separated string, for example "1@0@50@3@0@0@0@1@1@1". The
     ''' parts are: checkbox, Glj, split button 10 to 50, split text (read only with 50), Glj
-    ''' detail, hide fee base, change, continues, then price-end. Part 1 can only tick
-    ''' CheckBoxGlj, never clear it. With nine or more parts, CkbTotalEnd follows part 7, the
-    ''' same part as CheckBoxContinues. A shorter string sets the controls it reaches and leaves
+    ''' detail, hide fee base, change, continues, total-end, then price-end. Part 1 can only tick
+    ''' CheckBoxGlj, never clear it. The two end parts are read only with ten or more parts. A
+    ''' shorter string sets the controls it reaches and leaves
     ''' the rest at their defaults, because the index error is swallowed.
     ''' </summary>
     Public Overrides Function SetReportFormat() As Boolean
@@ -466,13 +466,13 @@ ExitMe:
                     If strPara(7) = "1" Then
                         .CheckBoxContinues.Checked = True
                     End If
-                    If strPara.Length >= 9 Then
-                        If strPara(7) = "1" Then
+                    If strPara.Length >= 10 Then
+                        If strPara(8) = "1" Then
                             .CkbTotalEnd.Checked = True
                         Else
                             .CkbTotalEnd.Checked = False
                         End If
-                        If strPara(8) = "1" Then
+                        If strPara(9) = "1" Then
                             .CkbPriceEnd.Checked = True
                         Else
                             .CkbPriceEnd.Checked = False
@@ -520,7 +520,7 @@ ExitMe:
                     Try
                         ' A failed insert is ignored; the page break and paste still use the
                         ' row count as it then stands.
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
 
                     Catch ex As Exception
                     End Try
