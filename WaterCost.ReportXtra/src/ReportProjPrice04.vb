@@ -505,11 +505,11 @@ Public Class ReportProjPrice04
                         End If
 
                         intNumberBegin = 0
-                        Dim STH() As String = strFiled
+                        Dim STH() As String = CType(strFiled.Clone(), String())
                         ' When the template puts the amount field directly after the price field,
                         ' the two entries are swapped so summary rows print quantity before unit
-                        ' price, the order of the 数量 and 单价 headings above. STH is the same array
-                        ' as strFiled, not a copy, so the swap changes strFiled too.
+                        ' price, the order of the 数量 and 单价 headings above. STH is a copy, so
+                        ' strFiled keeps the template's order for the body rows.
                         If Array.IndexOf(strFiled, "[amount]") - 1 = Array.IndexOf(strFiled, "[price]") Or _
                                  Array.IndexOf(strFiled, "[Amount]") - 1 = Array.IndexOf(strFiled, "[price]") Or _
                                  Array.IndexOf(strFiled, "[Amount]") - 1 = Array.IndexOf(strFiled, "[Price]") Or _
@@ -527,7 +527,7 @@ Public Class ReportProjPrice04
 
                         For i = 0 To dtSumMaterial.Rows.Count - 1
                             Dim strMemo As String
-                            strMemo = dtSumMaterial.Rows(i)("Memo")
+                            strMemo = dtSumMaterial.Rows(i)("Memo") & ""
                             ' The tags [01] to [15] are removed before printing, so "[03]abc"
                             ' prints as "abc". Other bracketed text stays.
                             strMemo = strMemo.Replace("[01]", "").Replace("[02]", "").Replace("[03]", "").Replace("[04]", "").Replace("[05]", "").Replace("[06]", "").Replace("[07]", "").Replace("[08]", "").Replace("[09]", "").Replace("[10]", "").Replace("[11]", "").Replace("[12]", "").Replace("[13]", "").Replace("[14]", "").Replace("[15]", "")
@@ -773,7 +773,7 @@ Public Class ReportProjPrice04
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

@@ -470,7 +470,7 @@ Public Class ReportProjPrice04_3
                         iSplitNum = 0
                         For s = 0 To obj.Rows.Count - 1
                             Dim m_strMemo As String
-                            m_strMemo = obj.Rows(s).Item("Memo")
+                            m_strMemo = obj.Rows(s).Item("Memo") & ""
 
                             ' Only the tags "[01]" to "[15]" are removed, e.g. "[03]pipe" becomes
                             ' "pipe" while "[16]" would stay. A DBNull memo fails the cast, and
@@ -756,7 +756,7 @@ Ebreak:
                     .ReDraw()
                     Dim rowheight As Integer
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception  '先解决空行数时 不复制
                         '应该无实际行
                     End Try

@@ -544,10 +544,9 @@ Public Class ReportProjPrice04_hntSpecial
                         '插入主材数量
                         intNo = 0
                         For i = 0 To dtresult.Rows.Count - 1
-                            Dim strMeo As String = dtresult.Rows(i).Item("Memo")
+                            Dim strMeo As String = dtresult.Rows(i).Item("Memo") & ""
                             ' Only the tags [01] to [15] are stripped; any other bracketed text
-                            ' stays in the printed memo. Memo must not be null, since assigning
-                            ' DBNull to a String throws.
+                            ' stays in the printed memo. A null memo prints empty.
                             strMeo = strMeo.Replace("[01]", "").Replace("[02]", "").Replace("[03]", "").Replace("[04]", "").Replace("[05]", "").Replace("[06]", "").Replace("[07]", "").Replace("[08]", "").Replace("[09]", "").Replace("[10]", "").Replace("[11]", "").Replace("[12]", "").Replace("[13]", "").Replace("[14]", "").Replace("[15]", "")
                             dtresult.Rows(i).Item("Memo") = strMeo
 
@@ -811,7 +810,7 @@ Public Class ReportProjPrice04_hntSpecial
                 '插入行
                 Try
 
-                    cell1.InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                    cell1.InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                 Catch ex As Exception
 
                 End Try
