@@ -517,7 +517,7 @@ Public Module ReportCommon
                         Try
                             ' A failed insert is ignored; Paste and the page break still run at
                             ' GetRows - RowPageCount.
-                            .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                            .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                         Catch ex As Exception
                         End Try
                         .Paste(1, .GetRows(curSheet) - RowPageCount, 0, 1, 0)
@@ -654,10 +654,10 @@ Public Module ReportCommon
                                         strReturn = dtRow(strSearchCaption.Substring(1, strSearchCaption.Length - 2)).ToString()
                                     End If
                                 Else
-                                    ' Any exception in this loop ends the whole fill through the
-                                    ' outer Catch, and the remaining cells keep their
-                                    ' placeholders.
-                                    strReturn = dtRow(strSearchCaption.Substring(1, strSearchCaption.Length - 2))
+                                    ' A null value gives empty text. Any other exception in this
+                                    ' loop ends the whole fill through the outer Catch, and the
+                                    ' remaining cells keep their placeholders.
+                                    strReturn = dtRow(strSearchCaption.Substring(1, strSearchCaption.Length - 2)) & ""
                                 End If
                                 If strSearchCaption.Length > 2 Then strValue = Replace(strValue, strSearchCaption, strReturn)
                             End If
@@ -728,7 +728,7 @@ Public Module ReportCommon
                     .CopyRange(1, 1, ColCount, RowPageCount)
                     For i = 2 To rowCountQu
                         Try
-                            .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                            .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                         Catch ex As Exception
                         End Try
                         .Paste(1, .GetRows(curSheet) - RowPageCount, 0, 1, 0)

@@ -237,7 +237,7 @@ Public Class ReportCommon
                                             CaptionValue = dtRow(DefineCaption.Substring(1, DefineCaption.Length - 2)).ToString
                                         End If
                                     Else
-                                        CaptionValue = dtRow(DefineCaption.Substring(1, DefineCaption.Length - 2))
+                                        CaptionValue = dtRow(DefineCaption.Substring(1, DefineCaption.Length - 2)) & ""
                                     End If
                                     If DefineCaption.Length > 2 Then
                                         defineValue = Replace(OrdefineValue, DefineCaption, CaptionValue)

@@ -52,7 +52,7 @@ Public Class ReportCommon001
                         Try
                             ' A failed insert is ignored; Paste and the page break still run at
                             ' GetRows - RowPageCount.
-                            .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                            .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                         Catch ex As Exception
                         End Try
                         .Paste(1, .GetRows(curSheet) - RowPageCount, 0, 1, 0)
@@ -239,10 +239,10 @@ Public Class ReportCommon001
                                         strReturn = dtRow(strSearchCaption.Substring(1, strSearchCaption.Length - 2)).ToString()
                                     End If
                                 Else
-                                    ' Any exception in this loop ends the whole fill through the
-                                    ' outer Catch, and the remaining cells keep their
-                                    ' placeholders.
-                                    strReturn = dtRow(strSearchCaption.Substring(1, strSearchCaption.Length - 2))
+                                    ' A null value gives empty text. Any other exception in this
+                                    ' loop ends the whole fill through the outer Catch, and the
+                                    ' remaining cells keep their placeholders.
+                                    strReturn = dtRow(strSearchCaption.Substring(1, strSearchCaption.Length - 2)) & ""
                                 End If
                                 If strSearchCaption.Length > 2 Then strValue = Replace(strValue, strSearchCaption, strReturn)
                             End If
@@ -441,7 +441,7 @@ Public Class ReportCommon001
                     .CopyRange(1, 1, ColCount, RowPageCount)
                     For i = 2 To rowCountQu
                         Try
-                            .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                            .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                         Catch ex As Exception
                         End Try
                         .Paste(1, .GetRows(curSheet) - RowPageCount, 0, 1, 0)
@@ -566,7 +566,7 @@ Public Class ReportCommon001
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
                     End Try
                     .SetRowPageBreak(.GetRows(curSheet) - RowPageCount, 1)
