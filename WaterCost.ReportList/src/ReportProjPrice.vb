@@ -635,7 +635,7 @@ Public Class ReportProjPrice
                     Try
                         ' A failed insert is ignored; the page break and paste below still run
                         ' against the last page-height rows.
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
                     End Try
                     .SetRowPageBreak(.GetRows(curSheet) - RowPageCount, 1)

@@ -476,7 +476,7 @@ Public Class ReportProjPrice2
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

@@ -798,7 +798,7 @@ Public Class ReportProjPrice02
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                         .UnmergeCells(1, rowzc, 2, rowzc)
                     Catch ex As Exception
 

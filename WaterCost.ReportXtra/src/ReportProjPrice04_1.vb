@@ -767,7 +767,7 @@ SetPageProp:
                 cel.ReDraw()
 
                 Try
-                    cel.InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                    cel.InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                 Catch ex As Exception
 
                 End Try

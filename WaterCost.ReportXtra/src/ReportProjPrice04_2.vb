@@ -705,7 +705,7 @@ ErrorA:
                     End If
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

@@ -776,7 +776,7 @@ ReportExit:
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

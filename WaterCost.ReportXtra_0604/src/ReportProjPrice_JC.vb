@@ -761,9 +761,8 @@ Public Class ReportProjPrice_JC
                     End If
                     .ReDraw()
                     Try
-                        ' Inserting at the row count of sheet 0 appends the new block at the
-                        ' end.
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        ' Inserting at the sheet's row count appends the new block at the end.
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
 
                     End Try

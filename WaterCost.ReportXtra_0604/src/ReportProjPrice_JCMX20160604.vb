@@ -711,7 +711,7 @@ Public Class ReportProjPrice_JCMX20160604
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), RowPageCount, curSheet)
+                        .InsertRow(cell.GetRows(curSheet), RowPageCount, curSheet)
                     Catch ex As Exception
                     End Try
                     .SetRowPageBreak(.GetRows(curSheet) - RowPageCount, 1)   '插入分页符

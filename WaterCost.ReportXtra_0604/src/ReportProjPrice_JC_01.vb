@@ -854,7 +854,7 @@ ExitCreate:
 
                     .ReDraw()
                     Try
-                        .InsertRow(cell.GetRows(0), CInt(RowPageCount), curSheet)
+                        .InsertRow(cell.GetRows(curSheet), CInt(RowPageCount), curSheet)
                     Catch ex As Exception
 
                     End Try
