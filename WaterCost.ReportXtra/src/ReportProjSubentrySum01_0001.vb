@@ -297,10 +297,9 @@ Public Class ReportProjSubentrySum01_0001
                             gljcode1 = "机械使用费"
 
                             ' The fee name to match in dtFrom comes from the first row of dt1,
-                            ' replacing the default. An empty dt1 throws, and the item's catch
-                            ' skips the remaining cost cells.
-                            gljcode1 = dt1.Rows(0)(1)
+                            ' replacing the default. An empty dt1 keeps the default.
                             Try
+                                gljcode1 = dt1.Rows(0)(1)
                             Catch ex As Exception
                             End Try
                             For Each drTo1 As DataRow In dtFrom.Rows

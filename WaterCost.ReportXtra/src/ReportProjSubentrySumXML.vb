@@ -121,9 +121,8 @@ Public Class ReportProjSubentrySumXML
                 ' A null amount throws here, outside the inner Try. The outer handler then ends
                 ' the whole report.
                 Dim nAmout As Decimal = dr("amount")
-                ' Any failure while working on one item leaves whatever fee columns were already
-                ' set for it. Processing then continues with the next item, and no message is
-                ' shown.
+                ' Any failure while working on one item is passed to the outer handler, which
+                ' names the item in its message.
                 Try
                     If priceID > 0 Then
                         Dim sqlLabor As String
@@ -358,6 +357,7 @@ Public Class ReportProjSubentrySumXML
                         Next
                     End If
                 Catch ex As Exception
+                    Throw
                 End Try
             Next
             '建立表结构，这个表不能用游标来填充，一定要一步一步的填充
