@@ -703,6 +703,7 @@ Public Class VerInfo
         SqlHelp.ExecuteNonQuery(tr, CommandType.Text, Resource.Items("200604_Update01"))
         SqlHelp.ExecuteNonQuery(tr, CommandType.Text, Resource.Items("200604_Update02"))
         SqlHelp.ExecuteNonQuery(tr, CommandType.Text, Resource.Items("200604_Update03"))
+        SqlHelp.ExecuteNonQuery(tr, CommandType.Text, Resource.Items("200604_Update04"))
     End Sub
     ''' <summary>
     ''' Step after UpdateTo200604; six numbered scripts.
@@ -2606,10 +2607,10 @@ Public Class VerInfo
                 ' A stored value that is not listed runs no foundation step.
                 Case Else
             End Select
+            tr2.Commit()
         Catch ex As Exception
             tr2.Rollback()
-        Finally
-            tr2.Commit()
+            Throw
         End Try
         foundation.Close()
 
