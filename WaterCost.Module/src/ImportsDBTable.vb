@@ -289,7 +289,7 @@ Public Class ImportsDBTable
                SqlHelper.ExecuteScalar(tr, CommandType.Text, _
                     String.Format("Select * from {0}.dbo.syscolumns Where Name='NameNew' And ID=OBject_ID('PriceMaterial')", _
                     _fromDbName))
-            If o Is DBNull.Value Then
+            If o Is Nothing OrElse o Is DBNull.Value Then
                 _ResultCount = SqlHelper.ExecuteNonQuery(tr, CommandType.Text, _
                   String.Format("Update L set L.Price=R.Price, L.LimitPrice=CASE I.LimitMaterialPrice WHEN 0 THEN 0 ELSE R.LimitPrice END  From dbo.ITEMSETUP AS I , dbo.PriceMaterial AS L, {0}..PriceMaterial AS R where R.MaterialCode in ({1}) and L.MaterialCode=R.MaterialCode", _
                   _fromDbName, list))
