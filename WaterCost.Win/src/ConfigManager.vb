@@ -482,24 +482,24 @@ Public NotInheritable Class ConfigManager
 
         newElement = doc.SelectSingleNode(ParentSectionName & "/" & SectionName)
         ' An existing section is emptied, attributes included, and left where it is. The given
-        ' attributes are set only when the section is created.
+        ' attributes are then set on it, as on a new section.
         If newElement IsNot Nothing Then
             '如果存在，那麽這個節點會被刪除
             newElement.RemoveAll()
         Else
             newElement = doc.CreateElement(SectionName)
-            If isNothing = False Then
-                If Attribute IsNot Nothing Then
-                    ' Attribute and AttributeValue are parallel arrays, and AttributeValue needs
-                    ' at least as many entries as Attribute.
-                    For i As Integer = 0 To Attribute.Length - 1
-                        newElement.SetAttribute(Attribute(i), AttributeValue(i))
-                    Next
-                End If
-            End If
 
             currRoot = doc.SelectSingleNode(ParentSectionName)
             currRoot.AppendChild(newElement)
+        End If
+        If isNothing = False Then
+            If Attribute IsNot Nothing Then
+                ' Attribute and AttributeValue are parallel arrays, and AttributeValue needs
+                ' at least as many entries as Attribute.
+                For i As Integer = 0 To Attribute.Length - 1
+                    newElement.SetAttribute(Attribute(i), AttributeValue(i))
+                Next
+            End If
         End If
 
 
