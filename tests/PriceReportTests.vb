@@ -23,4 +23,34 @@ Public Class PriceReportTests
         Assert.Contains("单价(元)：110.00", text)
         Assert.Contains(expected, text)
     End Sub
+
+    ''' <summary>
+    ''' Numbering style 50 with two labels: each line takes the label of its number (B01 numbers on across fee rows, B04
+    ''' starts again under each fee row).
+    ''' </summary>
+    <Theory>
+    <InlineData("B01、常规格式1", "0@1@50@甲 乙@0@0@0", "甲|工长;乙|材料M001")>
+    <InlineData("B04、价差明细", "0@0@50@甲 乙@0@0@0@0@1@1", "甲|工长;甲|材料M001")>
+    Public Sub LabelsNumberTheLines(ByVal name As String, ByVal options As String, ByVal expected As String)
+        Dim f As FormItem = ReportTests.Open()
+        ReportTests.SaveOption(f, name, options)
+        Dim text As String = ReportTests.Text(ReportTests.Generate(f, name))
+        ItemTests.Close(f)
+        For Each line As String In expected.Split(";"c)
+            Assert.Contains(line, text)
+        Next
+    End Sub
+
+    ''' <summary>B05 listing every main material, not only the used ones; a material without a memo is listed too.</summary>
+    <Fact>
+    Public Sub AllMainMaterialsAreListedWithoutAMemo()
+        Dim f As FormItem = ReportTests.Open()
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.PriceMaterial SET IsMainMaterial = 1, Memo = NULL")
+        Dim text As String = ReportTests.Text(ReportTests.Generate(f, "B05、表尾增加主材列表", Sub(d)
+                                                                                                   If d.Name = "frmPriceZCSetup" Then CType(BillTests.Member(d, "CkbOnlyUsed"), CheckBox).Checked = False
+                                                                                                   ReportTests.Accept(d)
+                                                                                               End Sub))
+        ItemTests.Close(f)
+        Assert.Contains(Environment.NewLine & "|材料M001|t|8.000", text)
+    End Sub
 End Class

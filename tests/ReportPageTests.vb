@@ -72,6 +72,23 @@ Public Class ReportPageTests
         ItemTests.Close(f)
     End Sub
 
+    ''' <summary>B04's format dialog shows the saved end rows, fields 8 and 9 of its ten, as the report reads them.</summary>
+    <Fact>
+    Public Sub FormatDialogShowsTheSavedEndRows()
+        Dim f As FormItem = ReportTests.Open()
+        Dim p As PReport = ReportTests.Page(f)
+        Const name As String = "B04、价差明细"
+        ReportTests.SaveOption(f, name, "0@0@10@@0@0@0@1@0@1")
+        Pick(p, name)
+        Dim ends As String = ""
+        ReportTests.WithDialogs(Sub() Run(p, "COMM_OPTION"), Sub(d)
+                                                               ends = CType(BillTests.Member(d, "CkbTotalEnd"), CheckBox).Checked & "," & CType(BillTests.Member(d, "CkbPriceEnd"), CheckBox).Checked
+                                                               ReportTests.Accept(d)
+                                                           End Sub, DialogResult.No)
+        ItemTests.Close(f)
+        Assert.Equal("False,True", ends)
+    End Sub
+
     <Fact>
     Public Sub ReportOptionsAreSetFromThePageAndKept()
         Dim f As FormItem = ReportTests.Open()

@@ -35,6 +35,14 @@ Public Class ReportTests
         Return f
     End Function
 
+    ''' <summary>Stores a report's option string as its format dialog saves it.</summary>
+    Friend Shared Sub SaveOption(ByVal f As FormItem, ByVal name As String, ByVal text As String)
+        Dim m As New IO.MemoryStream
+        Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(m, text)
+        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.StoredProcedure, "dbo.PR_ItemReports_SetOption",
+                                  New SqlParameter("@Name", name), New SqlParameter("@OptionObject", m.ToArray()))
+    End Sub
+
     ''' <summary>The report page of the window.</summary>
     Friend Shared Function Page(ByVal f As FormItem) As PReport
         Return CType(ItemTests.Show(f, "PageAllTotal"), PReport)

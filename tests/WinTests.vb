@@ -54,6 +54,15 @@ Public Class WinTests
         Assert.Equal(New Integer() {16, 120, 75}, Setting.get_Widths("TEST_GRID"))
     End Sub
 
+    ''' <summary>The attribute form of ConfigManager.Write empties a section that is already in the file and sets the given attributes.</summary>
+    <Fact>
+    Public Sub ConfigSectionIsWrittenOverWithItsAttributes()
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, "<Config><Item Name=""old"" Kind=""x"" /></Config>")
+        ConfigManager.Write(file, "Config", "Item", {"Name"}, {"new"})
+        Assert.Contains("<Item Name=""new"" />", IO.File.ReadAllText(file))
+    End Sub
+
     <Fact>
     Public Sub LoginDialogAcceptsTheSeededUserAndRefusesAWrongPassword()
         Dim config As New LoginConfig()
