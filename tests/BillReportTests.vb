@@ -55,6 +55,12 @@ Public Class BillReportTests
         Check(name, expected)
     End Sub
 
+    ''' <summary>5.2.1-18 with a lump-sum item that has no code: its name and category still fill the block's head.</summary>
+    <Fact>
+    Public Sub HeadIsFilledPastAFieldWithoutValue()
+        Check("5.2.1-18、措施项目分解表", {"|施工临时工程||||建筑工程"}, "UPDATE dbo.ProjTable SET Code = NULL WHERE Contract = 1")
+    End Sub
+
     ''' <summary>A category's other fee counts in its total on 5.2.1-03-1, as it does in the 合计 of the other bill reports.</summary>
     <Fact>
     Public Sub CategoryTotalTakesItsOtherFee()
