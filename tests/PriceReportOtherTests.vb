@@ -21,10 +21,7 @@ Public Class PriceReportOtherTests
         Dim f As FormItem = ReportTests.Open()
         ItemProperty.m_ItemType_ADll = 2
         SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.Text, "UPDATE dbo.ProjRation SET Name = '人工挖土方', Unit = 'm3', SubPrice = 1")
-        Dim m As New IO.MemoryStream
-        Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(m, "0@0@0@@0@0@0!工长|工时|R001")
-        SqlHelper.ExecuteNonQuery(f.TheItem.Connection, CommandType.StoredProcedure, "dbo.PR_ItemReports_SetOption",
-                                  New SqlParameter("@Name", "B07、价差明细(电价差,油料价差,不计费机械燃油价差,其他价差)及单耗表格 格式2"), New SqlParameter("@OptionObject", m.ToArray()))
+        ReportTests.SaveOption(f, "B07、价差明细(电价差,油料价差,不计费机械燃油价差,其他价差)及单耗表格 格式2", "0@0@0@@0@0@0!工长|工时|R001")
         Dim text As String = ReportTests.Text(ReportTests.Generate(f, name))
         ItemTests.Close(f)
         For Each line As String In expected.Split(";"c)
