@@ -231,10 +231,9 @@ Public Class FormMain
             If UpdateWaterCost Then
                 For i As Integer = 0 To updateFiles.Length - 1
                     ProgBar.Increment(10)
-                    ' A failed write is ignored, so the result still comes from UpdateSpecial
-                    ' alone.
+                    ' A failed write fails the update, which then goes to the restore branch.
                     If Not Utility.WriteFile(updateFiles(i), setupDir & "\" & updateFiles(i)) Then
-
+                        UpdateWaterCost = False
                     End If
                 Next
             End If
