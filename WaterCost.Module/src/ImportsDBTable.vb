@@ -352,7 +352,7 @@ Public Class FormatBool
         If theformat Is Nothing Then
             Return [String].Format("{0}", arg)
         End If
-        Dim fmt As String
+        Dim fmt As String = theformat
         Dim length As Integer = theformat.Length
         If Not theformat.StartsWith("I") Then
             If TypeOf arg Is System.IFormattable Then
